@@ -626,7 +626,7 @@ Public Class EBMB_L
 
             ' Establish datum shape for whole equipment 
             If Not DatumPoint1.HasBeenDeletedByUser Then
-                If DatumPoint1.Output = Nothing Then
+                If DatumPoint1.Output Is Nothing Then
                     DatumPoint1.Output = CreateDatumPoint1()
                 ElseIf Not IsBehaviorControlledByUser(DatumPoint1.Output) Then
                     EvaluateDatumPoint1(DatumPoint1.Output)
@@ -635,7 +635,7 @@ Public Class EBMB_L
             End If
 
             If Not CablePort1.HasBeenDeletedByUser Then
-                If CablePort1.Output = Nothing Then
+                If CablePort1.Output Is Nothing Then
                     CablePort1.Output = CreateCablePort1()
                 ElseIf Not IsBehaviorControlledByUser(CablePort1.Output) Then
                     EvaluateCablePort1(CablePort1.Output)
@@ -643,7 +643,7 @@ Public Class EBMB_L
                 CablePort1.CanDeleteIndependently = IsBehaviorControlledByUser(CablePort1.Output)
             End If
             If Not CablePort2.HasBeenDeletedByUser Then
-                If CablePort2.Output = Nothing Then
+                If CablePort2.Output Is Nothing Then
                     CablePort2.Output = CreateCablePort2()
                 ElseIf Not IsBehaviorControlledByUser(CablePort2.Output) Then
                     EvaluateCablePort2(CablePort2.Output)
@@ -651,7 +651,7 @@ Public Class EBMB_L
                 CablePort2.CanDeleteIndependently = IsBehaviorControlledByUser(CablePort2.Output)
             End If
             If Not CablePort3.HasBeenDeletedByUser Then
-                If CablePort3.Output = Nothing Then
+                If CablePort3.Output Is Nothing Then
                     CablePort3.Output = CreateCablePort3()
                 ElseIf Not IsBehaviorControlledByUser(CablePort3.Output) Then
                     EvaluateCablePort3(CablePort3.Output)
@@ -659,7 +659,7 @@ Public Class EBMB_L
                 CablePort3.CanDeleteIndependently = IsBehaviorControlledByUser(CablePort3.Output)
             End If
             If Not CablePort4.HasBeenDeletedByUser Then
-                If CablePort4.Output = Nothing Then
+                If CablePort4.Output Is Nothing Then
                     CablePort4.Output = CreateCablePort4()
                 ElseIf Not IsBehaviorControlledByUser(CablePort4.Output) Then
                     EvaluateCablePort4(CablePort4.Output)
@@ -667,7 +667,7 @@ Public Class EBMB_L
                 CablePort4.CanDeleteIndependently = IsBehaviorControlledByUser(CablePort4.Output)
             End If
             If Not CablePort5.HasBeenDeletedByUser Then
-                If CablePort5.Output = Nothing Then
+                If CablePort5.Output Is Nothing Then
                     CablePort5.Output = CreateCablePort5()
                 ElseIf Not IsBehaviorControlledByUser(CablePort5.Output) Then
                     EvaluateCablePort5(CablePort5.Output)
@@ -675,7 +675,7 @@ Public Class EBMB_L
                 CablePort5.CanDeleteIndependently = IsBehaviorControlledByUser(CablePort5.Output)
             End If
             If Not CablePort6.HasBeenDeletedByUser Then
-                If CablePort6.Output = Nothing Then
+                If CablePort6.Output Is Nothing Then
                     CablePort6.Output = CreateCablePort6()
                 ElseIf Not IsBehaviorControlledByUser(CablePort6.Output) Then
                     EvaluateCablePort6(CablePort6.Output)

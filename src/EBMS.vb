@@ -781,7 +781,7 @@ Imports Ingr.SP3D.Equipment.Middle.Services
             _equipment = CType(Me.Occurrence, Equipment)
 
             If Not DatumPoint1.HasBeenDeletedByUser Then
-                If DatumPoint1.Output = Nothing Then
+                If DatumPoint1.Output Is Nothing Then
                     DatumPoint1.Output = CreateDatumPoint1()
                 ElseIf Not Me.IsBehaviorControlledByUser(DatumPoint1.Output) Then
                     EvaluateDatumPoint1(DatumPoint1.Output)
@@ -790,7 +790,7 @@ Imports Ingr.SP3D.Equipment.Middle.Services
             End If
 
             If Not CablePort1.HasBeenDeletedByUser Then
-                If CablePort1.Output = Nothing Then
+                If CablePort1.Output Is Nothing Then
                     CablePort1.Output = CreateCablePort1()
                 ElseIf Not Me.IsBehaviorControlledByUser(CablePort1.Output) Then
                     EvaluateCablePort1(CablePort1.Output)
@@ -799,7 +799,7 @@ Imports Ingr.SP3D.Equipment.Middle.Services
             End If
 
             If Not CablePort2.HasBeenDeletedByUser Then
-                If CablePort2.Output = Nothing Then
+                If CablePort2.Output Is Nothing Then
                     CablePort2.Output = CreateCablePort2()
                 ElseIf Not Me.IsBehaviorControlledByUser(CablePort2.Output) Then
                     EvaluateCablePort2(CablePort2.Output)
@@ -808,7 +808,7 @@ Imports Ingr.SP3D.Equipment.Middle.Services
             End If
 
             If Not CablePort3.HasBeenDeletedByUser Then
-                If CablePort3.Output = Nothing Then
+                If CablePort3.Output Is Nothing Then
                     CablePort3.Output = CreateCablePort3()
                 ElseIf Not Me.IsBehaviorControlledByUser(CablePort3.Output) Then
                     EvaluateCablePort3(CablePort3.Output)
@@ -817,7 +817,7 @@ Imports Ingr.SP3D.Equipment.Middle.Services
             End If
 
             If Not CablePort4.HasBeenDeletedByUser Then
-                If CablePort4.Output = Nothing Then
+                If CablePort4.Output Is Nothing Then
                     CablePort4.Output = CreateCablePort4()
                 ElseIf Not Me.IsBehaviorControlledByUser(CablePort4.Output) Then
                     EvaluateCablePort4(CablePort4.Output)

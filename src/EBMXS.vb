@@ -1048,7 +1048,7 @@ Public Class EBMXS
 
             ' DatumPoint1
             If DatumPoint1.HasBeenDeletedByUser = False Then
-                If DatumPoint1.Output = Nothing Then
+                If DatumPoint1.Output Is Nothing Then
                     DatumPoint1.Output = CreateDatumPoint1()
                 Else
                     ' Check whether output is available and user controlled
@@ -1064,7 +1064,7 @@ Public Class EBMXS
 
             ' CablePort1
             If CablePort1.HasBeenDeletedByUser = False Then
-                If CablePort1.Output = Nothing Then
+                If CablePort1.Output Is Nothing Then
                     CablePort1.Output = CreateCablePort1()
                 Else
                     ' Check whether output is available and user controlled
@@ -1076,7 +1076,7 @@ Public Class EBMXS
             End If
             ' CablePort2
             If CablePort2.HasBeenDeletedByUser = False Then
-                If CablePort2.Output = Nothing Then
+                If CablePort2.Output Is Nothing Then
                     CablePort2.Output = CreateCablePort2()
                 Else
                     ' Check whether output is available and user controlled
@@ -1088,7 +1088,7 @@ Public Class EBMXS
             End If
             ' CablePort3
             If CablePort3.HasBeenDeletedByUser = False Then
-                If CablePort3.Output = Nothing Then
+                If CablePort3.Output Is Nothing Then
                     CablePort3.Output = CreateCablePort3()
                 Else
                     ' Check whether output is available and user controlled
@@ -1100,7 +1100,7 @@ Public Class EBMXS
             End If
             ' CablePort4
             If CablePort4.HasBeenDeletedByUser = False Then
-                If CablePort4.Output = Nothing Then
+                If CablePort4.Output Is Nothing Then
                     CablePort4.Output = CreateCablePort4()
                 Else
                     ' Check whether output is available and user controlled
@@ -1112,7 +1112,7 @@ Public Class EBMXS
             End If
             ' CablePort5
             If CablePort5.HasBeenDeletedByUser = False Then
-                If CablePort5.Output = Nothing Then
+                If CablePort5.Output Is Nothing Then
                     CablePort5.Output = CreateCablePort5()
                 Else
                     ' Check whether output is available and user controlled
@@ -1124,7 +1124,7 @@ Public Class EBMXS
             End If
             ' CablePort6
             If CablePort6.HasBeenDeletedByUser = False Then
-                If CablePort6.Output = Nothing Then
+                If CablePort6.Output Is Nothing Then
                     CablePort6.Output = CreateCablePort6()
                 Else
                     ' Check whether output is available and user controlled

@@ -419,7 +419,7 @@ Public Class EDS1BDeadEndSingleG
             ' then be deleted on its own.
             If Not DatumPoint1.HasBeenDeletedByUser Then
                 'Create Datum Point1 Shape object if one does not already exist
-                If DatumPoint1.Output = Nothing Then
+                If DatumPoint1.Output Is Nothing Then
                     DatumPoint1.Output = CreateDatumPoint1()
                 ElseIf IsBehaviorControlledByUser(DatumPoint1.Output) = False Then
                     'Evaluate the DatumPoint Shape object
@@ -430,7 +430,7 @@ Public Class EDS1BDeadEndSingleG
 
             If Not CablePort1.HasBeenDeletedByUser Then
                 'Create CablePort1 Nozzle object if one does not already exist
-                If CablePort1.Output = Nothing Then
+                If CablePort1.Output Is Nothing Then
                     CablePort1.Output = CreateCablePort1()
                 ElseIf IsBehaviorControlledByUser(CablePort1.Output) = False Then
                     ' Evaluate the nozzle

@@ -442,7 +442,7 @@ Public Class EDS1BDeadEndTwoG
                 ' An output the user deleted stays deleted. A missing output is created, and
                 ' an existing one is re-evaluated only while the user has not taken control of
                 ' its behavior. CanDeleteIndependently then follows that control state.
-                If DatumPoint1.Output = Nothing Then
+                If DatumPoint1.Output Is Nothing Then
                     DatumPoint1.Output = CreateDatumPoint1()
                 ElseIf IsBehaviorControlledByUser(DatumPoint1.Output) = False Then
                     EvaluateDatumPoint1(DatumPoint1.Output)
@@ -454,7 +454,7 @@ Public Class EDS1BDeadEndTwoG
 
             ' Output 2 CablePort1 (Cable (Direction))
             If CablePort1.HasBeenDeletedByUser = False Then
-                If CablePort1.Output = Nothing Then
+                If CablePort1.Output Is Nothing Then
                     CablePort1.Output = CreateCablePort1()
                 ElseIf IsBehaviorControlledByUser(CablePort1.Output) = False Then
                     EvaluateCablePort1(CablePort1.Output)

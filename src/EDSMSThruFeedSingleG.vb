@@ -568,7 +568,7 @@ Public Class EDSMSThruFeedSingleG
         ' Get the port constraint and evaluate the placement type
         CType(cablePort, GenericPort).PortConstraint.PortPlacementType = CType(9, PortPlacementType)
 
-        Dim portLocation As Vector
+        Dim portLocation As Position
         Dim portDirection As Vector
 
         Dim transformationOrigin As Vector
@@ -622,7 +622,7 @@ Public Class EDSMSThruFeedSingleG
         ' Get the port constraint and evaluate the placement type
         CType(cablePort, GenericPort).PortConstraint.PortPlacementType = CType(9, PortPlacementType)
 
-        Dim portLocation As Vector
+        Dim portLocation As Position
         Dim portDirection As Vector
 
         Dim transformationOrigin As Vector

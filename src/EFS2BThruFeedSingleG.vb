@@ -541,7 +541,7 @@ Public Class EFS2BThruFeedSingleG : Inherits EquipmentAssemblyDefinition : Imple
             ' FlangeProjection and SeatingDepth take values only for socket-weld terminations
             ' and are zero otherwise. The combined FlangeProjectionOrSocketOffset and
             ' SeatingOrGrooveOrSocketDepth fields are copied for every termination class.
-            If pipePortDef.TerminationClass = Ingr.SP3D.ReferenceData.Middle.PortTerminationClass.TBDSocketWeld Then
+            If pipePortDef.TerminationClass = Ingr.SP3D.Common.Middle.PortTerminationClass.TBDSocketWeld Then
                 Me.FlangeProjection = pipePortDef.FlangeProjectionOrSocketOffset
                 Me.SeatingDepth = pipePortDef.SeatingOrGrooveOrSocketDepth
             Else

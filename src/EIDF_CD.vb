@@ -794,7 +794,7 @@ Public Class EIDF_CD
             ' deleted. A missing output is created. An existing one is re-evaluated only while
             ' the user has not taken over its behaviour.
             If Not DatumPoint1.HasBeenDeletedByUser Then
-                If DatumPoint1.Output = Nothing Then
+                If DatumPoint1.Output Is Nothing Then
                     DatumPoint1.Output = CreateDatumPoint1()
                 ElseIf Not IsBehaviorControlledByUser(DatumPoint1.Output) Then
                     EvaluateDatumPoint1(DatumPoint1.Output)
@@ -804,7 +804,7 @@ Public Class EIDF_CD
                 DatumPoint1.CanDeleteIndependently = IsBehaviorControlledByUser(DatumPoint1.Output)
             End If
             If Not CablePort1.HasBeenDeletedByUser Then
-                If CablePort1.Output = Nothing Then
+                If CablePort1.Output Is Nothing Then
                     CablePort1.Output = CreateCablePort1()
                 ElseIf Not IsBehaviorControlledByUser(CablePort1.Output) Then
                     EvaluateCablePort1(CablePort1.Output)
@@ -812,7 +812,7 @@ Public Class EIDF_CD
                 CablePort1.CanDeleteIndependently = IsBehaviorControlledByUser(CablePort1.Output)
             End If
             If Not CablePort2.HasBeenDeletedByUser Then
-                If CablePort2.Output = Nothing Then
+                If CablePort2.Output Is Nothing Then
                     CablePort2.Output = CreateCablePort2()
                 ElseIf Not IsBehaviorControlledByUser(CablePort2.Output) Then
                     EvaluateCablePort2(CablePort2.Output)

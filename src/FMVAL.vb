@@ -931,13 +931,13 @@ Public Class FMVAL : Inherits Ingr.SP3D.Equipment.Middle.Services.EquipmentAssem
             If (DatumPoint1.HasBeenDeletedByUser = False) Then
                 ' A point the user has deleted is neither recreated nor evaluated. An existing
                 ' point is re-evaluated only while the user does not control its behaviour.
-                If (DatumPoint1.Output = Nothing) Then
+                If (DatumPoint1.Output Is Nothing) Then
                     'Creating the Outputs when the behavior is not controlled by the User
                     DatumPoint1.Output = Me.CreateDatumPoint1()
                 Else
                     If (Not Me.IsBehaviorControlledByUser(DatumPoint1.Output)) Then _
                         Me.EvaluateDatumPoint1(DatumPoint1.Output)
-                End If 'If (DatumPoint1.Output = Nothing) Then
+                End If 'If (DatumPoint1.Output Is Nothing) Then
 
                 ' This is set on every pass, so independent deletion is allowed exactly while
                 ' the user controls the point.
