@@ -287,7 +287,7 @@ Public Class EFDMSThruFeedSingleG
 
             If DimSThk.Value * 0.1 > 0 Then
                 ' This box starts at 0.9 of DimSThk and is 0.1 thick, so its outer face is at
-                ' -DimDep - DimSThk. With the defaults that is -0.124825. The cover fractions 0.25
+                ' -DimDep - DimSThk. With the defaults that is -0.123825. The cover fractions 0.25
                 ' + 0.65 + 0.1 add up to the full DimSThk.
                 oStartPosition = New Vector((-DimDep.Value - DimSThk.Value * 0.9), 0, 0)
                 oOrientation = New Vector(0, Math.PI, 0)
