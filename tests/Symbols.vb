@@ -16,12 +16,12 @@ Friend Module Symbols
                                 className, If(inputs, New Dictionary(Of String, Double)), placement)
     End Function
 
-    ''' <summary>Where an assembly output of the placed class lies, to 6 decimals.</summary>
+    ''' <summary>Where an assembly output of the placed class lies, within 1e-6.</summary>
     Friend Sub AssertAt(host As SymbolHost, output As String, x As Double, y As Double, z As Double)
         Dim p = SymbolHost.LocationOf(host.AssemblyOutput(output).Output)
-        Assert.Equal(x, p.X, 6)
-        Assert.Equal(y, p.Y, 6)
-        Assert.Equal(z, p.Z, 6)
+        Assert.Equal(x, p.X, 0.000001)
+        Assert.Equal(y, p.Y, 0.000001)
+        Assert.Equal(z, p.Z, 0.000001)
     End Sub
 
 End Module
