@@ -771,7 +771,7 @@ Public Class EBMXS
 
             ' Mount 3 (Large) Box 3
             If DimC.Value / 2 - DimA.Value * 0.275 - (DimC.Value - DimE.Value) > 0 Then
-                translationMatrix = New Vector(0, DimF.Value / 2, DimC.Value / 2 - (DimC.Value - DimE.Value))
+                translationMatrix = New Vector(0, DimF.Value / 2, DimC.Value / 2)
                 angularMatrix = New Vector(0, -Math.PI / 2, 0)
                 transformationMatrix1 = GetTransformationMatrix(translationMatrix, angularMatrix)
 
