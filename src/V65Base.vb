@@ -25,11 +25,11 @@ Public Class V65Base
     Public DimAPDia As InputDouble
     <InputDouble(3, "DimArmWid", "Arm Width", 0.088646)>
     Public DimArmWid As InputDouble
-    <InputDouble(4, "DimBPlateL", "Base Length", 0.2286)>
+    <InputDouble(4, "DimBaseL", "Base Length", 0.2286)>
     Public DimBaseL As InputDouble
-    <InputDouble(5, "DimBPlateT", "Base Thickness", 0.0508)>
+    <InputDouble(5, "DimBaseT", "Base Thickness", 0.0508)>
     Public DimBaseT As InputDouble
-    <InputDouble(6, "DimBPlateW", "Base Width", 0.2286)>
+    <InputDouble(6, "DimBaseW", "Base Width", 0.2286)>
     Public DimBaseW As InputDouble
     <InputDouble(7, "DimBPDia", "Bottom Pole Diameter", 0.0508)>
     Public DimBPDia As InputDouble
