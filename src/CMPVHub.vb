@@ -445,8 +445,8 @@ Public Class CMPVHub : Inherits EquipmentAssemblyDefinition
             bMirror = True
             ' The revolution axis passes through local Y = 0.0025 + DimSocketDia/2. Subtracting
             ' that here puts the axis at Y = DimPortHOffset, since the turn about Y leaves Y
-            ' unchanged. With defaults: 0.046736 - 0.03425 = 0.012486. X = DimThk*0.15 and Z =
-            ' DimW*0.285 match the cable port in EvaluateCablePort1.
+            ' unchanged. With defaults: 0.046736 - 0.03425 = 0.012486. Z = DimW*0.285 matches the
+            ' cable port in EvaluateCablePort1, which sits on the ring's face at X = DimThk*0.1.
             oTargetPos = New Vector(DimThk.Value * 0.2 - DimThk.Value * 0.1 * 0.5, DimPortHOffset.Value - (0.0025 + DimSocketDia.Value * 0.5), 0.085 * DimW.Value + DimW.Value * 0.2)
             oTargetOri = New Vector(0, Math.PI / 2, 0)
             transform = GetTransformationMatrix(oTargetPos, oTargetOri)

@@ -160,10 +160,7 @@ Public Class EBMTests
     ''' <summary>Where the port lies; every port of these classes faces along -Z.</summary>
     Private Shared Sub AssertPort(host As SymbolHost, port As String, x As Double, y As Double, z As Double)
         AssertAt(host, port, x, y, z)
-        Dim normal = DirectCast(host.AssemblyOutput(port).Output, GenericPort).NormalVector
-        Assert.Equal(0, normal.X, 6)
-        Assert.Equal(0, normal.Y, 6)
-        Assert.Equal(-1, normal.Z, 6)
+        AssertNormal(host, port, 0, 0, -1)
     End Sub
 
     ''' <summary>Changes two inputs, evaluates again and checks that the same port moved to (x, y, z).</summary>
@@ -175,17 +172,6 @@ Public Class EBMTests
         host.Evaluate()
         Assert.Same(kept, host.AssemblyOutput(port).Output)
         AssertPort(host, port, x, y, z)
-    End Sub
-
-    Private Shared Function Has(host As SymbolHost, shape As String) As Boolean
-        Return host.PhysicalOutputs().Any(Function(o) o.Key = shape)
-    End Function
-
-    ''' <summary>The least and greatest coordinate (axis 0 = X, 1 = Y, 2 = Z) of a shape, in the equipment's axes.</summary>
-    Private Shared Sub AssertSpan(host As SymbolHost, shape As String, axis As Integer, low As Double, high As Double)
-        Dim values = host.PhysicalOutputs().Single(Function(o) o.Key = shape).Value.Points.Select(Function(p) {p.X, p.Y, p.Z}(axis)).ToList()
-        Assert.Equal(low, values.Min(), 6)
-        Assert.Equal(high, values.Max(), 6)
     End Sub
 
 End Class

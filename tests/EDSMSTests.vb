@@ -11,10 +11,7 @@ Public Class EDSMSTests
     ''' <summary>The port lies at (x, y, z) and, after its quarter turn about Y, faces -Z.</summary>
     Private Shared Sub AssertPort(host As SymbolHost, output As String, x As Double, y As Double, z As Double)
         AssertAt(host, output, x, y, z)
-        Dim normal = DirectCast(host.AssemblyOutput(output).Output, GenericPort).NormalVector
-        Assert.Equal(0, normal.X, 6)
-        Assert.Equal(0, normal.Y, 6)
-        Assert.Equal(-1, normal.Z, 6)
+        AssertNormal(host, output, 0, 0, -1)
     End Sub
 
     <Fact>

@@ -77,11 +77,4 @@ Public Class EDSTests
         Assert.Equal(all.Where(Function(k) Not dropped.Contains(k)), Shapes(className, inputs))
     End Sub
 
-    Private Shared Sub AssertNormal(host As SymbolHost, output As String, x As Double, y As Double, z As Double)
-        Dim n = DirectCast(host.AssemblyOutput(output).Output, GenericPort).NormalVector
-        Assert.Equal(x, n.X, 6)
-        Assert.Equal(y, n.Y, 6)
-        Assert.Equal(z, n.Z, 6)
-    End Sub
-
 End Class

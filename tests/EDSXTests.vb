@@ -155,11 +155,4 @@ Public Class EDSXTests
         Next
     End Sub
 
-    Private Shared Sub AssertNormal(host As SymbolHost, output As String, x As Double, y As Double, z As Double)
-        Dim n = DirectCast(host.AssemblyOutput(output).Output, GenericPort).NormalVector
-        Assert.Equal(x, n.X, 1.0E-6)
-        Assert.Equal(y, n.Y, 1.0E-6)
-        Assert.Equal(z, n.Z, 1.0E-6)
-    End Sub
-
 End Class

@@ -102,16 +102,16 @@ Public Class ENRTests
         ' D from -0.9 XX to -0.7 XX, E from -(XX + Thk) to -(0.75 XX + Thk).
         Dim host = Place(className)
         AssertAt(host, "DatumPoint1", 0, 0, 0)
-        AssertSpan(host, "EnclosureBox1", x0, x1, -y, y, -z, z)
+        AssertRange(host, "EnclosureBox1", x0, x1, -y, y, -z, z)
         ' XX = 0.3, AA = 0.4.
         Dim inputs As New Dictionary(Of String, Double) From {{"DimXX", 0.3}, {"DimAA", 0.4}}
         Reevaluate(host, inputs)
         AssertAt(host, "DatumPoint1", 0, 0, 0)
-        AssertSpan(host, "EnclosureBox1", changedX0, changedX1, -y, y, -0.2, 0.2)
+        AssertRange(host, "EnclosureBox1", changedX0, changedX1, -y, y, -0.2, 0.2)
         ' The placement moves the datum; the shapes stay in the equipment's axes.
         host = Place(className, inputs, 1, 2, 3)
         AssertAt(host, "DatumPoint1", 1, 2, 3)
-        AssertSpan(host, "EnclosureBox1", changedX0, changedX1, -y, y, -0.2, 0.2)
+        AssertRange(host, "EnclosureBox1", changedX0, changedX1, -y, y, -0.2, 0.2)
     End Sub
 
     ''' <summary>Setting the input to 0 fails the guards that test it: exactly the listed shapes are left out.</summary>
@@ -196,24 +196,6 @@ Public Class ENRTests
         Next
         host.Evaluate()
         Assert.Equal(before, host.AssemblyOutputNames().Select(Function(n) host.AssemblyOutput(n).Output))
-    End Sub
-
-    Private Shared Sub AssertNormal(host As SymbolHost, output As String, x As Double, y As Double, z As Double)
-        Dim n = DirectCast(host.AssemblyOutput(output).Output, GenericPort).NormalVector
-        Assert.Equal(x, n.X, 0.000001)
-        Assert.Equal(y, n.Y, 0.000001)
-        Assert.Equal(z, n.Z, 0.000001)
-    End Sub
-
-    ''' <summary>The X, Y and Z range of a shape's points, in the equipment's axes.</summary>
-    Private Shared Sub AssertSpan(host As SymbolHost, key As String, x0 As Double, x1 As Double, y0 As Double, y1 As Double, z0 As Double, z1 As Double)
-        Dim points = host.PhysicalOutputs().Single(Function(p) p.Key = key).Value.Points
-        Assert.Equal(x0, points.Min(Function(p) p.X), 0.000001)
-        Assert.Equal(x1, points.Max(Function(p) p.X), 0.000001)
-        Assert.Equal(y0, points.Min(Function(p) p.Y), 0.000001)
-        Assert.Equal(y1, points.Max(Function(p) p.Y), 0.000001)
-        Assert.Equal(z0, points.Min(Function(p) p.Z), 0.000001)
-        Assert.Equal(z1, points.Max(Function(p) p.Z), 0.000001)
     End Sub
 
     Private Shared Function ShapeKeys(host As SymbolHost) As List(Of String)

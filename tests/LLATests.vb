@@ -176,25 +176,18 @@ Public Class LLATests
         Dim host = Place("MLLA_OCS", Inputs("DimSwivelAngle", s))
         AssertAt(host, "CablePort1", 0.329438, 0.055753 * Math.Sin(s), -0.027305 - 0.055753 * Math.Cos(s))
         AssertAt(host, "CablePort3", 0, 0.027305 * Math.Sin(s), -0.027305 - 0.027305 * Math.Cos(s))
-        Normal(host, "CablePort3", 0, -Math.Sin(s), Math.Cos(s))
+        AssertNormal(host, "CablePort3", 0, -Math.Sin(s), Math.Cos(s))
         ' OCW rolls the LED about X at CPHeight - CMHeight = -0.121412; the body top is
         ' Height - CPHeight = 0.028448 above.
         host = Place("MLLA_OCW", Inputs("DimLEDRotAngle", s))
         AssertAt(host, "CablePort1", 0.329438, 0, -0.121412)
         AssertAt(host, "CablePort3", 0, -0.028448 * Math.Sin(s), -0.121412 + 0.028448 * Math.Cos(s))
-        Normal(host, "CablePort3", 0, -Math.Sin(s), Math.Cos(s))
+        AssertNormal(host, "CablePort3", 0, -Math.Sin(s), Math.Cos(s))
     End Sub
 
     Private Shared Function Inputs(name As String, value As Double) As Dictionary(Of String, Double)
         Return New Dictionary(Of String, Double) From {{name, value}}
     End Function
-
-    Private Shared Sub Normal(host As SymbolHost, port As String, x As Double, y As Double, z As Double)
-        Dim n = DirectCast(host.AssemblyOutput(port).Output, GenericPort).NormalVector
-        Assert.Equal(x, n.X, 0.000001)
-        Assert.Equal(y, n.Y, 0.000001)
-        Assert.Equal(z, n.Z, 0.000001)
-    End Sub
 
     ''' <summary>
     ''' Places the class with one input set while pressing Return on any "Dimension Error" box

@@ -222,22 +222,4 @@ Public Class PLLATests
         Return Place(className, inputs).PhysicalOutputs().Select(Function(o) o.Key).ToList()
     End Function
 
-    Private Shared Sub AssertNormal(host As SymbolHost, output As String, x As Double, y As Double, z As Double)
-        Dim n = DirectCast(host.AssemblyOutput(output).Output, GenericPort).NormalVector
-        Assert.Equal(x, n.X, 6)
-        Assert.Equal(y, n.Y, 6)
-        Assert.Equal(z, n.Z, 6)
-    End Sub
-
-    ''' <summary>The X, Y and Z range of a shape, in the equipment's axes.</summary>
-    Private Shared Sub AssertRange(host As SymbolHost, key As String, x0 As Double, x1 As Double, y0 As Double, y1 As Double, z0 As Double, z1 As Double)
-        Dim points = host.PhysicalOutputs().Single(Function(o) o.Key = key).Value.Points
-        Dim actual = {points.Min(Function(p) p.X), points.Max(Function(p) p.X), points.Min(Function(p) p.Y),
-                      points.Max(Function(p) p.Y), points.Min(Function(p) p.Z), points.Max(Function(p) p.Z)}
-        Dim expected = {x0, x1, y0, y1, z0, z1}
-        For i = 0 To 5
-            Assert.Equal(expected(i), actual(i), 6)
-        Next
-    End Sub
-
 End Class

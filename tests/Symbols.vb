@@ -1,4 +1,5 @@
 Imports Ingr.SP3D.Common.Middle
+Imports Ingr.SP3D.Equipment.Middle
 Imports StandIn
 Imports Xunit
 
@@ -22,6 +23,33 @@ Friend Module Symbols
         Assert.Equal(x, p.X, 0.000001)
         Assert.Equal(y, p.Y, 0.000001)
         Assert.Equal(z, p.Z, 0.000001)
+    End Sub
+
+    ''' <summary>Which way a cable port of the placed class faces, within 1e-6.</summary>
+    Friend Sub AssertNormal(host As SymbolHost, port As String, x As Double, y As Double, z As Double)
+        Dim n = DirectCast(host.AssemblyOutput(port).Output, GenericPort).NormalVector
+        Assert.Equal(x, n.X, 0.000001)
+        Assert.Equal(y, n.Y, 0.000001)
+        Assert.Equal(z, n.Z, 0.000001)
+    End Sub
+
+    ''' <summary>Whether the placed class built a shape under that key.</summary>
+    Friend Function Has(host As SymbolHost, shape As String) As Boolean
+        Return host.PhysicalOutputs().Any(Function(o) o.Key = shape)
+    End Function
+
+    ''' <summary>The least and greatest coordinate (axis 0 = X, 1 = Y, 2 = Z) of a shape, in the equipment's axes.</summary>
+    Friend Sub AssertSpan(host As SymbolHost, shape As String, axis As Integer, low As Double, high As Double)
+        Dim values = host.PhysicalOutputs().Single(Function(o) o.Key = shape).Value.Points.Select(Function(p) {p.X, p.Y, p.Z}(axis)).ToList()
+        Assert.Equal(low, values.Min(), 0.000001)
+        Assert.Equal(high, values.Max(), 0.000001)
+    End Sub
+
+    ''' <summary>The X, Y and Z range of a shape, in the equipment's axes.</summary>
+    Friend Sub AssertRange(host As SymbolHost, shape As String, x0 As Double, x1 As Double, y0 As Double, y1 As Double, z0 As Double, z1 As Double)
+        AssertSpan(host, shape, 0, x0, x1)
+        AssertSpan(host, shape, 1, y0, y1)
+        AssertSpan(host, shape, 2, z0, z1)
     End Sub
 
 End Module

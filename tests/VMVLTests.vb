@@ -121,22 +121,4 @@ Public Class VMVLTests
         Next
     End Sub
 
-    Private Shared Function Has(host As SymbolHost, shape As String) As Boolean
-        Return host.PhysicalOutputs().Any(Function(o) o.Key = shape)
-    End Function
-
-    Private Shared Sub AssertNormal(host As SymbolHost, output As String, x As Double, y As Double, z As Double)
-        Dim normal = DirectCast(host.AssemblyOutput(output).Output, GenericPort).NormalVector
-        Assert.Equal(x, normal.X, 6)
-        Assert.Equal(y, normal.Y, 6)
-        Assert.Equal(z, normal.Z, 6)
-    End Sub
-
-    ''' <summary>The least and greatest coordinate (axis 0 = X, 1 = Y, 2 = Z) of a shape, in the equipment's axes.</summary>
-    Private Shared Sub AssertSpan(host As SymbolHost, shape As String, axis As Integer, low As Double, high As Double)
-        Dim values = host.PhysicalOutputs().Single(Function(o) o.Key = shape).Value.Points.Select(Function(p) {p.X, p.Y, p.Z}(axis)).ToList()
-        Assert.Equal(low, values.Min(), 6)
-        Assert.Equal(high, values.Max(), 6)
-    End Sub
-
 End Class
