@@ -19,15 +19,6 @@ Namespace Ingr.SP3D.Common.Middle
     ''' <summary>The physical outputs of one aspect, by key.</summary>
     Public Class OutputDictionary
         Inherits Dictionary(Of String, Object)
-
-        Default Public Overloads Property Item(key As String) As Object
-            Get
-                Return MyBase.Item(key)
-            End Get
-            Set(value As Object)
-                MyBase.Item(key) = value
-            End Set
-        End Property
     End Class
 
     <AttributeUsage(AttributeTargets.Field)>
@@ -36,13 +27,11 @@ Namespace Ingr.SP3D.Common.Middle
 
         Public ReadOnly Property Index As Integer
         Public ReadOnly Property Name As String
-        Public ReadOnly Property Description As String
         Public ReadOnly Property DefaultValue As Double
 
         Public Sub New(index As Integer, name As String, description As String, defaultValue As Double)
             Me.Index = index
             Me.Name = name
-            Me.Description = description
             Me.DefaultValue = defaultValue
         End Sub
     End Class
@@ -59,10 +48,7 @@ Namespace Ingr.SP3D.Common.Middle
     Public Class AspectAttribute
         Inherits Attribute
 
-        Public ReadOnly Property Name As String
-
         Public Sub New(name As String, description As String, aspect As AspectID)
-            Me.Name = name
         End Sub
     End Class
 
