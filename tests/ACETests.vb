@@ -232,10 +232,7 @@ Public Class ACETests
         ' 1.06426 - 0.439674 + 0.0889 = -0.015; D2L_B H_LU2 - 0.7493 - 0.435049 + 0.0762 = -0.0081;
         ' D2L_CD 0.39685 - PnlH / 2 = -0.00315; FMVAL (BrL - L) / 2 / sin 45° - 0.07 Thk cos 45° =
         ' 0.0071 - 0.0085; the others are a multiple of the input set to 0.
-        Assert.True(Has(Place(className), dropped))
-        Dim host = Place(className, New Dictionary(Of String, Double) From {{input, value}})
-        Assert.False(Has(host, dropped))
-        Assert.True(Has(host, kept))
+        AssertGuardDrops(className, input, value, dropped, kept)
     End Sub
 
     ''' <summary>Where the port lies and which way it faces.</summary>

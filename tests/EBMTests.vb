@@ -151,10 +151,7 @@ Public Class EBMTests
         ' + 0.03A keeps 0.00206512; EBMXC C/2 - 0.275A - (C - E) = 0.243686 - 0.24785; EBMXD C/2 -
         ' 0.275A = 0.15 - 0.15443835; EBMXS 0.07466965 - 0.078216; ZENTANIA (F - E)/2 + 0.1E =
         ' -0.0323848; the others alike.
-        Assert.True(Has(Place(className), dropped))
-        Dim host = Place(className, New Dictionary(Of String, Double) From {{input, value}})
-        Assert.False(Has(host, dropped))
-        Assert.True(Has(host, kept))
+        AssertGuardDrops(className, input, value, dropped, kept)
     End Sub
 
     ''' <summary>Where the port lies; every port of these classes faces along -Z.</summary>

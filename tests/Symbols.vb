@@ -38,6 +38,14 @@ Friend Module Symbols
         Return host.PhysicalOutputs().Any(Function(o) o.Key = shape)
     End Function
 
+    ''' <summary>The shape is built with the defaults; with the one input set, it is dropped and kept is still built.</summary>
+    Friend Sub AssertGuardDrops(className As String, input As String, value As Double, dropped As String, kept As String)
+        Assert.True(Has(Place(className), dropped))
+        Dim host = Place(className, New Dictionary(Of String, Double) From {{input, value}})
+        Assert.False(Has(host, dropped))
+        Assert.True(Has(host, kept))
+    End Sub
+
     ''' <summary>The least and greatest coordinate (axis 0 = X, 1 = Y, 2 = Z) of a shape, in the equipment's axes.</summary>
     Friend Sub AssertSpan(host As SymbolHost, shape As String, axis As Integer, low As Double, high As Double)
         Dim values = host.PhysicalOutputs().Single(Function(o) o.Key = shape).Value.Points.Select(Function(p) {p.X, p.Y, p.Z}(axis)).ToList()
