@@ -639,14 +639,14 @@ Public Class VMVLTrunnionL
                 oSymbolGeomHelper.SetActiveMatrix(New Matrix4X4())
 
                 oPosColl = New Collection(Of Position)
-                ' The top flat length is DimBrL - 4 x DimBrTh - 0.00635. With defaults this is
+                ' The top flat length is DimBrL - 2 x 0.00635 - 3 x DimBrTh. With defaults this is
                 ' 0.32385, so its ends at ±0.161925 meet the TBracketBend centres, DimBrL/2 -
                 ' 0.00635 - 1.5 x DimBrTh.
-                oPosColl.Add(New Position(0, -DimBrW.Value / 2, -(DimBrL.Value - DimBrTh.Value * 4 - 0.00635) / 2, False))
-                oPosColl.Add(New Position(0, DimBrW.Value / 2, -(DimBrL.Value - DimBrTh.Value * 4 - 0.00635) / 2, False))
-                oPosColl.Add(New Position(0, DimBrW.Value / 2, (DimBrL.Value - DimBrTh.Value * 4 - 0.00635) / 2, False))
-                oPosColl.Add(New Position(0, -DimBrW.Value / 2, (DimBrL.Value - DimBrTh.Value * 4 - 0.00635) / 2, False))
-                oPosColl.Add(New Position(0, -DimBrW.Value / 2, -(DimBrL.Value - DimBrTh.Value * 4 - 0.00635) / 2, False))
+                oPosColl.Add(New Position(0, -DimBrW.Value / 2, -(DimBrL.Value - 0.0127 - DimBrTh.Value * 3) / 2, False))
+                oPosColl.Add(New Position(0, DimBrW.Value / 2, -(DimBrL.Value - 0.0127 - DimBrTh.Value * 3) / 2, False))
+                oPosColl.Add(New Position(0, DimBrW.Value / 2, (DimBrL.Value - 0.0127 - DimBrTh.Value * 3) / 2, False))
+                oPosColl.Add(New Position(0, -DimBrW.Value / 2, (DimBrL.Value - 0.0127 - DimBrTh.Value * 3) / 2, False))
+                oPosColl.Add(New Position(0, -DimBrW.Value / 2, -(DimBrL.Value - 0.0127 - DimBrTh.Value * 3) / 2, False))
 
                 oGeometry3d = New Projection3d(New LineString3d(oPosColl), New Vector(1, 0, 0), DimBrTh.Value, True)
                 oGeometry3d.Transform(oMatrix1)

@@ -74,6 +74,13 @@ Public Class VMVLTests
         AssertSpan(host, "TBox1", 2, -0.00635, 0)
     End Sub
 
+    <Fact>
+    Public Sub TrunnionL_TopFlat_EndsAtTheTopBendCentres_ForAnyThickness()
+        ' DimBrTh = 0.01: the bends sit at X = ±(DimBrL / 2 - 0.00635 - 1.5 DimBrTh) = ±0.15645.
+        Dim host = Place("VMVLTrunnionL", New Dictionary(Of String, Double) From {{"DimBrTh", 0.01}})
+        AssertSpan(host, "TBox1", 0, -0.15645, 0.15645)
+    End Sub
+
     <Theory>
     <InlineData("VMVLCeiling", "DimHeadDep", 0.155, 0.154, "Housing")>
     <InlineData("VMVLCeilingL", "DimHeadDep", 0.138, 0.137, "Housing")>
