@@ -510,7 +510,7 @@ Public Class ACE1
 
             End If
             'Trapezoid
-            Dim parallel As Boolean = True
+            Dim capped As Boolean = True
 
             ' The trapezoid is built on every run with no size test. Zero dimensions go straight
             ' to CreateTrapezoid, and "BoltPlacement5" is always written.
@@ -521,17 +521,17 @@ Public Class ACE1
             helper.SetActiveMatrix(New Matrix4X4())
 
 
-            Dim trans As Geometry3d
-            trans = helper.CreateTrapezoid(OccurrenceConnection, DimDW.Value / 3, DimGenD1.Value / 2, DimDW.Value / 6, DimGenD1.Value / 2, DimPHD.Value * 1.05, parallel)
+            Dim trapezoid As Geometry3d
+            trapezoid = helper.CreateTrapezoid(OccurrenceConnection, DimDW.Value / 3, DimGenD1.Value / 2, DimDW.Value / 6, DimGenD1.Value / 2, DimPHD.Value * 1.05, capped)
 
             ' Every row and column of this matrix holds a single 1, so it only swaps the axes
             ' round, with no scale and no translation. The trapezoid's orientation depends on both
             ' this matrix and the placement it is multiplied with.
             Dim transformationMatrix1 As New Matrix4X4(New Double() {0, 1, 0, 0, 0, 0, 1, 0, 1, 0, 0, 0, 0, 0, 0, 1}, True)
 
-            trans.Transform(transformationMatrix * transformationMatrix1)
+            trapezoid.Transform(transformationMatrix * transformationMatrix1)
 
-            SimplePhysical.Outputs("BoltPlacement5") = trans
+            SimplePhysical.Outputs("BoltPlacement5") = trapezoid
             'Cylinder1
             If (DimDL.Value / 32) > 0.0 Then
 

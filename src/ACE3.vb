@@ -133,12 +133,12 @@ Private _equipment As Ingr.SP3D.Equipment.Middle.Equipment
     ' Z-Y-X sequence, with X as roll, Y as pitch and Z as yaw. It is built only from sines and
     ' cosines of half angles, so it is already of unit length and the matrix needs no
     ' normalising.
-    Dim xxx As Double = (cosHalfA * cosHalfB)
-    Dim yyy As Double = (sinHalfA * sinHalfB)
-    Dim x As Double = ((sinHalfC * xxx) - (cosHalfC * yyy))
+    Dim cosHalfACosHalfB As Double = (cosHalfA * cosHalfB)
+    Dim sinHalfASinHalfB As Double = (sinHalfA * sinHalfB)
+    Dim x As Double = ((sinHalfC * cosHalfACosHalfB) - (cosHalfC * sinHalfASinHalfB))
     Dim y As Double = (((cosHalfC * sinHalfA) * cosHalfB) + ((sinHalfC * cosHalfA) * sinHalfB))
     Dim z As Double = (((cosHalfC * cosHalfA) * sinHalfB) - ((sinHalfC * sinHalfA) * cosHalfB))
-    Dim w As Double = ((cosHalfC * xxx) + (sinHalfC * yyy))
+    Dim w As Double = ((cosHalfC * cosHalfACosHalfB) + (sinHalfC * sinHalfASinHalfB))
     Dim returnedMatrix As Matrix4X4 = New Matrix4X4
     ' Indices 0-2, 4-6 and 8-10 hold the images of the local X, Y and Z axes, 12-14 the
     ' translation and 15 the homogeneous 1. Example: Z = π/2 alone gives w = z = 0.7071, so row

@@ -615,10 +615,10 @@ Public Class CMPVHub : Inherits EquipmentAssemblyDefinition
 
         ' The equipment matrix comes first so the port follows the equipment's own placement as
         ' well as DimRotAngle. With zero angle and unrotated equipment, NormalVector is +X.
-        Dim oPortPort As Matrix4X4 = _equipment.Matrix * transAngleOnly * CType(GetTransformationMatrix(oPortPos, oPortOri), Matrix4X4)
+        Dim oPortMatrix As Matrix4X4 = _equipment.Matrix * transAngleOnly * CType(GetTransformationMatrix(oPortPos, oPortOri), Matrix4X4)
 
-        cablePort.Location = oPortPort.Origin
-        cablePort.NormalVector = oPortPort.XAxis
+        cablePort.Location = oPortMatrix.Origin
+        cablePort.NormalVector = oPortMatrix.XAxis
     End Sub
 #End Region
 

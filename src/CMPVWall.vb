@@ -33,13 +33,13 @@ Public Class CMPVWall
 
         ' Get temporary variables to speed up quaternion calculations.
         Dim c1c2 As Double = cos1 * cos2
-        Dim w As Double = sin1 * sin2
-        Dim qw As Double = sin3 * c1c2 - cos3 * w
+        Dim s1s2 As Double = sin1 * sin2
+        Dim qw As Double = sin3 * c1c2 - cos3 * s1s2
         Dim qx As Double = cos3 * sin1 * cos2 + sin3 * cos1 * sin2
         Dim qy As Double = cos3 * cos1 * sin2 - sin3 * sin1 * cos2
         ' qz plays the scalar part: all angles zero give qz = 1 and qw = qx = qy = 0, which
         ' yields the identity rotation.
-        Dim qz As Double = cos3 * c1c2 + sin3 * w
+        Dim qz As Double = cos3 * c1c2 + sin3 * s1s2
 
         ' Slots are filled column by column: 0–3 the X axis, 4–7 the Y axis, 8–11 the Z axis,
         ' 12–14 the translation and 15 the homogeneous 1.
@@ -502,9 +502,9 @@ Public Class CMPVWall
 
     Private Sub EvaluateDatumPoint1(ByVal businessObject As Ingr.SP3D.Common.Middle.BusinessObject)
         Dim DatumPoint1 As GenericShape = DirectCast(businessObject, GenericShape)
-        Dim beamPositionRelativeToComponent As Position = New Position(0, 0, 0)
+        Dim datumPosition As Position = New Position(0, 0, 0)
         ' Puts the datum back at the parent's origin on every evaluation.
-        SetChildPositonRelativeToParent(DatumPoint1, beamPositionRelativeToComponent)
+        SetChildPositonRelativeToParent(DatumPoint1, datumPosition)
     End Sub
 
     '******************************************************************************************************************************* '

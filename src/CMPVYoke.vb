@@ -83,20 +83,20 @@ Public Class CMPVYoke
 
         ' Builds a unit quaternion from half-angles, using X as pitch, Y as roll and Z as yaw.
         ' Reordering these terms changes which rotation is applied first.
-        Dim halfRoll As Double = Math.Sin(eulerAngles.Y / 2)
+        Dim sinHalfRoll As Double = Math.Sin(eulerAngles.Y / 2)
         Dim cosHalfRoll As Double = Math.Cos(eulerAngles.Y / 2)
-        Dim halfYaw As Double = Math.Sin(eulerAngles.Z / 2)
+        Dim sinHalfYaw As Double = Math.Sin(eulerAngles.Z / 2)
         Dim cosHalfYaw As Double = Math.Cos(eulerAngles.Z / 2)
-        Dim halfPitch As Double = Math.Sin(eulerAngles.X / 2)
+        Dim sinHalfPitch As Double = Math.Sin(eulerAngles.X / 2)
         Dim cosHalfPitch As Double = Math.Cos(eulerAngles.X / 2)
 
         Dim cosRollCosYaw As Double = cosHalfRoll * cosHalfYaw
-        Dim sinRollSinYaw As Double = halfRoll * halfYaw
+        Dim sinRollSinYaw As Double = sinHalfRoll * sinHalfYaw
 
-        Dim quatVecX As Double = halfPitch * cosRollCosYaw - cosHalfPitch * sinRollSinYaw
-        Dim quatVecY As Double = cosHalfPitch * halfRoll * cosHalfYaw + halfPitch * cosHalfRoll * halfYaw
-        Dim quatVecZ As Double = cosHalfPitch * cosHalfRoll * halfYaw - halfPitch * halfRoll * cosHalfYaw
-        Dim quatW As Double = cosHalfPitch * cosRollCosYaw + halfPitch * sinRollSinYaw
+        Dim quatVecX As Double = sinHalfPitch * cosRollCosYaw - cosHalfPitch * sinRollSinYaw
+        Dim quatVecY As Double = cosHalfPitch * sinHalfRoll * cosHalfYaw + sinHalfPitch * cosHalfRoll * sinHalfYaw
+        Dim quatVecZ As Double = cosHalfPitch * cosHalfRoll * sinHalfYaw - sinHalfPitch * sinHalfRoll * cosHalfYaw
+        Dim quatW As Double = cosHalfPitch * cosRollCosYaw + sinHalfPitch * sinRollSinYaw
 
         ' All sixteen entries are written below, so nothing the constructor leaves in place
         ' survives.
@@ -141,7 +141,7 @@ Public Class CMPVYoke
 
         Try
             ' Insert your code for output 1(Box11)
-            Dim part1 As SymbolGeometryHelper = New SymbolGeometryHelper()
+            Dim geometryHelper As SymbolGeometryHelper = New SymbolGeometryHelper()
 
             Dim cp As ControlPoint
             Dim g3d As Geometry3d
@@ -178,8 +178,8 @@ Public Class CMPVYoke
                 translateMatrix = LEDOriginMatrix * translateMatrix
                 ' Reset before every shape so the helper starts from a fresh matrix. The
                 ' placement comes only from the Transform call that follows.
-                part1.SetActiveMatrix(New Matrix4X4())
-                g3d = part1.CreateCylinder(OccurrenceConnection, DimW.Value * 0.15 / 2, DimL.Value * 0.15 / 2)
+                geometryHelper.SetActiveMatrix(New Matrix4X4())
+                g3d = geometryHelper.CreateCylinder(OccurrenceConnection, DimW.Value * 0.15 / 2, DimL.Value * 0.15 / 2)
                 g3d.Transform(translateMatrix)
                 SimplePhysical.Outputs("Cylinder1") = g3d
             End If
@@ -191,8 +191,8 @@ Public Class CMPVYoke
                 eulerAnglesVector = New Vector(0, -3.141592653589793, 1.5707963267948966)
                 translateMatrix = GetTransformationMatrix(translationVector, eulerAnglesVector)
                 translateMatrix = LEDOriginMatrix * translateMatrix
-                part1.SetActiveMatrix(New Matrix4X4())
-                g3d = part1.CreateCylinder(OccurrenceConnection, DimW.Value * 0.15 / 2, DimL.Value * 0.15 / 2)
+                geometryHelper.SetActiveMatrix(New Matrix4X4())
+                g3d = geometryHelper.CreateCylinder(OccurrenceConnection, DimW.Value * 0.15 / 2, DimL.Value * 0.15 / 2)
                 g3d.Transform(translateMatrix)
                 SimplePhysical.Outputs("Cylinder2") = g3d
             End If
@@ -205,7 +205,7 @@ Public Class CMPVYoke
                 eulerAnglesVector = New Vector(0, 0, 1.5707963267948966)
                 translateMatrix = GetTransformationMatrix(translationVector, eulerAnglesVector)
                 translateMatrix = LEDOriginMatrix * translateMatrix
-                part1.SetActiveMatrix(New Matrix4X4())
+                geometryHelper.SetActiveMatrix(New Matrix4X4())
 
                 points = New Collection(Of Global.Ingr.SP3D.Common.Middle.Position)()
                 ' The first and last points are equal so the line string closes.
@@ -230,7 +230,7 @@ Public Class CMPVYoke
                 eulerAnglesVector = New Vector(0, 0, 1.5707963267948966)
                 translateMatrix = GetTransformationMatrix(translationVector, eulerAnglesVector)
                 translateMatrix = LEDOriginMatrix * translateMatrix
-                part1.SetActiveMatrix(New Matrix4X4())
+                geometryHelper.SetActiveMatrix(New Matrix4X4())
                 points = New Collection(Of Global.Ingr.SP3D.Common.Middle.Position)()
                 points.Add(New Position(0, DimThk.Value * 0.0625, DimW.Value * 0.15))
                 points.Add(New Position(0, DimThk.Value * 0.5, DimW.Value * 0.15))
@@ -249,7 +249,7 @@ Public Class CMPVYoke
                 eulerAnglesVector = New Vector(0, 0, 1.5707963267948966)
                 translateMatrix = GetTransformationMatrix(translationVector, eulerAnglesVector)
                 translateMatrix = LEDOriginMatrix * translateMatrix
-                part1.SetActiveMatrix(New Matrix4X4())
+                geometryHelper.SetActiveMatrix(New Matrix4X4())
                 points = New Collection(Of Global.Ingr.SP3D.Common.Middle.Position)()
                 points.Add(New Position(0, DimThk.Value * 0.28125, -DimW.Value * 0.495))
                 points.Add(New Position(0, DimThk.Value * 0.3125, -DimW.Value * 0.5))
@@ -271,7 +271,7 @@ Public Class CMPVYoke
             eulerAnglesVector = New Vector(0, 1.5707963267948966, 0)
             translateMatrix = GetTransformationMatrix(translationVector, eulerAnglesVector)
             translateMatrix = LEDOriginMatrix * translateMatrix
-            part1.SetActiveMatrix(New Matrix4X4())
+            geometryHelper.SetActiveMatrix(New Matrix4X4())
             points = New Collection(Of Global.Ingr.SP3D.Common.Middle.Position)()
             ' The rectangle spans ±0.0025 in Y and ±0.05·Thk in Z.
             points.Add(New Position(0, -0.0025, -DimThk.Value * 0.1 / 2))
@@ -303,7 +303,7 @@ Public Class CMPVYoke
                 ' With rotateMatrix as the identity, this product equals translateMatrix. A
                 ' rotation placed in rotateMatrix would swing the whole yoke.
                 translateMatrix = rotateMatrix * translateMatrix
-                part1.SetActiveMatrix(New Matrix4X4())
+                geometryHelper.SetActiveMatrix(New Matrix4X4())
                 points = New Collection(Of Global.Ingr.SP3D.Common.Middle.Position)()
                 points.Add(New Position(0, -DimL.Value * 0.5 / 2, -DimW.Value * 0.1 / 2, False))
                 points.Add(New Position(0, DimL.Value * 0.5 / 2, -DimW.Value * 0.1 / 2, False))
@@ -322,7 +322,7 @@ Public Class CMPVYoke
                 eulerAnglesVector = New Vector(0, -3.141592653589793, 0)
                 translateMatrix = GetTransformationMatrix(translationVector, eulerAnglesVector)
                 translateMatrix = rotateMatrix * translateMatrix
-                part1.SetActiveMatrix(New Matrix4X4())
+                geometryHelper.SetActiveMatrix(New Matrix4X4())
                 points = New Collection(Of Global.Ingr.SP3D.Common.Middle.Position)()
                 points.Add(New Position(0, -DimThk.Value * 0.0625 / 2 / 2, -DimW.Value * 0.1 / 2, False))
                 points.Add(New Position(0, DimThk.Value * 0.0625 / 2 / 2, -DimW.Value * 0.1 / 2, False))
@@ -342,7 +342,7 @@ Public Class CMPVYoke
                 eulerAnglesVector = New Vector(0, -3.141592653589793, 0)
                 translateMatrix = GetTransformationMatrix(translationVector, eulerAnglesVector)
                 translateMatrix = rotateMatrix * translateMatrix
-                part1.SetActiveMatrix(New Matrix4X4())
+                geometryHelper.SetActiveMatrix(New Matrix4X4())
                 points = New Collection(Of Global.Ingr.SP3D.Common.Middle.Position)()
                 points.Add(New Position(0, -DimThk.Value * 0.0625 / 2 / 2, -DimW.Value * 0.1 / 2, False))
                 points.Add(New Position(0, DimThk.Value * 0.0625 / 2 / 2, -DimW.Value * 0.1 / 2, False))
@@ -362,7 +362,7 @@ Public Class CMPVYoke
                 eulerAnglesVector = New Vector(0, 0, 1.5707963267948966)
                 translateMatrix = GetTransformationMatrix(translationVector, eulerAnglesVector)
                 translateMatrix = rotateMatrix * translateMatrix
-                part1.SetActiveMatrix(New Matrix4X4())
+                geometryHelper.SetActiveMatrix(New Matrix4X4())
                 points = New Collection(Of Global.Ingr.SP3D.Common.Middle.Position)()
                 points.Add(New Position(0, -DimThk.Value * 0.0625 / 2 / 2, -DimW.Value * 0.175 / 2, False))
                 points.Add(New Position(0, DimThk.Value * 0.0625 / 2 / 2, -DimW.Value * 0.175 / 2, False))
@@ -380,7 +380,7 @@ Public Class CMPVYoke
                 eulerAnglesVector = New Vector(0, 0, 1.5707963267948966)
                 translateMatrix = GetTransformationMatrix(translationVector, eulerAnglesVector)
                 translateMatrix = rotateMatrix * translateMatrix
-                part1.SetActiveMatrix(New Matrix4X4())
+                geometryHelper.SetActiveMatrix(New Matrix4X4())
                 points = New Collection(Of Global.Ingr.SP3D.Common.Middle.Position)()
                 points.Add(New Position(0, -DimThk.Value * 0.0625 / 2 / 2, -DimW.Value * 0.175 / 2, False))
                 points.Add(New Position(0, DimThk.Value * 0.0625 / 2 / 2, -DimW.Value * 0.175 / 2, False))
@@ -399,8 +399,8 @@ Public Class CMPVYoke
                 eulerAnglesVector = New Vector(0, -3.141592653589793, 0)
                 translateMatrix = GetTransformationMatrix(translationVector, eulerAnglesVector)
                 translateMatrix = rotateMatrix * translateMatrix
-                part1.SetActiveMatrix(New Matrix4X4())
-                g3d = part1.CreateCylinder(OccurrenceConnection, DimBoltDia.Value / 2, DimThk.Value * 0.0625 / 2)
+                geometryHelper.SetActiveMatrix(New Matrix4X4())
+                g3d = geometryHelper.CreateCylinder(OccurrenceConnection, DimBoltDia.Value / 2, DimThk.Value * 0.0625 / 2)
                 g3d.Transform(translateMatrix)
                 SimplePhysical.Outputs("Cylinder11") = g3d
             End If
@@ -410,8 +410,8 @@ Public Class CMPVYoke
                 eulerAnglesVector = New Vector(0, -3.141592653589793, 0)
                 translateMatrix = GetTransformationMatrix(translationVector, eulerAnglesVector)
                 translateMatrix = rotateMatrix * translateMatrix
-                part1.SetActiveMatrix(New Matrix4X4())
-                g3d = part1.CreateCylinder(OccurrenceConnection, DimBoltDia.Value / 2, DimThk.Value * 0.0625 / 2)
+                geometryHelper.SetActiveMatrix(New Matrix4X4())
+                g3d = geometryHelper.CreateCylinder(OccurrenceConnection, DimBoltDia.Value / 2, DimThk.Value * 0.0625 / 2)
                 g3d.Transform(translateMatrix)
                 SimplePhysical.Outputs("Cylinder21") = g3d
             End If

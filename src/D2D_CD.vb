@@ -135,10 +135,10 @@ Public Class D2D_CD
 
     ''' <summary>
     ''' Builds a 4x4 placement from a translation and rotations about X, Y and Z by way of a
-    ''' unit quaternion. The variables hold these half-angle values, whatever their names say:
-    ''' cosRotationZDiv2 = sin(Y/2), RotationZDiv2 = cos(Y/2), cosRotationXDiv2 = sin(Z/2),
-    ''' cosRotationYDiv2 = cos(Z/2), cosRotationYDiv2SinRotationXDiv2 = sin(X/2) and
-    ''' RotationyDiv2CosRotationXDiv2 = cos(X/2). No return type is declared, so the result is
+    ''' unit quaternion. The variables hold these half-angle values:
+    ''' sinRotationYDiv2 = sin(Y/2), cosRotationYDiv2 = cos(Y/2), sinRotationZDiv2 = sin(Z/2),
+    ''' cosRotationZDiv2 = cos(Z/2), sinRotationXDiv2 = sin(X/2) and
+    ''' cosRotationXDiv2 = cos(X/2). No return type is declared, so the result is
     ''' typed Object, and the port code casts it back with CType.
     ''' </summary>
     Private Function GetTransformationMatrix(ByVal translation As Vector, ByVal eulerAngles As Vector)
@@ -146,21 +146,21 @@ Public Class D2D_CD
         ' Converts Euler angles to a rotation matrix
         ' translation: P.X, P.Y, P.Z
         ' eulerAngles: rotations about X, Y and Z
-        Dim cosRotationZDiv2 As Double = System.Math.Sin(eulerAngles.Y / 2)
-        Dim RotationZDiv2 As Double = System.Math.Cos(eulerAngles.Y / 2)
-        Dim cosRotationXDiv2 As Double = System.Math.Sin(eulerAngles.Z / 2)
-        Dim cosRotationYDiv2 As Double = System.Math.Cos(eulerAngles.Z / 2)
-        Dim cosRotationYDiv2SinRotationXDiv2 As Double = System.Math.Sin(eulerAngles.X / 2)
-        Dim RotationyDiv2CosRotationXDiv2 As Double = System.Math.Cos(eulerAngles.X / 2)
-        Dim cosRotationZDiv2CosRotationYDiv2 As Double = RotationZDiv2 * cosRotationYDiv2
-        Dim RotationZDiv2RotationXDiv2 As Double = cosRotationZDiv2 * cosRotationXDiv2
+        Dim sinRotationYDiv2 As Double = System.Math.Sin(eulerAngles.Y / 2)
+        Dim cosRotationYDiv2 As Double = System.Math.Cos(eulerAngles.Y / 2)
+        Dim sinRotationZDiv2 As Double = System.Math.Sin(eulerAngles.Z / 2)
+        Dim cosRotationZDiv2 As Double = System.Math.Cos(eulerAngles.Z / 2)
+        Dim sinRotationXDiv2 As Double = System.Math.Sin(eulerAngles.X / 2)
+        Dim cosRotationXDiv2 As Double = System.Math.Cos(eulerAngles.X / 2)
+        Dim cosRotationYDiv2CosRotationZDiv2 As Double = cosRotationYDiv2 * cosRotationZDiv2
+        Dim sinRotationYDiv2SinRotationZDiv2 As Double = sinRotationYDiv2 * sinRotationZDiv2
         ' p3, p4, p5 and p6 are the quaternion x, y, z and w parts. Their squares add up to 1
         ' for any angles, so the matrix below is a pure rotation with no scaling. Keep all
         ' four formulas in step when editing, or that property is lost.
-        Dim p3 As Double = (cosRotationYDiv2SinRotationXDiv2 * (cosRotationZDiv2CosRotationYDiv2)) - (RotationyDiv2CosRotationXDiv2 * RotationZDiv2RotationXDiv2)
-        Dim p4 As Double = (RotationyDiv2CosRotationXDiv2 * cosRotationZDiv2 * cosRotationYDiv2) + (cosRotationYDiv2SinRotationXDiv2 * RotationZDiv2 * cosRotationXDiv2)
-        Dim p5 As Double = (RotationyDiv2CosRotationXDiv2 * RotationZDiv2 * cosRotationXDiv2) - (cosRotationYDiv2SinRotationXDiv2 * cosRotationZDiv2 * cosRotationYDiv2)
-        Dim p6 As Double = (RotationyDiv2CosRotationXDiv2 * cosRotationZDiv2CosRotationYDiv2) + (cosRotationYDiv2SinRotationXDiv2 * RotationZDiv2RotationXDiv2)
+        Dim p3 As Double = (sinRotationXDiv2 * (cosRotationYDiv2CosRotationZDiv2)) - (cosRotationXDiv2 * sinRotationYDiv2SinRotationZDiv2)
+        Dim p4 As Double = (cosRotationXDiv2 * sinRotationYDiv2 * cosRotationZDiv2) + (sinRotationXDiv2 * cosRotationYDiv2 * sinRotationZDiv2)
+        Dim p5 As Double = (cosRotationXDiv2 * cosRotationYDiv2 * sinRotationZDiv2) - (sinRotationXDiv2 * sinRotationYDiv2 * cosRotationZDiv2)
+        Dim p6 As Double = (cosRotationXDiv2 * cosRotationYDiv2CosRotationZDiv2) + (sinRotationXDiv2 * sinRotationYDiv2SinRotationZDiv2)
         Dim spxMat As New Matrix4X4
 
         ' The translation goes in entries 12 to 14, so entries 0–2, 4–6 and 8–10 are the

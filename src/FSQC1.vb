@@ -213,7 +213,7 @@ Public Class FSQC1
     ''' </summary>
     Protected Overrides Sub ConstructOutputs()
         Dim helper As SymbolGeometryHelper
-        Dim translation As Vector, alternate As Vector
+        Dim translation As Vector, eulerAngles As Vector
         Dim controlPoint As ControlPoint
         Dim symbolGeometry4 As Geometry3d
         Dim coGeometry3 As BusinessObject
@@ -231,8 +231,8 @@ Public Class FSQC1
                 ' on X. The base drops to -A/1.7/2 (-0.0747 with the defaults), the same level the
                 ' bolts use.
                 translation = New Vector(-DimFSQC_F.Value / 2, 0, (-(DimFSQC_A.Value / 1.7) / 2))
-                alternate = New Vector(0, 0, 0)
-                geomMatrix = CType(GetTransformationMatrix(translation, alternate), Matrix4X4)
+                eulerAngles = New Vector(0, 0, 0)
+                geomMatrix = CType(GetTransformationMatrix(translation, eulerAngles), Matrix4X4)
                 ' The active matrix is reset before each shape, so placement comes only from the
                 ' Transform call that follows.
                 helper.SetActiveMatrix(New Matrix4X4())
@@ -256,8 +256,8 @@ Public Class FSQC1
                 ' The bolts sit at x = +/-B/2, at the same height as the bolt plate centre: -A/3.4
                 ' - 0.9C. With the defaults that is +/-0.0396 and -0.0834.
                 translation = New Vector(DimFSQC_B.Value / 2, 0, (-(DimFSQC_A.Value / 1.7) / 2) - (DimFSQC_C.Value * 1.8) / 2)
-                alternate = New Vector(0, 0, -1.5707963267948966)
-                geomMatrix = CType(GetTransformationMatrix(translation, alternate), Matrix4X4)
+                eulerAngles = New Vector(0, 0, -1.5707963267948966)
+                geomMatrix = CType(GetTransformationMatrix(translation, eulerAngles), Matrix4X4)
                 helper.SetActiveMatrix(New Matrix4X4())
                 symbolGeometry4 = helper.CreateCylinder(Me.OccurrenceConnection, DimFSQC_C.Value / 2, DimFSQC_D.Value / 16)
                 symbolGeometry4.Transform(geomMatrix)
@@ -267,8 +267,8 @@ Public Class FSQC1
             'Cylinder=BOLT2
             If DimFSQC_D.Value / 16 > 0 Then
                 translation = New Vector(-DimFSQC_B.Value / 2, 0, (-(DimFSQC_A.Value / 1.7) / 2) - (DimFSQC_C.Value * 1.8) / 2)
-                alternate = New Vector(0, 0, -1.5707963267948966)
-                geomMatrix = CType(GetTransformationMatrix(translation, alternate), Matrix4X4)
+                eulerAngles = New Vector(0, 0, -1.5707963267948966)
+                geomMatrix = CType(GetTransformationMatrix(translation, eulerAngles), Matrix4X4)
                 helper.SetActiveMatrix(New Matrix4X4())
                 symbolGeometry4 = helper.CreateCylinder(Me.OccurrenceConnection, DimFSQC_C.Value / 2, DimFSQC_D.Value / 16)
                 symbolGeometry4.Transform(geomMatrix)
@@ -281,8 +281,8 @@ Public Class FSQC1
                 ' y from -D/24 to 0. Its z centre then equals the bolt centre, -0.9C - A/3.4. The
                 ' X shift of -1.2B/2 centres the 1.2B extrusion.
                 translation = New Vector(-(DimFSQC_B.Value * 1.2) / 2, -(DimFSQC_D.Value / 24) / 2, -(DimFSQC_C.Value * 1.8) / 2 - ((DimFSQC_A.Value / 1.7) / 2))
-                alternate = New Vector(0, 0, 0)
-                geomMatrix = CType(GetTransformationMatrix(translation, alternate), Matrix4X4)
+                eulerAngles = New Vector(0, 0, 0)
+                geomMatrix = CType(GetTransformationMatrix(translation, eulerAngles), Matrix4X4)
                 helper.SetActiveMatrix(New Matrix4X4())
                 oPR_Points6 = New Collection(Of Global.Ingr.SP3D.Common.Middle.Position)()
                 oPR_Points6.Add(New Position(0, -(DimFSQC_D.Value / 24) / 2, -(DimFSQC_C.Value * 1.8) / 2, False))
@@ -301,8 +301,8 @@ Public Class FSQC1
                 ' The cable port evaluation uses the same translation and rotation. Change both
                 ' together.
                 translation = New Vector(0, -DimFSQC_H.Value / 2, -(DimFSQC_B.Value * 1.606) + DimFSQC_A.Value)
-                alternate = New Vector(0, 1.5707963267948966, 0)
-                geomMatrix = CType(GetTransformationMatrix(translation, alternate), Matrix4X4)
+                eulerAngles = New Vector(0, 1.5707963267948966, 0)
+                geomMatrix = CType(GetTransformationMatrix(translation, eulerAngles), Matrix4X4)
                 helper.SetActiveMatrix(New Matrix4X4())
                 symbolGeometry4 = helper.CreateCylinder(Me.OccurrenceConnection, DimFSQC_H.Value / 2, DimFSQC_B.Value / 2.47)
                 symbolGeometry4.Transform(geomMatrix)
@@ -313,14 +313,14 @@ Public Class FSQC1
             ' about X with an offset of y = -D/1.98 and z = B/2.09 (-0.0738 and 0.0379 with the
             ' defaults). It is built even when Cover is skipped, because Cover2 is always output.
             translation = New Vector(0, -DimFSQC_D.Value / 1.98, DimFSQC_B.Value / 2.09)
-            alternate = New Vector(-0.3490658503988659, 0, 0)
-            geomMatrix1 = CType(GetTransformationMatrix(translation, alternate), Matrix4X4)
+            eulerAngles = New Vector(-0.3490658503988659, 0, 0)
+            geomMatrix1 = CType(GetTransformationMatrix(translation, eulerAngles), Matrix4X4)
 
             'Cylinder=COVER
             If DimFSQC_D.Value / 4 > 0 Then
                 translation = New Vector(0, 0, 0)
-                alternate = New Vector(0, 0, -1.5707963267948966)
-                geomMatrix = CType(GetTransformationMatrix(translation, alternate), Matrix4X4)
+                eulerAngles = New Vector(0, 0, -1.5707963267948966)
+                geomMatrix = CType(GetTransformationMatrix(translation, eulerAngles), Matrix4X4)
                 ' The local rotation comes first and the shared cover frame second. Swapping the
                 ' operands would rotate the frame's offset as well.
                 geomMatrix = geomMatrix1 * geomMatrix
@@ -335,8 +335,8 @@ Public Class FSQC1
             ' The dish is offset D/4 along -Y in the cover frame, which equals the cover length
             ' set below.
             translation = New Vector(0, -DimFSQC_D.Value / 4, 0)
-            alternate = New Vector(0, 0, -1.5707963267948966)
-            geomMatrix = CType(GetTransformationMatrix(translation, alternate), Matrix4X4)
+            eulerAngles = New Vector(0, 0, -1.5707963267948966)
+            geomMatrix = CType(GetTransformationMatrix(translation, eulerAngles), Matrix4X4)
             geomMatrix = geomMatrix1 * geomMatrix
             helper.SetActiveMatrix(New Matrix4X4())
             ' The dish radius is F/1.05/2 (0.0575 with the defaults), just under the cover radius
@@ -349,14 +349,14 @@ Public Class FSQC1
             ' X with an offset of y = -D/1.56 and z = -A/3.98 (-0.0936 and -0.0638 with the
             ' defaults).
             translation = New Vector(0, -DimFSQC_D.Value / 1.56, -(DimFSQC_A.Value / 3.98))
-            alternate = New Vector(-0.26005405854715513, 0, 0)
-            geomMatrix2 = CType(GetTransformationMatrix(translation, alternate), Matrix4X4)
+            eulerAngles = New Vector(-0.26005405854715513, 0, 0)
+            geomMatrix2 = CType(GetTransformationMatrix(translation, eulerAngles), Matrix4X4)
 
             'Cylinder=FILTER
             If DimFSQC_C.Value > 0 Then
                 translation = New Vector(0, 0, 0)
-                alternate = New Vector(0, 1.5707963267948966, 0)
-                geomMatrix = CType(GetTransformationMatrix(translation, alternate), Matrix4X4)
+                eulerAngles = New Vector(0, 1.5707963267948966, 0)
+                geomMatrix = CType(GetTransformationMatrix(translation, eulerAngles), Matrix4X4)
                 geomMatrix = geomMatrix2 * geomMatrix
                 helper.SetActiveMatrix(New Matrix4X4())
                 symbolGeometry4 = helper.CreateCylinder(Me.OccurrenceConnection, DimFSQC_B.Value / 2, DimFSQC_C.Value)
@@ -368,8 +368,8 @@ Public Class FSQC1
             If DimFSQC_B.Value / 2.3 > 0 Then
                 ' Filter2 starts at -C, where Filter (length C) ends.
                 translation = New Vector(0, 0, -DimFSQC_C.Value)
-                alternate = New Vector(0, 1.5707963267948966, 0)
-                geomMatrix = CType(GetTransformationMatrix(translation, alternate), Matrix4X4)
+                eulerAngles = New Vector(0, 1.5707963267948966, 0)
+                geomMatrix = CType(GetTransformationMatrix(translation, eulerAngles), Matrix4X4)
                 geomMatrix = geomMatrix2 * geomMatrix
                 helper.SetActiveMatrix(New Matrix4X4())
                 symbolGeometry4 = helper.CreateCylinder(Me.OccurrenceConnection, DimFSQC_B.Value / 1.15 / 2, (DimFSQC_B.Value / 2.3))
@@ -382,8 +382,8 @@ Public Class FSQC1
                 ' Filter3 starts at -C - B/2.3, after Filter2 (length B/2.3). With the defaults
                 ' that is -0.00965 - 0.03446 = -0.0441.
                 translation = New Vector(0, 0, (-DimFSQC_C.Value - (DimFSQC_B.Value / 2.3)))
-                alternate = New Vector(0, 1.5707963267948966, 0)
-                geomMatrix = CType(GetTransformationMatrix(translation, alternate), Matrix4X4)
+                eulerAngles = New Vector(0, 1.5707963267948966, 0)
+                geomMatrix = CType(GetTransformationMatrix(translation, eulerAngles), Matrix4X4)
                 geomMatrix = geomMatrix2 * geomMatrix
                 helper.SetActiveMatrix(New Matrix4X4())
                 symbolGeometry4 = helper.CreateCylinder(Me.OccurrenceConnection, DimFSQC_B.Value / 2, DimFSQC_C.Value * 1.14)
@@ -391,41 +391,41 @@ Public Class FSQC1
                 SimplePhysical.Outputs("Filter3") = symbolGeometry4
             End If
             translation = New Vector(0, -DimFSQC_D.Value / 1.98, DimFSQC_B.Value / 2.09)
-            alternate = New Vector(-0.3490658503988659, 0, 0)
-            geomMatrix1 = CType(GetTransformationMatrix(translation, alternate), Matrix4X4)
+            eulerAngles = New Vector(-0.3490658503988659, 0, 0)
+            geomMatrix1 = CType(GetTransformationMatrix(translation, eulerAngles), Matrix4X4)
             translation = New Vector(0, -DimFSQC_D.Value / 1.56, -(DimFSQC_A.Value / 3.98))
-            alternate = New Vector(-0.26005405854715513, 0, 0)
-            geomMatrix2 = CType(GetTransformationMatrix(translation, alternate), Matrix4X4)
+            eulerAngles = New Vector(-0.26005405854715513, 0, 0)
+            geomMatrix2 = CType(GetTransformationMatrix(translation, eulerAngles), Matrix4X4)
             translation = New Vector(0, -DimFSQC_D.Value / 1.98, DimFSQC_B.Value / 2.09)
-            alternate = New Vector(-0.3490658503988659, 0, 0)
-            geomMatrix1 = CType(GetTransformationMatrix(translation, alternate), Matrix4X4)
+            eulerAngles = New Vector(-0.3490658503988659, 0, 0)
+            geomMatrix1 = CType(GetTransformationMatrix(translation, eulerAngles), Matrix4X4)
             translation = New Vector(0, -DimFSQC_D.Value / 1.56, -(DimFSQC_A.Value / 3.98))
-            alternate = New Vector(-0.26005405854715513, 0, 0)
-            geomMatrix2 = CType(GetTransformationMatrix(translation, alternate), Matrix4X4)
+            eulerAngles = New Vector(-0.26005405854715513, 0, 0)
+            geomMatrix2 = CType(GetTransformationMatrix(translation, eulerAngles), Matrix4X4)
             translation = New Vector(0, -DimFSQC_D.Value / 1.98, DimFSQC_B.Value / 2.09)
-            alternate = New Vector(-0.3490658503988659, 0, 0)
-            geomMatrix1 = CType(GetTransformationMatrix(translation, alternate), Matrix4X4)
+            eulerAngles = New Vector(-0.3490658503988659, 0, 0)
+            geomMatrix1 = CType(GetTransformationMatrix(translation, eulerAngles), Matrix4X4)
             translation = New Vector(0, -DimFSQC_D.Value / 1.56, -(DimFSQC_A.Value / 3.98))
-            alternate = New Vector(-0.26005405854715513, 0, 0)
-            geomMatrix2 = CType(GetTransformationMatrix(translation, alternate), Matrix4X4)
+            eulerAngles = New Vector(-0.26005405854715513, 0, 0)
+            geomMatrix2 = CType(GetTransformationMatrix(translation, eulerAngles), Matrix4X4)
             translation = New Vector(0, -DimFSQC_D.Value / 1.98, DimFSQC_B.Value / 2.09)
-            alternate = New Vector(-0.3490658503988659, 0, 0)
-            geomMatrix1 = CType(GetTransformationMatrix(translation, alternate), Matrix4X4)
+            eulerAngles = New Vector(-0.3490658503988659, 0, 0)
+            geomMatrix1 = CType(GetTransformationMatrix(translation, eulerAngles), Matrix4X4)
             translation = New Vector(0, -DimFSQC_D.Value / 1.56, -(DimFSQC_A.Value / 3.98))
-            alternate = New Vector(-0.26005405854715513, 0, 0)
-            geomMatrix2 = CType(GetTransformationMatrix(translation, alternate), Matrix4X4)
+            eulerAngles = New Vector(-0.26005405854715513, 0, 0)
+            geomMatrix2 = CType(GetTransformationMatrix(translation, eulerAngles), Matrix4X4)
             translation = New Vector(0, -DimFSQC_D.Value / 1.98, DimFSQC_B.Value / 2.09)
-            alternate = New Vector(-0.3490658503988659, 0, 0)
-            geomMatrix1 = CType(GetTransformationMatrix(translation, alternate), Matrix4X4)
+            eulerAngles = New Vector(-0.3490658503988659, 0, 0)
+            geomMatrix1 = CType(GetTransformationMatrix(translation, eulerAngles), Matrix4X4)
             translation = New Vector(0, -DimFSQC_D.Value / 1.56, -(DimFSQC_A.Value / 3.98))
-            alternate = New Vector(-0.26005405854715513, 0, 0)
-            geomMatrix2 = CType(GetTransformationMatrix(translation, alternate), Matrix4X4)
+            eulerAngles = New Vector(-0.26005405854715513, 0, 0)
+            geomMatrix2 = CType(GetTransformationMatrix(translation, eulerAngles), Matrix4X4)
             translation = New Vector(0, -DimFSQC_D.Value / 1.98, DimFSQC_B.Value / 2.09)
-            alternate = New Vector(-0.3490658503988659, 0, 0)
-            geomMatrix1 = CType(GetTransformationMatrix(translation, alternate), Matrix4X4)
+            eulerAngles = New Vector(-0.3490658503988659, 0, 0)
+            geomMatrix1 = CType(GetTransformationMatrix(translation, eulerAngles), Matrix4X4)
             translation = New Vector(0, -DimFSQC_D.Value / 1.56, -(DimFSQC_A.Value / 3.98))
-            alternate = New Vector(-0.26005405854715513, 0, 0)
-            geomMatrix2 = CType(GetTransformationMatrix(translation, alternate), Matrix4X4)
+            eulerAngles = New Vector(-0.26005405854715513, 0, 0)
+            geomMatrix2 = CType(GetTransformationMatrix(translation, eulerAngles), Matrix4X4)
 
         Catch ex As Exception
             ' A bare Throw rethrows the exception with its original stack trace.
@@ -498,11 +498,11 @@ Public Class FSQC1
         ' This must match the hub placement in ConstructOutputs, so the port sits on the hub. With
         ' the defaults, z = 0.254 - 0.079248 * 1.606 = 0.1267.
         Dim translation As Vector = New Vector(0, -DimFSQC_H.Value / 2, -DimFSQC_B.Value * 1.606 + DimFSQC_A.Value)
-        Dim alternate As Vector = New Vector(0, 1.5707963267948966, 0)
+        Dim eulerAngles As Vector = New Vector(0, 1.5707963267948966, 0)
         ' The equipment matrix goes on the left, so the local hub placement is applied first and
         ' the result is in model coordinates. The normal is the X axis of that product, which the
         ' pi/2 turn about Y sets.
-        Dim Matrix1 As Matrix4X4 = _equipment.Matrix * CType(GetTransformationMatrix(translation, alternate), Matrix4X4)
+        Dim Matrix1 As Matrix4X4 = _equipment.Matrix * CType(GetTransformationMatrix(translation, eulerAngles), Matrix4X4)
 
         ' Location and normal are reset on every evaluation that the user does not control, so
         ' manual edits survive only under user control.

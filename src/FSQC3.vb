@@ -145,8 +145,8 @@ Public Class FSQC3
     Private Function GetTransformationMatrix(ByVal translation As Vector, ByVal eulerAngles As Vector)
 
         ' Get the sine and cosine of the angles
-        Dim sinAh As Double = Math.Sin(eulerAngles.Y / 2)
-        Dim cosAh As Double = Math.Cos(eulerAngles.Y / 2)
+        Dim sinAy As Double = Math.Sin(eulerAngles.Y / 2)
+        Dim cosAy As Double = Math.Cos(eulerAngles.Y / 2)
 
         Dim sinAz As Double = Math.Sin(eulerAngles.Z / 2)
         Dim cosAz As Double = Math.Cos(eulerAngles.Z / 2)
@@ -155,13 +155,13 @@ Public Class FSQC3
         Dim cosAx As Double = Math.Cos(eulerAngles.X / 2)
 
         ' Get the quaternion values
-        Dim cosAhAz As Double = cosAh * cosAz
-        Dim sinAhSinAz As Double = sinAh * sinAz
+        Dim cosAyAz As Double = cosAy * cosAz
+        Dim sinAySinAz As Double = sinAy * sinAz
 
-        Dim qx As Double = sinAx * cosAhAz - cosAx * sinAhSinAz
-        Dim qy As Double = cosAx * sinAh * cosAz + sinAx * cosAh * sinAz
-        Dim qz As Double = cosAx * cosAh * sinAz - sinAx * sinAh * cosAz
-        Dim qw As Double = cosAx * cosAhAz + sinAx * sinAhSinAz
+        Dim qx As Double = sinAx * cosAyAz - cosAx * sinAySinAz
+        Dim qy As Double = cosAx * sinAy * cosAz + sinAx * cosAy * sinAz
+        Dim qz As Double = cosAx * cosAy * sinAz - sinAx * sinAy * cosAz
+        Dim qw As Double = cosAx * cosAyAz + sinAx * sinAySinAz
 
         Dim eulerAnglesTransformationMatrix = New Matrix4X4()
 
