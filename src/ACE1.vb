@@ -1078,7 +1078,7 @@ Public Class ACE1
                 Me.LinerThicknessAtFaceOfFlange = .LinerThicknessAtFaceOfFlange
                 Me.LinerThicknessAtInsideDiameter = .LinerThicknessAtInsideDiameter
                 ' The NPD size is stored as Double, with its units kept separately in NPDUnitType.
-                Me.NPD = CDbl(.NPD.Size)
+                Me.NPD = .NPD.Size
                 Me.NPDUnitType = .NPD.Units
                 Me.PipingInsideDiameter = .PipingInsideDiameter
                 Me.PipingOutsideDiameter = .PipingOutsideDiameter

@@ -814,7 +814,7 @@ End Sub
 ' Creates the cable port 1
 Private Function CreateCablePort1() As Ingr.SP3D.Common.Middle.BusinessObject
   Dim port1 As CablePort = New CablePort(_equipment.Part.PartNumber, 1, _equipment, False)
-  port1.PortConstraint.ReferenceGeometry = CType(CablePort1.Output, Ingr.SP3D.Common.Middle.BusinessObject)
+  port1.PortConstraint.ReferenceGeometry = CablePort1.Output
   Dim businessObject As Ingr.SP3D.Common.Middle.BusinessObject = port1
   EvaluateCablePort1(businessObject)
   Return businessObject
@@ -848,7 +848,7 @@ End Sub
 ' Creates the cable port 2
 Private Function CreateCablePort2() As Ingr.SP3D.Common.Middle.BusinessObject
   Dim port2 As CablePort = New CablePort(_equipment.Part.PartNumber, 2, _equipment, False)
-  port2.PortConstraint.ReferenceGeometry = CType(CablePort2.Output, Ingr.SP3D.Common.Middle.BusinessObject)
+  port2.PortConstraint.ReferenceGeometry = CablePort2.Output
   Dim businessObject As Ingr.SP3D.Common.Middle.BusinessObject = port2
   EvaluateCablePort2(businessObject)
   Return businessObject
@@ -877,7 +877,7 @@ End Sub
 ' Creates the cable port 3
 Private Function CreateCablePort3() As Ingr.SP3D.Common.Middle.BusinessObject
   Dim port3 As CablePort = New CablePort(_equipment.Part.PartNumber, 3, _equipment, False)
-  port3.PortConstraint.ReferenceGeometry = CType(CablePort3.Output, Ingr.SP3D.Common.Middle.BusinessObject)
+  port3.PortConstraint.ReferenceGeometry = CablePort3.Output
   Dim businessObject As Ingr.SP3D.Common.Middle.BusinessObject = port3
   EvaluateCablePort3(businessObject)
   Return businessObject

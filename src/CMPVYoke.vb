@@ -505,7 +505,7 @@ Public Class CMPVYoke
 
         'Create generic shape datum point using the create datum shape method provided in the equipment assembly class
         Dim DatumPoint1 As GenericShape = CreateDatumShape("DatumPoint1", AspectID.ReferenceGeometry, AxisDirection.HorizontalLeft, position1, False)
-        Dim returnObj As BusinessObject = CType(DatumPoint1, BusinessObject)
+        Dim returnObj As BusinessObject = DatumPoint1
 
         'Apply any additional options or operations on your datum points here
         EvaluateDatumPoint1(returnObj)
@@ -534,7 +534,7 @@ Public Class CMPVYoke
         ' name.
         CablePort1.PortConstraint.ReferenceGeometry = Me.CablePort1.Output
 
-        Dim businessObject As BusinessObject = CType(CablePort1, BusinessObject)
+        Dim businessObject As BusinessObject = CablePort1
 
         'Apply any additional options or operations on your ports here
         EvaluateCablePort1(businessObject)

@@ -202,7 +202,7 @@ Public Class FSQC2
             Dim normalaxis As Matrix4X4 = New Matrix4X4()
 
             'Body
-            If (CBool(DimFSQC_F.Value > 0)) Then
+            If (DimFSQC_F.Value > 0) Then
                 'set matrix
                 localTraslationVector = New Vector(-DimFSQC_F.Value / 2, 0, (-DimFSQC_E.Value / 1.1) / 2)
                 ' The body profile spans Z from 0 to E/1.1, so shifting it down by half that
@@ -234,7 +234,7 @@ Public Class FSQC2
             End If
 
             'Bolt
-            If (CBool(DimFSQC_C.Value > 0)) Then
+            If (DimFSQC_C.Value > 0) Then
                 'set matrix
                 localTraslationVector = New Vector(DimFSQC_B.Value / 2, 0, DimFSQC_E.Value / 2)
                 ' Four bolts sit at (±B/2, 0, ±E/2), which is ±0.0635 in X and ±0.10795 in Z with
@@ -252,7 +252,7 @@ Public Class FSQC2
             End If
 
             'Bolt2
-            If (CBool(DimFSQC_C.Value > 0)) Then
+            If (DimFSQC_C.Value > 0) Then
                 'set matrix
                 localTraslationVector = New Vector(-DimFSQC_B.Value / 2, 0, DimFSQC_E.Value / 2)
                 localRotationVector = New Vector(0, 0, -PI / 2)
@@ -266,7 +266,7 @@ Public Class FSQC2
             End If
 
             'Bolt3
-            If (CBool(DimFSQC_C.Value > 0)) Then
+            If (DimFSQC_C.Value > 0) Then
                 'set matrix
                 localTraslationVector = New Vector(-DimFSQC_B.Value / 2, 0, -DimFSQC_E.Value / 2)
                 localRotationVector = New Vector(0, 0, -PI / 2)
@@ -279,7 +279,7 @@ Public Class FSQC2
                 SimplePhysical.Outputs("Bolt3") = geomBody
             End If
             'Bolt4
-            If (CBool(DimFSQC_C.Value > 0)) Then
+            If (DimFSQC_C.Value > 0) Then
                 'set matrix
                 localTraslationVector = New Vector(DimFSQC_B.Value / 2, 0, -DimFSQC_E.Value / 2)
                 localRotationVector = New Vector(0, 0, -PI / 2)
@@ -293,7 +293,7 @@ Public Class FSQC2
             End If
 
             'BoltPlacement
-            If (CBool(DimFSQC_D.Value / 5 > 0)) Then
+            If (DimFSQC_D.Value / 5 > 0) Then
                 'set matrix
                 localTraslationVector = New Vector(-DimFSQC_D.Value / 5 + DimFSQC_F.Value / 2, -(DimFSQC_C.Value / 1.5) / 2, DimFSQC_B.Value / 4 / 2 + DimFSQC_E.Value / 1.2 / 2)
                 ' The block profile is already centred on its own origin (±C/3 in Y, ±B/8 in Z).
@@ -320,7 +320,7 @@ Public Class FSQC2
             End If
 
             'BoltPlacement2
-            If (CBool(DimFSQC_D.Value / 5 > 0)) Then
+            If (DimFSQC_D.Value / 5 > 0) Then
                 'set matrix
                 localTraslationVector = New Vector(-DimFSQC_F.Value / 2, -(DimFSQC_C.Value / 1.5) / 2, DimFSQC_B.Value / 4 / 2 + DimFSQC_E.Value / 1.2 / 2)
                 ' This block starts at X = -F/2, the body's -X face, and runs D/5 inward;
@@ -343,7 +343,7 @@ Public Class FSQC2
             End If
 
             'BoltPlacement3
-            If (CBool(DimFSQC_D.Value / 5 > 0)) Then
+            If (DimFSQC_D.Value / 5 > 0) Then
                 'set matrix
                 localTraslationVector = New Vector(-DimFSQC_F.Value / 2, -(DimFSQC_C.Value / 1.5) / 2, (-DimFSQC_B.Value / 4) / 2 - DimFSQC_E.Value / 1.2 / 2)
                 ' Mirror of the second block in Z: the negated Z offset makes it span Z from
@@ -367,7 +367,7 @@ Public Class FSQC2
             End If
 
             'BoltPlacement4
-            If (CBool(DimFSQC_D.Value / 5 > 0)) Then
+            If (DimFSQC_D.Value / 5 > 0) Then
                 'set matrix
                 localTraslationVector = New Vector(-DimFSQC_D.Value / 5 + DimFSQC_F.Value / 2, -(DimFSQC_C.Value / 1.5) / 2, (-DimFSQC_B.Value / 4) / 2 - DimFSQC_E.Value / 1.2 / 2)
                 ' Mirror of the first block in Z, ending at the body's +X face like it.
@@ -390,7 +390,7 @@ Public Class FSQC2
             End If
 
             'Hub
-            If (CBool(DimFSQC_B.Value / 4 > 0)) Then
+            If (DimFSQC_B.Value / 4 > 0) Then
                 'set matrix
                 localTraslationVector = New Vector(0, -DimFSQC_H.Value / 2, DimFSQC_E.Value / 1.1 / 2)
                 ' The hub is a cylinder of radius H/2 and length B/4, offset -H/2 in Y and raised
@@ -415,7 +415,7 @@ Public Class FSQC2
             Dim globalAux_LTM As Matrix4X4 = GetTransformationMatrix(localTraslationVector, localRotationVector)
 
             ''----Cover------
-            If (CBool(DimFSQC_C.Value * 1.2 > 0)) Then
+            If (DimFSQC_C.Value * 1.2 > 0) Then
                 'set matrix
                 localTraslationVector = New Vector(0, 0, 0)
                 localRotationVector = New Vector(0, 0, -PI / 2)
@@ -433,7 +433,7 @@ Public Class FSQC2
             End If
 
             ''----Cover2------
-            If (CBool(DimFSQC_C.Value / 2.3 > 0)) Then
+            If (DimFSQC_C.Value / 2.3 > 0) Then
                 'set matrix
                 localTraslationVector = New Vector(0, -DimFSQC_C.Value * 1.2, 0)
                 ' Cover2 starts 1.2C further along -Y, where Cover ends. It is C/2.3 long with
@@ -475,7 +475,7 @@ Public Class FSQC2
             Dim globalFilter_LTM As Matrix4X4 = GetTransformationMatrix(localTraslationVector, localRotationVector)
 
             ''------Filter------
-            If (CBool(DimFSQC_B.Value / 1.17 > 0)) Then
+            If (DimFSQC_B.Value / 1.17 > 0) Then
                 'set matrix
                 localTraslationVector = New Vector(0, 0, DimFSQC_C.Value / 4)
                 ' Filter sits C/4 up in the filter frame with radius D/4.84 and length B/1.17. The
@@ -492,7 +492,7 @@ Public Class FSQC2
             End If
 
             ''------Filter2------
-            If (CBool(DimFSQC_C.Value * 2 > 0)) Then
+            If (DimFSQC_C.Value * 2 > 0) Then
                 'set matrix
                 localTraslationVector = New Vector(0, 0, -DimFSQC_B.Value / 1.2)
                 ' Filter2 is narrower, at radius D/6, and 2C long. It shares its C > 0 check with
@@ -509,7 +509,7 @@ Public Class FSQC2
             End If
 
             ''------Filter3------
-            If (CBool(DimFSQC_C.Value * 2 > 0)) Then
+            If (DimFSQC_C.Value * 2 > 0) Then
                 'set matrix
                 localTraslationVector = New Vector(0, 0, -DimFSQC_B.Value / 1.2 - DimFSQC_C.Value * 2)
                 ' Filter3 starts 2C past Filter2's offset, where Filter2 ends, and returns to
