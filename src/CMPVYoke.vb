@@ -188,7 +188,7 @@ Public Class CMPVYoke
                 translationVector = New Vector(0, -DimL.Value * 0.85 / 2, 0)
                 ' The extra half-turn about Y makes this cylinder face the opposite way from
                 ' Cylinder1, so the pair mirror each other across the housing.
-                eulerAnglesVector = New Vector(0, -3.141592653589793, 1.5707963267948966)
+                eulerAnglesVector = New Vector(0, -Math.PI, 1.5707963267948966)
                 translateMatrix = GetTransformationMatrix(translationVector, eulerAnglesVector)
                 translateMatrix = LEDOriginMatrix * translateMatrix
                 geometryHelper.SetActiveMatrix(New Matrix4X4())
@@ -298,7 +298,7 @@ Public Class CMPVYoke
                 ' -π about Y maps X to -X, so the plate extrudes from x = 0 toward -X. Its
                 ' size is 0.5·L by 0.1·W by 0.03125·Thk (defaults 0.160909 by 0.0325882 by
                 ' 0.0079216).
-                eulerAnglesVector = New Vector(0, -3.141592653589793, 0)
+                eulerAnglesVector = New Vector(0, -Math.PI, 0)
                 translateMatrix = GetTransformationMatrix(translationVector, eulerAnglesVector)
                 ' With rotateMatrix as the identity, this product equals translateMatrix. A
                 ' rotation placed in rotateMatrix would swing the whole yoke.
@@ -319,7 +319,7 @@ Public Class CMPVYoke
                 ' Offsetting by half the upright's thickness puts its inner face flush with
                 ' Box11's end at -0.25·L. Default centre Y is -0.0844153.
                 translationVector = New Vector(0, -DimL.Value * 0.5 / 2 - DimThk.Value * 0.0625 / 4, 0)
-                eulerAnglesVector = New Vector(0, -3.141592653589793, 0)
+                eulerAnglesVector = New Vector(0, -Math.PI, 0)
                 translateMatrix = GetTransformationMatrix(translationVector, eulerAnglesVector)
                 translateMatrix = rotateMatrix * translateMatrix
                 geometryHelper.SetActiveMatrix(New Matrix4X4())
@@ -339,7 +339,7 @@ Public Class CMPVYoke
             If DimThk.Value * 0.25 > 0 Then
                 ' Mirror of Box21, flush with Box11's end at +0.25·L.
                 translationVector = New Vector(0, DimL.Value * 0.5 / 2 + DimThk.Value * 0.0625 / 4, 0)
-                eulerAnglesVector = New Vector(0, -3.141592653589793, 0)
+                eulerAnglesVector = New Vector(0, -Math.PI, 0)
                 translateMatrix = GetTransformationMatrix(translationVector, eulerAnglesVector)
                 translateMatrix = rotateMatrix * translateMatrix
                 geometryHelper.SetActiveMatrix(New Matrix4X4())
@@ -396,7 +396,7 @@ Public Class CMPVYoke
                 ' Same half-turn and thickness as Box11, so each bolt matches the plate.
                 ' Defaults put the bolts at Y = ±0.060325 with radius 0.004826.
                 translationVector = New Vector(0, DimBoltDist.Value / 2, 0)
-                eulerAnglesVector = New Vector(0, -3.141592653589793, 0)
+                eulerAnglesVector = New Vector(0, -Math.PI, 0)
                 translateMatrix = GetTransformationMatrix(translationVector, eulerAnglesVector)
                 translateMatrix = rotateMatrix * translateMatrix
                 geometryHelper.SetActiveMatrix(New Matrix4X4())
@@ -407,7 +407,7 @@ Public Class CMPVYoke
 
             If DimThk.Value * 0.0625 / 2 > 0 Then
                 translationVector = New Vector(0, -DimBoltDist.Value / 2, 0)
-                eulerAnglesVector = New Vector(0, -3.141592653589793, 0)
+                eulerAnglesVector = New Vector(0, -Math.PI, 0)
                 translateMatrix = GetTransformationMatrix(translationVector, eulerAnglesVector)
                 translateMatrix = rotateMatrix * translateMatrix
                 geometryHelper.SetActiveMatrix(New Matrix4X4())

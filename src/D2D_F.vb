@@ -173,11 +173,11 @@ Public Class D2D_F : Inherits EquipmentAssemblyDefinition
             Dim mat1 As New Matrix4X4
             Dim rotMat As New Matrix4X4
             trans = New Vector(0, 0, 0)
-            ' 4.71238898038469 is 3π/2 and 3.141592653589793 is π. With these angles rotMat
+            ' 4.71238898038469 is 3π/2. With these angles rotMat
             ' maps a part coordinate (x, y, z) to (-x, z, y). Every part below is drawn with
             ' its height on local Y and its depth on local Z, and this turn puts local Y onto
             ' Z and local Z onto Y.
-            rot = New Vector(4.71238898038469, 3.141592653589793, 0)
+            rot = New Vector(4.71238898038469, Math.PI, 0)
 
             rotMat = GetTransformationMatrix(trans, rot)
 
@@ -560,32 +560,32 @@ Public Class D2D_F : Inherits EquipmentAssemblyDefinition
             End If
             'Comment
             trans = New Vector(0, 0, 0)
-            rot = New Vector(4.71238898038469, 3.141592653589793, 0)
+            rot = New Vector(4.71238898038469, Math.PI, 0)
 
             rotMat = GetTransformationMatrix(trans, rot)
             'Comment
             trans = New Vector(0, 0, 0)
-            rot = New Vector(4.71238898038469, 3.141592653589793, 0)
+            rot = New Vector(4.71238898038469, Math.PI, 0)
 
             rotMat = GetTransformationMatrix(trans, rot)
             'Brace
             trans = New Vector(0, 0, 0)
-            rot = New Vector(4.71238898038469, 3.141592653589793, 0)
+            rot = New Vector(4.71238898038469, Math.PI, 0)
 
             rotMat = GetTransformationMatrix(trans, rot)
             'VertBar(1)
             trans = New Vector(0, 0, 0)
-            rot = New Vector(4.71238898038469, 3.141592653589793, 0)
+            rot = New Vector(4.71238898038469, Math.PI, 0)
 
             rotMat = GetTransformationMatrix(trans, rot)
             'VertBar(2)
             trans = New Vector(0, 0, 0)
-            rot = New Vector(4.71238898038469, 3.141592653589793, 0)
+            rot = New Vector(4.71238898038469, Math.PI, 0)
 
             rotMat = GetTransformationMatrix(trans, rot)
             'VertBar(3)
             trans = New Vector(0, 0, 0)
-            rot = New Vector(4.71238898038469, 3.141592653589793, 0)
+            rot = New Vector(4.71238898038469, Math.PI, 0)
 
             rotMat = GetTransformationMatrix(trans, rot)
         Catch ex As Exception
