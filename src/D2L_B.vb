@@ -70,17 +70,12 @@ Public Class D2L_B
 
 		'***Calculate the Transformation Matrix***
 
-		Dim calcSin As Double : Dim calcCos As Double
-
-		calcSin = System.Math.Sin(eulerAngles.Y / 2) : calcCos = System.Math.Cos(eulerAngles.Y / 2)
-		Dim thetaSin As Double = calcSin
-		Dim thetaCos As Double = calcCos
-		calcSin = System.Math.Sin(eulerAngles.Z / 2) : calcCos = System.Math.Cos(eulerAngles.Z / 2)
-		Dim phiSin As Double = calcSin
-		Dim phiCos As Double = calcCos
-		calcSin = System.Math.Sin(eulerAngles.X / 2) : calcCos = System.Math.Cos(eulerAngles.X / 2)
-		Dim psiSin As Double = calcSin
-		Dim psiCos As Double = calcCos
+		Dim thetaSin As Double = System.Math.Sin(eulerAngles.Y / 2)
+		Dim thetaCos As Double = System.Math.Cos(eulerAngles.Y / 2)
+		Dim phiSin As Double = System.Math.Sin(eulerAngles.Z / 2)
+		Dim phiCos As Double = System.Math.Cos(eulerAngles.Z / 2)
+		Dim psiSin As Double = System.Math.Sin(eulerAngles.X / 2)
+		Dim psiCos As Double = System.Math.Cos(eulerAngles.X / 2)
 
 		Dim thetaCos_phiCos As Double = thetaCos * phiCos
 		Dim thetaSin_phiSin As Double = thetaSin * phiSin
