@@ -701,7 +701,7 @@ Public Class FSQC2
         Return Atan(d)
     End Function
 
-    'CTS-20167 Incorrect CG location and Weight reported for equipments authored using Symbol Z
+    'Incorrect CG location and Weight reported for equipments authored using Symbol Z
     Public Sub EvaluateWeightCG(ByVal businessObject As BusinessObject) Implements ICustomWeightCG.EvaluateWeightCG
 
     End Sub
