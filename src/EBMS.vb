@@ -67,11 +67,11 @@ Imports Ingr.SP3D.Equipment.Middle.Services
             ' class gets 0 for both. The unfiltered values stay in FlangeProjectionOrSocketOffset
             ' and SeatingOrGrooveOrSocketDepth.
             If pipePortDef.TerminationClass = 5 Then
-                Me.FlangeProjection = pipePortDef.FlangeProjectionOrSocketOffset          'TR-CP-113569 Spec driven screwed olet height is not consumed by P3D end cut feature
-                Me.SeatingDepth = pipePortDef.SeatingOrGrooveOrSocketDepth                  'TR-CP-113569 Spec driven screwed olet height is not consumed by P3D end cut feature
-            Else                                                                            'TR-CP-113569 Spec driven screwed olet height is not consumed by P3D end cut feature
-                Me.FlangeProjection = 0                                                     'TR-CP-113569 Spec driven screwed olet height is not consumed by P3D end cut feature
-                Me.SeatingDepth = 0                                                         'TR-CP-113569 Spec driven screwed olet height is not consumed by P3D end cut feature
+                Me.FlangeProjection = pipePortDef.FlangeProjectionOrSocketOffset
+                Me.SeatingDepth = pipePortDef.SeatingOrGrooveOrSocketDepth
+            Else
+                Me.FlangeProjection = 0
+                Me.SeatingDepth = 0
             End If
             Me.FlowDirection = pipePortDef.FlowDirection
             Me.ID = pipePortDef.Id
