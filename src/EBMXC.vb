@@ -252,7 +252,7 @@ Public Class EBMXC : Inherits EquipmentAssemblyDefinition : Implements ICustomWe
             profilebox1.Add(New Position(0, -DimB.Value * 0.6 / 2, -DimD.Value * 0.25 / 2, False))
             Dim acurve As ICurve = New LineString3d(profilebox1)
             Dim vCenter As New Vector(1, 0, 0)
-            Dim box As Geometry3d = New Projection3d(CType(acurve, ICurve), vCenter, (DimA.Value * 0.9 - DimE.Value) / 2 + DimA.Value * 0.025, True)
+            Dim box As Geometry3d = New Projection3d(acurve, vCenter, (DimA.Value * 0.9 - DimE.Value) / 2 + DimA.Value * 0.025, True)
             box.Transform(vPortPrismMatrix)
 
             SimplePhysical.Outputs("ClampBox1") = box
@@ -275,7 +275,7 @@ Public Class EBMXC : Inherits EquipmentAssemblyDefinition : Implements ICustomWe
             profilebox1.Add(New Position(0, -DimB.Value * 0.6 / 2, -DimD.Value * 0.25 / 2, False))
             Dim acurve As ICurve = New LineString3d(profilebox1)
             Dim vCenter As New Vector(1, 0, 0)
-            Dim box As Geometry3d = New Projection3d(CType(acurve, ICurve), vCenter, (DimA.Value * 0.9 - DimE.Value) / 2 + DimA.Value * 0.025, True)
+            Dim box As Geometry3d = New Projection3d(acurve, vCenter, (DimA.Value * 0.9 - DimE.Value) / 2 + DimA.Value * 0.025, True)
             box.Transform(vPortPrismMatrix)
 
             SimplePhysical.Outputs("ClampBox2") = box
@@ -298,7 +298,7 @@ Public Class EBMXC : Inherits EquipmentAssemblyDefinition : Implements ICustomWe
             profilebox2.Add(New Position(0, -DimD.Value * 0.25 / 2, -DimA.Value * 0.4 / 2, False))
             Dim acurve As ICurve = New LineString3d(profilebox2)
             Dim vCenter As New Vector(1, 0, 0)
-            Dim box As Geometry3d = New Projection3d(CType(acurve, ICurve), vCenter, (DimA.Value * 0.9 - DimE.Value) / 2 + DimA.Value * 0.03, True)
+            Dim box As Geometry3d = New Projection3d(acurve, vCenter, (DimA.Value * 0.9 - DimE.Value) / 2 + DimA.Value * 0.03, True)
             box.Transform(vPortPrismMatrix)
 
             SimplePhysical.Outputs("ClampBox3") = box
@@ -321,7 +321,7 @@ Public Class EBMXC : Inherits EquipmentAssemblyDefinition : Implements ICustomWe
             profilebox2.Add(New Position(0, -DimD.Value * 0.25 / 2, -DimA.Value * 0.4 / 2, False))
             Dim acurve As ICurve = New LineString3d(profilebox2)
             Dim vCenter As New Vector(1, 0, 0)
-            Dim box As Geometry3d = New Projection3d(CType(acurve, ICurve), vCenter, (DimA.Value * 0.9 - DimE.Value) / 2 + DimA.Value * 0.03, True)
+            Dim box As Geometry3d = New Projection3d(acurve, vCenter, (DimA.Value * 0.9 - DimE.Value) / 2 + DimA.Value * 0.03, True)
             box.Transform(vPortPrismMatrix)
 
             SimplePhysical.Outputs("ClampBox4") = box
@@ -464,7 +464,7 @@ Public Class EBMXC : Inherits EquipmentAssemblyDefinition : Implements ICustomWe
             profilebox1.Add(New Position(0, -DimB.Value * 0.6 / 2, -(DimE.Value - (DimC.Value - DimE.Value)) / 2, False))
             Dim acurve As ICurve = New LineString3d(profilebox1)
             Dim vCenter As New Vector(1, 0, 0)
-            Dim box As Geometry3d = New Projection3d(CType(acurve, ICurve), vCenter, DimD.Value * 0.4, True)
+            Dim box As Geometry3d = New Projection3d(acurve, vCenter, DimD.Value * 0.4, True)
             box.Transform(vPortPrismMatrix)
 
             SimplePhysical.Outputs("EnclosureBox1") = box
@@ -487,7 +487,7 @@ Public Class EBMXC : Inherits EquipmentAssemblyDefinition : Implements ICustomWe
             profilebox1.Add(New Position(0, -DimB.Value * 0.8 / 2, -DimA.Value * 0.9 / 2, False))
             Dim acurve As ICurve = New LineString3d(profilebox1)
             Dim vCenter As New Vector(1, 0, 0)
-            Dim box As Geometry3d = New Projection3d(CType(acurve, ICurve), vCenter, DimD.Value * 0.15, True)
+            Dim box As Geometry3d = New Projection3d(acurve, vCenter, DimD.Value * 0.15, True)
             box.Transform(vPortPrismMatrix)
 
             SimplePhysical.Outputs("EnclosureBox2") = box
@@ -510,7 +510,7 @@ Public Class EBMXC : Inherits EquipmentAssemblyDefinition : Implements ICustomWe
             profilebox1.Add(New Position(0, -DimB.Value * 0.6 / 2, -(DimE.Value - (DimC.Value - DimE.Value)) / 2, False))
             Dim acurve As ICurve = New LineString3d(profilebox1)
             Dim vCenter As New Vector(1, 0, 0)
-            Dim box As Geometry3d = New Projection3d(CType(acurve, ICurve), vCenter, DimD.Value * 0.2, True)
+            Dim box As Geometry3d = New Projection3d(acurve, vCenter, DimD.Value * 0.2, True)
             box.Transform(vPortPrismMatrix)
 
             SimplePhysical.Outputs("EnclosureBox3") = box
@@ -533,7 +533,7 @@ Public Class EBMXC : Inherits EquipmentAssemblyDefinition : Implements ICustomWe
             profilebox1.Add(New Position(0, -DimB.Value * 0.05 / 2 / 2, -DimD.Value * 0.15 / 2, False))
             Dim acurve As ICurve = New LineString3d(profilebox1)
             Dim vCenter As New Vector(1, 0, 0)
-            Dim box As Geometry3d = New Projection3d(CType(acurve, ICurve), vCenter, DimA.Value * 0.1, True)
+            Dim box As Geometry3d = New Projection3d(acurve, vCenter, DimA.Value * 0.1, True)
             box.Transform(vPortPrismMatrix)
 
             SimplePhysical.Outputs("EnclosureBox4") = box
@@ -556,7 +556,7 @@ Public Class EBMXC : Inherits EquipmentAssemblyDefinition : Implements ICustomWe
             profilebox1.Add(New Position(0, -DimB.Value * 0.05 / 2 / 2, -DimD.Value * 0.15 / 2, False))
             Dim acurve As ICurve = New LineString3d(profilebox1)
             Dim vCenter As New Vector(1, 0, 0)
-            Dim box As Geometry3d = New Projection3d(CType(acurve, ICurve), vCenter, DimA.Value * 0.1, True)
+            Dim box As Geometry3d = New Projection3d(acurve, vCenter, DimA.Value * 0.1, True)
             box.Transform(vPortPrismMatrix)
 
             SimplePhysical.Outputs("EnclosureBox5") = box
@@ -598,7 +598,7 @@ Public Class EBMXC : Inherits EquipmentAssemblyDefinition : Implements ICustomWe
             profilebox3.Add(New Position(0, -(DimC.Value - DimE.Value) / 2, -DimD.Value * 0.05 / 2, False))
             Dim acurve As ICurve = New LineString3d(profilebox3)
             Dim vCenter As New Vector(1, 0, 0)
-            Dim box As Geometry3d = New Projection3d(CType(acurve, ICurve), vCenter, DimC.Value / 2 - DimA.Value * 0.275, True)
+            Dim box As Geometry3d = New Projection3d(acurve, vCenter, DimC.Value / 2 - DimA.Value * 0.275, True)
             box.Transform(vPortPrismMatrix)
 
             SimplePhysical.Outputs("Mount1Box1") = box
@@ -621,7 +621,7 @@ Public Class EBMXC : Inherits EquipmentAssemblyDefinition : Implements ICustomWe
             profilebox3.Add(New Position(0, -(DimC.Value - DimE.Value) / 2, -DimD.Value * 0.05 / 2, False))
             Dim acurve As ICurve = New LineString3d(profilebox3)
             Dim vCenter As New Vector(1, 0, 0)
-            Dim box As Geometry3d = New Projection3d(CType(acurve, ICurve), vCenter, DimC.Value / 2 - DimA.Value * 0.275, True)
+            Dim box As Geometry3d = New Projection3d(acurve, vCenter, DimC.Value / 2 - DimA.Value * 0.275, True)
             box.Transform(vPortPrismMatrix)
 
             SimplePhysical.Outputs("Mount1Box2") = box
@@ -644,7 +644,7 @@ Public Class EBMXC : Inherits EquipmentAssemblyDefinition : Implements ICustomWe
             profilebox3.Add(New Position(0, -(DimC.Value - DimE.Value) * 3 / 2, -DimD.Value * 0.05 / 2, False))
             Dim acurve As ICurve = New LineString3d(profilebox3)
             Dim vCenter As New Vector(1, 0, 0)
-            Dim box As Geometry3d = New Projection3d(CType(acurve, ICurve), vCenter, DimC.Value / 2 - DimA.Value * 0.275 - (DimC.Value - DimE.Value), True)
+            Dim box As Geometry3d = New Projection3d(acurve, vCenter, DimC.Value / 2 - DimA.Value * 0.275 - (DimC.Value - DimE.Value), True)
             box.Transform(vPortPrismMatrix)
 
             SimplePhysical.Outputs("Mount1Box3") = box
@@ -672,7 +672,7 @@ Public Class EBMXC : Inherits EquipmentAssemblyDefinition : Implements ICustomWe
             profilebox3.Add(New Position(0, -(DimC.Value - DimE.Value) / 2, -DimD.Value * 0.05 / 2, False))
             Dim acurve As ICurve = New LineString3d(profilebox3)
             Dim vCenter As New Vector(1, 0, 0)
-            Dim box As Geometry3d = New Projection3d(CType(acurve, ICurve), vCenter, DimC.Value / 2 - DimA.Value * 0.275, True)
+            Dim box As Geometry3d = New Projection3d(acurve, vCenter, DimC.Value / 2 - DimA.Value * 0.275, True)
             box.Transform(vPortPrismMatrix)
 
             SimplePhysical.Outputs("Mount2Box1") = box
@@ -695,7 +695,7 @@ Public Class EBMXC : Inherits EquipmentAssemblyDefinition : Implements ICustomWe
             profilebox3.Add(New Position(0, -(DimC.Value - DimE.Value) / 2, -DimD.Value * 0.05 / 2, False))
             Dim acurve As ICurve = New LineString3d(profilebox3)
             Dim vCenter As New Vector(1, 0, 0)
-            Dim box As Geometry3d = New Projection3d(CType(acurve, ICurve), vCenter, DimC.Value / 2 - DimA.Value * 0.275, True)
+            Dim box As Geometry3d = New Projection3d(acurve, vCenter, DimC.Value / 2 - DimA.Value * 0.275, True)
             box.Transform(vPortPrismMatrix)
 
             SimplePhysical.Outputs("Mount2Box2") = box
@@ -718,7 +718,7 @@ Public Class EBMXC : Inherits EquipmentAssemblyDefinition : Implements ICustomWe
             profilebox3.Add(New Position(0, -(DimC.Value - DimE.Value) * 3 / 2, -DimD.Value * 0.05 / 2, False))
             Dim acurve As ICurve = New LineString3d(profilebox3)
             Dim vCenter As New Vector(1, 0, 0)
-            Dim box As Geometry3d = New Projection3d(CType(acurve, ICurve), vCenter, DimC.Value / 2 - DimA.Value * 0.275 - (DimC.Value - DimE.Value), True)
+            Dim box As Geometry3d = New Projection3d(acurve, vCenter, DimC.Value / 2 - DimA.Value * 0.275 - (DimC.Value - DimE.Value), True)
             box.Transform(vPortPrismMatrix)
 
             SimplePhysical.Outputs("Mount2Box3") = box
@@ -746,7 +746,7 @@ Public Class EBMXC : Inherits EquipmentAssemblyDefinition : Implements ICustomWe
             profilebox3.Add(New Position(0, -(DimC.Value - DimE.Value) / 2, -DimD.Value * 0.05 / 2, False))
             Dim acurve As ICurve = New LineString3d(profilebox3)
             Dim vCenter As New Vector(1, 0, 0)
-            Dim box As Geometry3d = New Projection3d(CType(acurve, ICurve), vCenter, DimC.Value / 2 - DimA.Value * 0.275, True)
+            Dim box As Geometry3d = New Projection3d(acurve, vCenter, DimC.Value / 2 - DimA.Value * 0.275, True)
             box.Transform(vPortPrismMatrix)
 
             SimplePhysical.Outputs("Mount3Box1") = box
@@ -769,7 +769,7 @@ Public Class EBMXC : Inherits EquipmentAssemblyDefinition : Implements ICustomWe
             profilebox3.Add(New Position(0, -(DimC.Value - DimE.Value) / 2, -DimD.Value * 0.05 / 2, False))
             Dim acurve As ICurve = New LineString3d(profilebox3)
             Dim vCenter As New Vector(1, 0, 0)
-            Dim box As Geometry3d = New Projection3d(CType(acurve, ICurve), vCenter, DimC.Value / 2 - DimA.Value * 0.275, True)
+            Dim box As Geometry3d = New Projection3d(acurve, vCenter, DimC.Value / 2 - DimA.Value * 0.275, True)
             box.Transform(vPortPrismMatrix)
 
             SimplePhysical.Outputs("Mount3Box2") = box
@@ -792,7 +792,7 @@ Public Class EBMXC : Inherits EquipmentAssemblyDefinition : Implements ICustomWe
             profilebox3.Add(New Position(0, -(DimC.Value - DimE.Value) * 3 / 2, -DimD.Value * 0.05 / 2, False))
             Dim acurve As ICurve = New LineString3d(profilebox3)
             Dim vCenter As New Vector(1, 0, 0)
-            Dim box As Geometry3d = New Projection3d(CType(acurve, ICurve), vCenter, DimC.Value / 2 - DimA.Value * 0.275 - (DimC.Value - DimE.Value), True)
+            Dim box As Geometry3d = New Projection3d(acurve, vCenter, DimC.Value / 2 - DimA.Value * 0.275 - (DimC.Value - DimE.Value), True)
             box.Transform(vPortPrismMatrix)
 
             SimplePhysical.Outputs("Mount3Box3") = box
@@ -820,7 +820,7 @@ Public Class EBMXC : Inherits EquipmentAssemblyDefinition : Implements ICustomWe
             profilebox3.Add(New Position(0, -(DimC.Value - DimE.Value) / 2, -DimD.Value * 0.05 / 2, False))
             Dim acurve As ICurve = New LineString3d(profilebox3)
             Dim vCenter As New Vector(1, 0, 0)
-            Dim box As Geometry3d = New Projection3d(CType(acurve, ICurve), vCenter, DimC.Value / 2 - DimA.Value * 0.275, True)
+            Dim box As Geometry3d = New Projection3d(acurve, vCenter, DimC.Value / 2 - DimA.Value * 0.275, True)
             box.Transform(vPortPrismMatrix)
 
             SimplePhysical.Outputs("Mount4Box1") = box
@@ -843,7 +843,7 @@ Public Class EBMXC : Inherits EquipmentAssemblyDefinition : Implements ICustomWe
             profilebox3.Add(New Position(0, -(DimC.Value - DimE.Value) / 2, -DimD.Value * 0.05 / 2, False))
             Dim acurve As ICurve = New LineString3d(profilebox3)
             Dim vCenter As New Vector(1, 0, 0)
-            Dim box As Geometry3d = New Projection3d(CType(acurve, ICurve), vCenter, DimC.Value / 2 - DimA.Value * 0.275, True)
+            Dim box As Geometry3d = New Projection3d(acurve, vCenter, DimC.Value / 2 - DimA.Value * 0.275, True)
             box.Transform(vPortPrismMatrix)
 
             SimplePhysical.Outputs("Mount4Box2") = box
@@ -866,7 +866,7 @@ Public Class EBMXC : Inherits EquipmentAssemblyDefinition : Implements ICustomWe
             profilebox3.Add(New Position(0, -(DimC.Value - DimE.Value) * 3 / 2, -DimD.Value * 0.05 / 2, False))
             Dim acurve As ICurve = New LineString3d(profilebox3)
             Dim vCenter As New Vector(1, 0, 0)
-            Dim box As Geometry3d = New Projection3d(CType(acurve, ICurve), vCenter, DimC.Value / 2 - DimA.Value * 0.275 - (DimC.Value - DimE.Value), True)
+            Dim box As Geometry3d = New Projection3d(acurve, vCenter, DimC.Value / 2 - DimA.Value * 0.275 - (DimC.Value - DimE.Value), True)
             box.Transform(vPortPrismMatrix)
 
             SimplePhysical.Outputs("Mount4Box3") = box

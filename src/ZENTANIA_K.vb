@@ -810,7 +810,7 @@ Public Class ZENTANIA_K
         ' recomputed from the equipment's placement on every evaluation. The PI/2 turn about Y
         ' sets the first three local entries to (0, 0, -1). NormalVector takes the X axis of the
         ' combined matrix.
-        Dim localMatrix As Matrix4X4 = CType(_equipment.Matrix * CType(GetTransformationMatrix(origin, normal), Matrix4X4), Matrix4X4)
+        Dim localMatrix As Matrix4X4 = _equipment.Matrix * CType(GetTransformationMatrix(origin, normal), Matrix4X4)
         port.Location = localMatrix.Origin
         port.NormalVector = localMatrix.XAxis
     End Sub
@@ -830,7 +830,7 @@ Public Class ZENTANIA_K
         Dim normal As Vector
         origin = New Vector(-DimK.Value, -DimL.Value, (-DimB.Value * 0.5000000000000000))
         normal = New Vector(0, PI / 2, 0)
-        Dim localMatrix As Matrix4X4 = CType(_equipment.Matrix * CType(GetTransformationMatrix(origin, normal), Matrix4X4), Matrix4X4)
+        Dim localMatrix As Matrix4X4 = _equipment.Matrix * CType(GetTransformationMatrix(origin, normal), Matrix4X4)
         port.Location = localMatrix.Origin
         port.NormalVector = localMatrix.XAxis
     End Sub
@@ -851,7 +851,7 @@ Public Class ZENTANIA_K
         ' Same offset as the origin of ConduitCylinder1. V affects only ports 3 and 4.
         origin = New Vector((-DimK.Value + DimV.Value), 0, (DimB.Value * 0.5000000000000000))
         normal = New Vector(0, PI / 2, 0)
-        Dim localMatrix As Matrix4X4 = CType(_equipment.Matrix * CType(GetTransformationMatrix(origin, normal), Matrix4X4), Matrix4X4)
+        Dim localMatrix As Matrix4X4 = _equipment.Matrix * CType(GetTransformationMatrix(origin, normal), Matrix4X4)
         port.Location = localMatrix.Origin
         port.NormalVector = localMatrix.XAxis
     End Sub
@@ -871,7 +871,7 @@ Public Class ZENTANIA_K
         Dim normal As Vector
         origin = New Vector((-DimK.Value + DimV.Value), 0, (-DimB.Value * 0.5000000000000000))
         normal = New Vector(0, PI / 2, 0)
-        Dim localMatrix As Matrix4X4 = CType(_equipment.Matrix * CType(GetTransformationMatrix(origin, normal), Matrix4X4), Matrix4X4)
+        Dim localMatrix As Matrix4X4 = _equipment.Matrix * CType(GetTransformationMatrix(origin, normal), Matrix4X4)
         port.Location = localMatrix.Origin
         port.NormalVector = localMatrix.XAxis
     End Sub
@@ -892,7 +892,7 @@ Public Class ZENTANIA_K
         ' Same offset as the origin of ConduitCylinder3.
         origin = New Vector(-DimK.Value, DimL.Value, (DimB.Value * 0.5000000000000000))
         normal = New Vector(0, PI / 2, 0)
-        Dim localMatrix As Matrix4X4 = CType(_equipment.Matrix * CType(GetTransformationMatrix(origin, normal), Matrix4X4), Matrix4X4)
+        Dim localMatrix As Matrix4X4 = _equipment.Matrix * CType(GetTransformationMatrix(origin, normal), Matrix4X4)
         port.Location = localMatrix.Origin
         port.NormalVector = localMatrix.XAxis
     End Sub
@@ -912,7 +912,7 @@ Public Class ZENTANIA_K
         Dim normal As Vector
         origin = New Vector(-DimK.Value, DimL.Value, (-DimB.Value * 0.5000000000000000))
         normal = New Vector(0, PI / 2, 0)
-        Dim localMatrix As Matrix4X4 = CType(_equipment.Matrix * CType(GetTransformationMatrix(origin, normal), Matrix4X4), Matrix4X4)
+        Dim localMatrix As Matrix4X4 = _equipment.Matrix * CType(GetTransformationMatrix(origin, normal), Matrix4X4)
         port.Location = localMatrix.Origin
         port.NormalVector = localMatrix.XAxis
     End Sub

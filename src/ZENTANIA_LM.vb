@@ -972,7 +972,7 @@ Public Class ZENTANIA_LM
         Dim position1 As Position
         position1 = New Position(0, 0, 0)
 
-        DatumPoint1 = CType(CreateDatumShape("DatumPoint1", CType(256, AspectID), CType(0, AxisDirection), position1, False), GenericShape)
+        DatumPoint1 = CreateDatumShape("DatumPoint1", CType(256, AspectID), CType(0, AxisDirection), position1, False)
         Dim output As BusinessObject = DatumPoint1
         EvaluateDatumPoint1(output)
         Return output
