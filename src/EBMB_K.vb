@@ -393,7 +393,7 @@ Public Class EBMB_K : Inherits EquipmentAssemblyDefinition : Implements ICustomW
             End If
 
             ' Simplified Physical Representation
-            Dim bHasItem As Boolean = True
+            Dim bCapped As Boolean = True
             ' The two prisms have no size guard, unlike the boxes above, so zero inputs are
             ' passed to CreateTrapezoid as they are. Prism1 sits at X = -0.7G = -0.1941576
             ' with a half turn about Y.
@@ -405,13 +405,13 @@ Public Class EBMB_K : Inherits EquipmentAssemblyDefinition : Implements ICustomW
 
             ' With the defaults the size arguments are 0.313817, 1.012952, 0.268986, 0.974979
             ' and 0.0832104.
-            tempGeometry = symbolGeometryHelper.CreateTrapezoid(Me.OccurrenceConnection, DimE.Value * 0.7, DimB.Value - (DimA.Value - DimB.Value), DimE.Value * 0.6, DimC.Value * 0.9, DimG.Value * 0.3, bHasItem)
+            tempGeometry = symbolGeometryHelper.CreateTrapezoid(Me.OccurrenceConnection, DimE.Value * 0.7, DimB.Value - (DimA.Value - DimB.Value), DimE.Value * 0.6, DimC.Value * 0.9, DimG.Value * 0.3, bCapped)
             ' The same constant matrix is appended to both prisms' placements, so change it in
             ' both places together.
             tempGeometry.Transform(tempMatrix * New Matrix4X4(New Double() {0, 1, 0, 0, 0, 0, 1, 0, 1, 0, 0, 0, 0, 0, 0, 1}, True))
             SimplePhysical.Outputs("TruncatedRectangularPrism1") = tempGeometry
 
-            bHasItem = True
+            bCapped = True
             ' Y is -F/2 + (F - E)/4, which is -0.2408555 with the defaults.
             translation = New Vector(DimC.Value * 0.05 / 2 - DimG.Value * 0.5, -DimF.Value * 0.5 - (DimE.Value - DimF.Value) / 4, -DimB.Value * 0.5 + DimP.Value)
             eulerAngles = New Vector(0, System.Math.PI, 0)
@@ -421,7 +421,7 @@ Public Class EBMB_K : Inherits EquipmentAssemblyDefinition : Implements ICustomW
 
             ' With the defaults the size arguments are 0.033401, 0.02708275, 0.033401,
             ' 0.0541655 and 0.16576675. If F < E, the first and third arguments turn negative.
-            tempGeometry = symbolGeometryHelper.CreateTrapezoid(Me.OccurrenceConnection, (DimF.Value - DimE.Value) / 2, DimC.Value * 0.05 / 2, (DimF.Value - DimE.Value) / 2, DimC.Value * 0.05, DimG.Value * 0.5 + DimC.Value * 0.05 / 2, bHasItem)
+            tempGeometry = symbolGeometryHelper.CreateTrapezoid(Me.OccurrenceConnection, (DimF.Value - DimE.Value) / 2, DimC.Value * 0.05 / 2, (DimF.Value - DimE.Value) / 2, DimC.Value * 0.05, DimG.Value * 0.5 + DimC.Value * 0.05 / 2, bCapped)
             tempGeometry.Transform(tempMatrix * New Matrix4X4(New Double() {0, 1, 0, 0, 0, 0, 1, 0, 1, 0, 0, 0, 0, 0, 0, 1}, True))
             SimplePhysical.Outputs("TruncatedRectangularPrism2") = tempGeometry
             'Mount Plates

@@ -329,13 +329,13 @@ Public Class EBMB_L
 
             ' Trapezoid
             ' 1
-            Dim drape As Boolean = True
+            Dim capped As Boolean = True
             translate = New Vector(-DimG.Value * 0.7, 0, 0)
             rotate = New Vector(0, Math.PI, 0)
             bxOrientMatrix1 = GetTransformationMatrix(translate, rotate)
             bxOrientMatrix1 = bxOrientMatrix2 * bxOrientMatrix1
             oGeomHelper.SetActiveMatrix(New Matrix4X4)
-            boxes = oGeomHelper.CreateTrapezoid(OccurrenceConnection, DimE.Value * 0.7, DimB.Value - (DimA.Value - DimB.Value), DimE.Value * 0.6, DimC.Value * 0.9, DimG.Value * 0.3, drape)
+            boxes = oGeomHelper.CreateTrapezoid(OccurrenceConnection, DimE.Value * 0.7, DimB.Value - (DimA.Value - DimB.Value), DimE.Value * 0.6, DimC.Value * 0.9, DimG.Value * 0.3, capped)
             ' This fixed array is an axis swap with no translation. Both trapezoids use the same
             ' one, so edit them together.
             boxes.Transform(bxOrientMatrix1 * New Matrix4X4(New Double() _
@@ -347,13 +347,13 @@ Public Class EBMB_L
             SimplePhysical.Outputs("TruncatedRectangularPrism1") = boxes
 
             ' 2
-            drape = True
+            capped = True
             translate = New Vector(DimC.Value * 0.05 / 2 - DimG.Value * 0.5, -DimF.Value * 0.5 - (DimE.Value - DimF.Value) / 4, -DimB.Value * 0.5 + DimP.Value)
             rotate = New Vector(0, Math.PI, 0)
             bxOrientMatrix1 = GetTransformationMatrix(translate, rotate)
             bxOrientMatrix1 = bxOrientMatrix2 * bxOrientMatrix1
             oGeomHelper.SetActiveMatrix(New Matrix4X4)
-            boxes = oGeomHelper.CreateTrapezoid(OccurrenceConnection, (DimF.Value - DimE.Value) / 2, DimC.Value * 0.05 / 2, (DimF.Value - DimE.Value) / 2, DimC.Value * 0.05, DimG.Value * 0.5 + DimC.Value * 0.05 / 2, drape)
+            boxes = oGeomHelper.CreateTrapezoid(OccurrenceConnection, (DimF.Value - DimE.Value) / 2, DimC.Value * 0.05 / 2, (DimF.Value - DimE.Value) / 2, DimC.Value * 0.05, DimG.Value * 0.5 + DimC.Value * 0.05 / 2, capped)
             boxes.Transform(bxOrientMatrix1 * New Matrix4X4(New Double() _
                 {0, 1, 0, 0, _
                  0, 0, 1, 0, _

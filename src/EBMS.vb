@@ -358,9 +358,9 @@ Imports Ingr.SP3D.Equipment.Middle.Services
             End If
 
             'Construct the geometry and set the Physical asepct outputs for frontprism1
-            Dim createRight As Boolean
+            Dim capped As Boolean
             ' Always True, passed as the last CreateTrapezoid argument.
-            createRight = True
+            capped = True
 
             ' The front prism is the only body part without a guard, so it is always output,
             ' whatever the sizes. It spans -0.7M to -M.
@@ -372,7 +372,7 @@ Imports Ingr.SP3D.Equipment.Middle.Services
 
             ' The sizes passed are 0.7E, 2B - A, 0.6E, 0.9(2B - A) and 0.3M. With defaults they
             ' are 0.2245614, 0.41275, 0.1924812, 0.371475 and 0.078105.
-            outputGeometry = symbolGeometryHelper.CreateTrapezoid(Me.OccurrenceConnection, (DimE.Value * 0.7), (DimB.Value - (DimA.Value - DimB.Value)), DimE.Value * 0.6, (DimB.Value - (DimA.Value - DimB.Value)) * 0.9, DimM.Value * 0.3, createRight)
+            outputGeometry = symbolGeometryHelper.CreateTrapezoid(Me.OccurrenceConnection, (DimE.Value * 0.7), (DimB.Value - (DimA.Value - DimB.Value)), DimE.Value * 0.6, (DimB.Value - (DimA.Value - DimB.Value)) * 0.9, DimM.Value * 0.3, capped)
             ' The constant matrix has a single 1 in each row and column, so it only reorders the
             ' trapezoid's axes. Keep it on the right of localMatrix, since swapping the operands
             ' gives a different product.

@@ -562,7 +562,7 @@ Public Class EBMXC : Inherits EquipmentAssemblyDefinition : Implements ICustomWe
             SimplePhysical.Outputs("EnclosureBox5") = box
         End If
    
-   Dim TranslateVariable As Boolean = True
+   Dim bCapped As Boolean = True
 			oPartPrismTranslation = New Vector((-DimD.Value * 0.8), 0, 0)
 
 			oPartPrismRotation = New Vector(0, Math.PI, 0)
@@ -571,7 +571,7 @@ Public Class EBMXC : Inherits EquipmentAssemblyDefinition : Implements ICustomWe
 
 			oSGOHelper.SetActiveMatrix(New Matrix4X4())
 			Dim oOccConnection As OccurrenceConnection = Me.OccurrenceConnection
-			Dim oTrapezoid As Projection3d = oSGOHelper.CreateTrapezoid(oOccConnection, (DimB.Value * 0.6), (DimE.Value - (DimC.Value - DimE.Value)), (DimB.Value * 0.5), ((DimE.Value - (DimC.Value - DimE.Value)) * 0.95), (DimD.Value * 0.05), TranslateVariable)
+			Dim oTrapezoid As Projection3d = oSGOHelper.CreateTrapezoid(oOccConnection, (DimB.Value * 0.6), (DimE.Value - (DimC.Value - DimE.Value)), (DimB.Value * 0.5), ((DimE.Value - (DimC.Value - DimE.Value)) * 0.95), (DimD.Value * 0.05), bCapped)
 			'Then Transform Trapezoid
 			oTrapezoid.Transform(vPortPrismMatrix * New Matrix4X4(New Double() {0, 1, 0, 0, 0, 0, 1, 0, 1, 0, 0, 0, 0, 0, 0, 1}, True))
 			SimplePhysical.Outputs("TruncatedRectangularPrism1") = oTrapezoid
@@ -892,7 +892,7 @@ Public Class EBMXC : Inherits EquipmentAssemblyDefinition : Implements ICustomWe
             SimplePhysical.Outputs("SwitchCylinder1") = Cylinder
         End If
    
-   TranslateVariable = True
+   bCapped = True
 			oPartPrismTranslation = New Vector(-DimK.Value - DimG.Value / 2 - DimD.Value * 0.15 / 4, (-DimB.Value / 2) + (DimB.Value - DimB.Value * 0.9) / 4, DimA.Value * 0.275)
 
 			oPartPrismRotation = New Vector(0, Math.PI, 0)
@@ -901,7 +901,7 @@ Public Class EBMXC : Inherits EquipmentAssemblyDefinition : Implements ICustomWe
 
 			oSGOHelper.SetActiveMatrix(New Matrix4X4())
 			oOccConnection = Me.OccurrenceConnection
-			oTrapezoid = oSGOHelper.CreateTrapezoid(oOccConnection, ((DimB.Value - DimB.Value * 0.9) / 2), (DimD.Value * 0.15 / 2), ((DimB.Value - DimB.Value * 0.9) / 2), (DimD.Value * 0.15), (DimD.Value - DimK.Value - DimG.Value / 2 - DimD.Value * 0.15 / 4), TranslateVariable)
+			oTrapezoid = oSGOHelper.CreateTrapezoid(oOccConnection, ((DimB.Value - DimB.Value * 0.9) / 2), (DimD.Value * 0.15 / 2), ((DimB.Value - DimB.Value * 0.9) / 2), (DimD.Value * 0.15), (DimD.Value - DimK.Value - DimG.Value / 2 - DimD.Value * 0.15 / 4), bCapped)
 			'Then Transform Trapezoid
 			oTrapezoid.Transform(vPortPrismMatrix * New Matrix4X4(New Double() {0, 1, 0, 0, 0, 0, 1, 0, 1, 0, 0, 0, 0, 0, 0, 1}, True))
 			SimplePhysical.Outputs("SwitchPrism1") = oTrapezoid
