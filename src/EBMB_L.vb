@@ -156,7 +156,7 @@ Public Class EBMB_L
             bxOrientMatrix2 = GetTransformationMatrix(translate, rotate)
 
             Dim points As Collection(Of Position)
-            Dim boxes As Geometry3d
+            Dim shape As Geometry3d
 
             ' Rectangles
             ' 1
@@ -174,9 +174,9 @@ Public Class EBMB_L
                 points.Add(New Position(0, DimE.Value / 2, DimC.Value / 2, False))
                 points.Add(New Position(0, -DimE.Value / 2, DimC.Value / 2, False))
                 points.Add(New Position(0, -DimE.Value / 2, -DimC.Value / 2, False))
-                boxes = New Projection3d(New LineString3d(points), New Vector(1, 0, 0), DimG.Value * 0.2, True)
-                boxes.Transform(bxOrientMatrix1)
-                SimplePhysical.Outputs("Box1") = boxes
+                shape = New Projection3d(New LineString3d(points), New Vector(1, 0, 0), DimG.Value * 0.2, True)
+                shape.Transform(bxOrientMatrix1)
+                SimplePhysical.Outputs("Box1") = shape
             End If
             ' 2
             If DimG.Value * 0.4 + DimM.Value - DimG.Value > 0 Then
@@ -192,9 +192,9 @@ Public Class EBMB_L
                 points.Add(New Position(0, DimE.Value * 0.8 / 2, (DimB.Value - (DimA.Value - DimB.Value)) / 2, False))
                 points.Add(New Position(0, -DimE.Value * 0.8 / 2, (DimB.Value - (DimA.Value - DimB.Value)) / 2, False))
                 points.Add(New Position(0, -DimE.Value * 0.8 / 2, -(DimB.Value - (DimA.Value - DimB.Value)) / 2, False))
-                boxes = New Projection3d(New LineString3d(points), New Vector(1, 0, 0), DimG.Value * 0.4 + DimM.Value - DimG.Value, True)
-                boxes.Transform(bxOrientMatrix1)
-                SimplePhysical.Outputs("Box2") = boxes
+                shape = New Projection3d(New LineString3d(points), New Vector(1, 0, 0), DimG.Value * 0.4 + DimM.Value - DimG.Value, True)
+                shape.Transform(bxOrientMatrix1)
+                SimplePhysical.Outputs("Box2") = shape
             End If
             ' 3
             If DimG.Value * 0.2 > 0 Then
@@ -212,9 +212,9 @@ Public Class EBMB_L
                 points.Add(New Position(0, DimG.Value * 0.25 / 2, DimC.Value * 0.15 / 2, False))
                 points.Add(New Position(0, -DimG.Value * 0.25 / 2, DimC.Value * 0.15 / 2, False))
                 points.Add(New Position(0, -DimG.Value * 0.25 / 2, -DimC.Value * 0.15 / 2, False))
-                boxes = New Projection3d(New LineString3d(points), New Vector(1, 0, 0), DimG.Value * 0.2, True)
-                boxes.Transform(bxOrientMatrix1)
-                SimplePhysical.Outputs("Box3") = boxes
+                shape = New Projection3d(New LineString3d(points), New Vector(1, 0, 0), DimG.Value * 0.2, True)
+                shape.Transform(bxOrientMatrix1)
+                SimplePhysical.Outputs("Box3") = shape
             End If
             ' 4
             If DimG.Value * 0.2 > 0 Then
@@ -229,9 +229,9 @@ Public Class EBMB_L
                 points.Add(New Position(0, DimG.Value * 0.25 / 2, DimC.Value * 0.15 / 2, False))
                 points.Add(New Position(0, -DimG.Value * 0.25 / 2, DimC.Value * 0.15 / 2, False))
                 points.Add(New Position(0, -DimG.Value * 0.25 / 2, -DimC.Value * 0.15 / 2, False))
-                boxes = New Projection3d(New LineString3d(points), New Vector(1, 0, 0), DimG.Value * 0.2, True)
-                boxes.Transform(bxOrientMatrix1)
-                SimplePhysical.Outputs("Box4") = boxes
+                shape = New Projection3d(New LineString3d(points), New Vector(1, 0, 0), DimG.Value * 0.2, True)
+                shape.Transform(bxOrientMatrix1)
+                SimplePhysical.Outputs("Box4") = shape
             End If
             ' 5
             If DimE.Value * 0.3 > 0 Then
@@ -250,9 +250,9 @@ Public Class EBMB_L
                 points.Add(New Position(0, DimG.Value * 0.1 / 2, (DimA.Value - DimB.Value) * 3 / 2, False))
                 points.Add(New Position(0, -DimG.Value * 0.1 / 2, (DimA.Value - DimB.Value) * 3 / 2, False))
                 points.Add(New Position(0, -DimG.Value * 0.1 / 2, -(DimA.Value - DimB.Value) * 3 / 2, False))
-                boxes = New Projection3d(New LineString3d(points), New Vector(1, 0, 0), DimE.Value * 0.3, True)
-                boxes.Transform(bxOrientMatrix1)
-                SimplePhysical.Outputs("Box5") = boxes
+                shape = New Projection3d(New LineString3d(points), New Vector(1, 0, 0), DimE.Value * 0.3, True)
+                shape.Transform(bxOrientMatrix1)
+                SimplePhysical.Outputs("Box5") = shape
             End If
             ' 6
             If DimE.Value * 0.3 > 0 Then
@@ -267,9 +267,9 @@ Public Class EBMB_L
                 points.Add(New Position(0, DimG.Value * 0.1 / 2, (DimA.Value - DimB.Value) * 3 / 2, False))
                 points.Add(New Position(0, -DimG.Value * 0.1 / 2, (DimA.Value - DimB.Value) * 3 / 2, False))
                 points.Add(New Position(0, -DimG.Value * 0.1 / 2, -(DimA.Value - DimB.Value) * 3 / 2, False))
-                boxes = New Projection3d(New LineString3d(points), New Vector(1, 0, 0), DimE.Value * 0.3, True)
-                boxes.Transform(bxOrientMatrix1)
-                SimplePhysical.Outputs("Box6") = boxes
+                shape = New Projection3d(New LineString3d(points), New Vector(1, 0, 0), DimE.Value * 0.3, True)
+                shape.Transform(bxOrientMatrix1)
+                SimplePhysical.Outputs("Box6") = shape
             End If
 
             ' Cylinder
@@ -283,9 +283,9 @@ Public Class EBMB_L
                 bxOrientMatrix1 = GetTransformationMatrix(translate, rotate)
                 bxOrientMatrix1 = bxOrientMatrix2 * bxOrientMatrix1
                 oGeomHelper.SetActiveMatrix(New Matrix4X4)
-                boxes = oGeomHelper.CreateCylinder(OccurrenceConnection, DimC.Value * 0.05 / 2, (DimF.Value - DimE.Value) / 2 + DimE.Value * 0.1)
-                boxes.Transform(bxOrientMatrix1)
-                SimplePhysical.Outputs("Cylinder1") = boxes
+                shape = oGeomHelper.CreateCylinder(OccurrenceConnection, DimC.Value * 0.05 / 2, (DimF.Value - DimE.Value) / 2 + DimE.Value * 0.1)
+                shape.Transform(bxOrientMatrix1)
+                SimplePhysical.Outputs("Cylinder1") = shape
             End If
             ' 2
             If DimB.Value > 0 Then
@@ -298,9 +298,9 @@ Public Class EBMB_L
                 bxOrientMatrix1 = GetTransformationMatrix(translate, rotate)
                 bxOrientMatrix1 = bxOrientMatrix2 * bxOrientMatrix1
                 oGeomHelper.SetActiveMatrix(New Matrix4X4)
-                boxes = oGeomHelper.CreateCylinder(OccurrenceConnection, DimJ.Value / 2, DimB.Value)
-                boxes.Transform(bxOrientMatrix1)
-                SimplePhysical.Outputs("Cylinder2") = boxes
+                shape = oGeomHelper.CreateCylinder(OccurrenceConnection, DimJ.Value / 2, DimB.Value)
+                shape.Transform(bxOrientMatrix1)
+                SimplePhysical.Outputs("Cylinder2") = shape
             End If
             ' 3
             If DimB.Value > 0 Then
@@ -311,9 +311,9 @@ Public Class EBMB_L
                 oGeomHelper.SetActiveMatrix(New Matrix4X4)
                 ' DimJ / 2 / 2 is half the value passed for Cylinder2 and Cylinder4: 0.0254
                 ' against 0.0508 with defaults.
-                boxes = oGeomHelper.CreateCylinder(OccurrenceConnection, DimJ.Value / 2 / 2, DimB.Value)
-                boxes.Transform(bxOrientMatrix1)
-                SimplePhysical.Outputs("Cylinder3") = boxes
+                shape = oGeomHelper.CreateCylinder(OccurrenceConnection, DimJ.Value / 2 / 2, DimB.Value)
+                shape.Transform(bxOrientMatrix1)
+                SimplePhysical.Outputs("Cylinder3") = shape
             End If
             ' 4
             If DimB.Value > 0 Then
@@ -322,9 +322,9 @@ Public Class EBMB_L
                 bxOrientMatrix1 = GetTransformationMatrix(translate, rotate)
                 bxOrientMatrix1 = bxOrientMatrix2 * bxOrientMatrix1
                 oGeomHelper.SetActiveMatrix(New Matrix4X4)
-                boxes = oGeomHelper.CreateCylinder(OccurrenceConnection, DimJ.Value / 2, DimB.Value)
-                boxes.Transform(bxOrientMatrix1)
-                SimplePhysical.Outputs("Cylinder4") = boxes
+                shape = oGeomHelper.CreateCylinder(OccurrenceConnection, DimJ.Value / 2, DimB.Value)
+                shape.Transform(bxOrientMatrix1)
+                SimplePhysical.Outputs("Cylinder4") = shape
             End If
 
             ' Trapezoid
@@ -335,16 +335,16 @@ Public Class EBMB_L
             bxOrientMatrix1 = GetTransformationMatrix(translate, rotate)
             bxOrientMatrix1 = bxOrientMatrix2 * bxOrientMatrix1
             oGeomHelper.SetActiveMatrix(New Matrix4X4)
-            boxes = oGeomHelper.CreateTrapezoid(OccurrenceConnection, DimE.Value * 0.7, DimB.Value - (DimA.Value - DimB.Value), DimE.Value * 0.6, DimC.Value * 0.9, DimG.Value * 0.3, capped)
+            shape = oGeomHelper.CreateTrapezoid(OccurrenceConnection, DimE.Value * 0.7, DimB.Value - (DimA.Value - DimB.Value), DimE.Value * 0.6, DimC.Value * 0.9, DimG.Value * 0.3, capped)
             ' This fixed array is an axis swap with no translation. Both trapezoids use the same
             ' one, so edit them together.
-            boxes.Transform(bxOrientMatrix1 * New Matrix4X4(New Double() _
+            shape.Transform(bxOrientMatrix1 * New Matrix4X4(New Double() _
                 {0, 1, 0, 0, _
                  0, 0, 1, 0, _
                  1, 0, 0, 0, _
                  0, 0, 0, 1}, True) _
              )
-            SimplePhysical.Outputs("TruncatedRectangularPrism1") = boxes
+            SimplePhysical.Outputs("TruncatedRectangularPrism1") = shape
 
             ' 2
             capped = True
@@ -353,14 +353,14 @@ Public Class EBMB_L
             bxOrientMatrix1 = GetTransformationMatrix(translate, rotate)
             bxOrientMatrix1 = bxOrientMatrix2 * bxOrientMatrix1
             oGeomHelper.SetActiveMatrix(New Matrix4X4)
-            boxes = oGeomHelper.CreateTrapezoid(OccurrenceConnection, (DimF.Value - DimE.Value) / 2, DimC.Value * 0.05 / 2, (DimF.Value - DimE.Value) / 2, DimC.Value * 0.05, DimG.Value * 0.5 + DimC.Value * 0.05 / 2, capped)
-            boxes.Transform(bxOrientMatrix1 * New Matrix4X4(New Double() _
+            shape = oGeomHelper.CreateTrapezoid(OccurrenceConnection, (DimF.Value - DimE.Value) / 2, DimC.Value * 0.05 / 2, (DimF.Value - DimE.Value) / 2, DimC.Value * 0.05, DimG.Value * 0.5 + DimC.Value * 0.05 / 2, capped)
+            shape.Transform(bxOrientMatrix1 * New Matrix4X4(New Double() _
                 {0, 1, 0, 0, _
                  0, 0, 1, 0, _
                  1, 0, 0, 0, _
                  0, 0, 0, 1}, True) _
              )
-            SimplePhysical.Outputs("TruncatedRectangularPrism2") = boxes
+            SimplePhysical.Outputs("TruncatedRectangularPrism2") = shape
 
 
             ' Cap Mounting Hole 1
@@ -383,9 +383,9 @@ Public Class EBMB_L
                 points.Add(New Position(0, (DimA.Value - DimB.Value) * 3 / 2, DimG.Value * 0.1 / 2, False))
                 points.Add(New Position(0, -(DimA.Value - DimB.Value) * 3 / 2, DimG.Value * 0.1 / 2, False))
                 points.Add(New Position(0, -(DimA.Value - DimB.Value) * 3 / 2, -DimG.Value * 0.1 / 2, False))
-                boxes = New Projection3d(New LineString3d(points), New Vector(1, 0, 0), DimA.Value * 0.15 - (DimA.Value - DimB.Value), True)
-                boxes.Transform(bxOrientMatrix1)
-                SimplePhysical.Outputs("Mount1Box1") = boxes
+                shape = New Projection3d(New LineString3d(points), New Vector(1, 0, 0), DimA.Value * 0.15 - (DimA.Value - DimB.Value), True)
+                shape.Transform(bxOrientMatrix1)
+                SimplePhysical.Outputs("Mount1Box1") = shape
             End If
             ' 2
             If DimA.Value * 0.15 > 0 Then
@@ -403,9 +403,9 @@ Public Class EBMB_L
                 points.Add(New Position(0, (DimA.Value - DimB.Value) / 2, DimG.Value * 0.1 / 2, False))
                 points.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, DimG.Value * 0.1 / 2, False))
                 points.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, -DimG.Value * 0.1 / 2, False))
-                boxes = New Projection3d(New LineString3d(points), New Vector(1, 0, 0), DimA.Value * 0.15, True)
-                boxes.Transform(bxOrientMatrix1)
-                SimplePhysical.Outputs("Mount1Box2") = boxes
+                shape = New Projection3d(New LineString3d(points), New Vector(1, 0, 0), DimA.Value * 0.15, True)
+                shape.Transform(bxOrientMatrix1)
+                SimplePhysical.Outputs("Mount1Box2") = shape
             End If
             ' 3
             If DimA.Value * 0.15 > 0 Then
@@ -423,9 +423,9 @@ Public Class EBMB_L
                 points.Add(New Position(0, (DimA.Value - DimB.Value) / 2, DimG.Value * 0.1 / 2, False))
                 points.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, DimG.Value * 0.1 / 2, False))
                 points.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, -DimG.Value * 0.1 / 2, False))
-                boxes = New Projection3d(New LineString3d(points), New Vector(1, 0, 0), DimA.Value * 0.15, True)
-                boxes.Transform(bxOrientMatrix1)
-                SimplePhysical.Outputs("Mount1Box3") = boxes
+                shape = New Projection3d(New LineString3d(points), New Vector(1, 0, 0), DimA.Value * 0.15, True)
+                shape.Transform(bxOrientMatrix1)
+                SimplePhysical.Outputs("Mount1Box3") = shape
             End If
 
             ' Cap Mounting Hole 2
@@ -448,9 +448,9 @@ Public Class EBMB_L
                 points.Add(New Position(0, (DimA.Value - DimB.Value) * 3 / 2, DimG.Value * 0.1 / 2, False))
                 points.Add(New Position(0, -(DimA.Value - DimB.Value) * 3 / 2, DimG.Value * 0.1 / 2, False))
                 points.Add(New Position(0, -(DimA.Value - DimB.Value) * 3 / 2, -DimG.Value * 0.1 / 2, False))
-                boxes = New Projection3d(New LineString3d(points), New Vector(1, 0, 0), DimA.Value * 0.15 - (DimA.Value - DimB.Value), True)
-                boxes.Transform(bxOrientMatrix1)
-                SimplePhysical.Outputs("Mount2Box1") = boxes
+                shape = New Projection3d(New LineString3d(points), New Vector(1, 0, 0), DimA.Value * 0.15 - (DimA.Value - DimB.Value), True)
+                shape.Transform(bxOrientMatrix1)
+                SimplePhysical.Outputs("Mount2Box1") = shape
             End If
             ' 2
             If DimA.Value * 0.15 > 0 Then
@@ -466,9 +466,9 @@ Public Class EBMB_L
                 points.Add(New Position(0, (DimA.Value - DimB.Value) / 2, DimG.Value * 0.1 / 2, False))
                 points.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, DimG.Value * 0.1 / 2, False))
                 points.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, -DimG.Value * 0.1 / 2, False))
-                boxes = New Projection3d(New LineString3d(points), New Vector(1, 0, 0), DimA.Value * 0.15, True)
-                boxes.Transform(bxOrientMatrix1)
-                SimplePhysical.Outputs("Mount2Box2") = boxes
+                shape = New Projection3d(New LineString3d(points), New Vector(1, 0, 0), DimA.Value * 0.15, True)
+                shape.Transform(bxOrientMatrix1)
+                SimplePhysical.Outputs("Mount2Box2") = shape
             End If
             ' 3
             If DimA.Value * 0.15 > 0 Then
@@ -484,9 +484,9 @@ Public Class EBMB_L
                 points.Add(New Position(0, (DimA.Value - DimB.Value) / 2, DimG.Value * 0.1 / 2, False))
                 points.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, DimG.Value * 0.1 / 2, False))
                 points.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, -DimG.Value * 0.1 / 2, False))
-                boxes = New Projection3d(New LineString3d(points), New Vector(1, 0, 0), DimA.Value * 0.15, True)
-                boxes.Transform(bxOrientMatrix1)
-                SimplePhysical.Outputs("Mount2Box3") = boxes
+                shape = New Projection3d(New LineString3d(points), New Vector(1, 0, 0), DimA.Value * 0.15, True)
+                shape.Transform(bxOrientMatrix1)
+                SimplePhysical.Outputs("Mount2Box3") = shape
             End If
 
             ' Cap Mounting Hole 3
@@ -509,9 +509,9 @@ Public Class EBMB_L
                 points.Add(New Position(0, (DimA.Value - DimB.Value) * 3 / 2, DimG.Value * 0.1 / 2, False))
                 points.Add(New Position(0, -(DimA.Value - DimB.Value) * 3 / 2, DimG.Value * 0.1 / 2, False))
                 points.Add(New Position(0, -(DimA.Value - DimB.Value) * 3 / 2, -DimG.Value * 0.1 / 2, False))
-                boxes = New Projection3d(New LineString3d(points), New Vector(1, 0, 0), DimA.Value * 0.15 - (DimA.Value - DimB.Value), True)
-                boxes.Transform(bxOrientMatrix1)
-                SimplePhysical.Outputs("Mount3Box1") = boxes
+                shape = New Projection3d(New LineString3d(points), New Vector(1, 0, 0), DimA.Value * 0.15 - (DimA.Value - DimB.Value), True)
+                shape.Transform(bxOrientMatrix1)
+                SimplePhysical.Outputs("Mount3Box1") = shape
             End If
             ' 2
             If DimA.Value * 0.15 > 0 Then
@@ -527,9 +527,9 @@ Public Class EBMB_L
                 points.Add(New Position(0, (DimA.Value - DimB.Value) / 2, DimG.Value * 0.1 / 2, False))
                 points.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, DimG.Value * 0.1 / 2, False))
                 points.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, -DimG.Value * 0.1 / 2, False))
-                boxes = New Projection3d(New LineString3d(points), New Vector(1, 0, 0), DimA.Value * 0.15, True)
-                boxes.Transform(bxOrientMatrix1)
-                SimplePhysical.Outputs("Mount3Box2") = boxes
+                shape = New Projection3d(New LineString3d(points), New Vector(1, 0, 0), DimA.Value * 0.15, True)
+                shape.Transform(bxOrientMatrix1)
+                SimplePhysical.Outputs("Mount3Box2") = shape
             End If
             ' 3
             If DimA.Value * 0.15 > 0 Then
@@ -545,9 +545,9 @@ Public Class EBMB_L
                 points.Add(New Position(0, (DimA.Value - DimB.Value) / 2, DimG.Value * 0.1 / 2, False))
                 points.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, DimG.Value * 0.1 / 2, False))
                 points.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, -DimG.Value * 0.1 / 2, False))
-                boxes = New Projection3d(New LineString3d(points), New Vector(1, 0, 0), DimA.Value * 0.15, True)
-                boxes.Transform(bxOrientMatrix1)
-                SimplePhysical.Outputs("Mount3Box3") = boxes
+                shape = New Projection3d(New LineString3d(points), New Vector(1, 0, 0), DimA.Value * 0.15, True)
+                shape.Transform(bxOrientMatrix1)
+                SimplePhysical.Outputs("Mount3Box3") = shape
             End If
 
             ' Cap Mounting Hole 4
@@ -570,9 +570,9 @@ Public Class EBMB_L
                 points.Add(New Position(0, (DimA.Value - DimB.Value) * 3 / 2, DimG.Value * 0.1 / 2, False))
                 points.Add(New Position(0, -(DimA.Value - DimB.Value) * 3 / 2, DimG.Value * 0.1 / 2, False))
                 points.Add(New Position(0, -(DimA.Value - DimB.Value) * 3 / 2, -DimG.Value * 0.1 / 2, False))
-                boxes = New Projection3d(New LineString3d(points), New Vector(1, 0, 0), DimA.Value * 0.15 - (DimA.Value - DimB.Value), True)
-                boxes.Transform(bxOrientMatrix1)
-                SimplePhysical.Outputs("Mount4Box1") = boxes
+                shape = New Projection3d(New LineString3d(points), New Vector(1, 0, 0), DimA.Value * 0.15 - (DimA.Value - DimB.Value), True)
+                shape.Transform(bxOrientMatrix1)
+                SimplePhysical.Outputs("Mount4Box1") = shape
             End If
             ' 2
             If DimA.Value * 0.15 > 0 Then
@@ -588,9 +588,9 @@ Public Class EBMB_L
                 points.Add(New Position(0, (DimA.Value - DimB.Value) / 2, DimG.Value * 0.1 / 2, False))
                 points.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, DimG.Value * 0.1 / 2, False))
                 points.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, -DimG.Value * 0.1 / 2, False))
-                boxes = New Projection3d(New LineString3d(points), New Vector(1, 0, 0), DimA.Value * 0.15, True)
-                boxes.Transform(bxOrientMatrix1)
-                SimplePhysical.Outputs("Mount4Box2") = boxes
+                shape = New Projection3d(New LineString3d(points), New Vector(1, 0, 0), DimA.Value * 0.15, True)
+                shape.Transform(bxOrientMatrix1)
+                SimplePhysical.Outputs("Mount4Box2") = shape
             End If
             ' 3
             If DimA.Value * 0.15 > 0 Then
@@ -606,9 +606,9 @@ Public Class EBMB_L
                 points.Add(New Position(0, (DimA.Value - DimB.Value) / 2, DimG.Value * 0.1 / 2, False))
                 points.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, DimG.Value * 0.1 / 2, False))
                 points.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, -DimG.Value * 0.1 / 2, False))
-                boxes = New Projection3d(New LineString3d(points), New Vector(1, 0, 0), DimA.Value * 0.15, True)
-                boxes.Transform(bxOrientMatrix1)
-                SimplePhysical.Outputs("Mount4Box3") = boxes
+                shape = New Projection3d(New LineString3d(points), New Vector(1, 0, 0), DimA.Value * 0.15, True)
+                shape.Transform(bxOrientMatrix1)
+                SimplePhysical.Outputs("Mount4Box3") = shape
             End If
         Catch e As Exception
             Throw

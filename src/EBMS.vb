@@ -259,7 +259,7 @@ Imports Ingr.SP3D.Equipment.Middle.Services
             Dim outputGeometry As Geometry3d
 
             'Construct the geometry and set the Physical asepct outputs for backbox1
-            Dim backbox1positionList As Collection(Of Position)
+            Dim positionList As Collection(Of Position)
 
             translationVector = New Vector(0, 0, 0)
             rotationalVector = New Vector(0, 0, 0)
@@ -282,17 +282,17 @@ Imports Ingr.SP3D.Equipment.Middle.Services
                 ' from the Transform call that follows.
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4())
 
-                backbox1positionList = New Collection(Of Position)()
+                positionList = New Collection(Of Position)()
                 ' Closed outline in the YZ plane, 0.8E wide and 2B - A high, with the fifth point
                 ' repeating the first. With defaults it is 0.2566416 by 0.41275. Only M is tested,
                 ' so A at or above 2B collapses or flips this outline.
-                backbox1positionList.Add(New Position(0, -(DimE.Value * 0.8) / 2, -(DimB.Value - (DimA.Value - DimB.Value)) / 2, False))
-                backbox1positionList.Add(New Position(0, (DimE.Value * 0.8) / 2, -(DimB.Value - (DimA.Value - DimB.Value)) / 2, False))
-                backbox1positionList.Add(New Position(0, (DimE.Value * 0.8) / 2, (DimB.Value - (DimA.Value - DimB.Value)) / 2, False))
-                backbox1positionList.Add(New Position(0, -(DimE.Value * 0.8) / 2, (DimB.Value - (DimA.Value - DimB.Value)) / 2, False))
-                backbox1positionList.Add(New Position(0, -(DimE.Value * 0.8) / 2, -(DimB.Value - (DimA.Value - DimB.Value)) / 2, False))
+                positionList.Add(New Position(0, -(DimE.Value * 0.8) / 2, -(DimB.Value - (DimA.Value - DimB.Value)) / 2, False))
+                positionList.Add(New Position(0, (DimE.Value * 0.8) / 2, -(DimB.Value - (DimA.Value - DimB.Value)) / 2, False))
+                positionList.Add(New Position(0, (DimE.Value * 0.8) / 2, (DimB.Value - (DimA.Value - DimB.Value)) / 2, False))
+                positionList.Add(New Position(0, -(DimE.Value * 0.8) / 2, (DimB.Value - (DimA.Value - DimB.Value)) / 2, False))
+                positionList.Add(New Position(0, -(DimE.Value * 0.8) / 2, -(DimB.Value - (DimA.Value - DimB.Value)) / 2, False))
                 ' Extrusion length is 0.45M, which is 0.1171575 with defaults.
-                outputGeometry = New Projection3d(New LineString3d(backbox1positionList), New Vector(1, 0, 0), DimM.Value * 0.45, True)
+                outputGeometry = New Projection3d(New LineString3d(positionList), New Vector(1, 0, 0), DimM.Value * 0.45, True)
                 outputGeometry.Transform(localMatrix)
                 Me.SimplePhysical.Outputs("BackBox1") = outputGeometry
             End If
@@ -390,15 +390,15 @@ Imports Ingr.SP3D.Equipment.Middle.Services
                 localMatrix = bodyMatrix * localMatrix
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4())
 
-                backbox1positionList = New Collection(Of Position)()
+                positionList = New Collection(Of Position)()
                 ' Outline 0.25M by 0.15C; the half height C * 0.3 / 2 / 2 is 0.075C. The list name
                 ' is reused for every outline in this method.
-                backbox1positionList.Add(New Position(0, -(DimM.Value * 0.25) / 2, -(DimC.Value * 0.3 / 2) / 2, False))
-                backbox1positionList.Add(New Position(0, (DimM.Value * 0.25) / 2, -(DimC.Value * 0.3 / 2) / 2, False))
-                backbox1positionList.Add(New Position(0, (DimM.Value * 0.25) / 2, (DimC.Value * 0.3 / 2) / 2, False))
-                backbox1positionList.Add(New Position(0, -(DimM.Value * 0.25) / 2, (DimC.Value * 0.3 / 2) / 2, False))
-                backbox1positionList.Add(New Position(0, -(DimM.Value * 0.25) / 2, -(DimC.Value * 0.3 / 2) / 2, False))
-                outputGeometry = New Projection3d(New LineString3d(backbox1positionList), New Vector(1, 0, 0), DimM.Value * 0.2, True)
+                positionList.Add(New Position(0, -(DimM.Value * 0.25) / 2, -(DimC.Value * 0.3 / 2) / 2, False))
+                positionList.Add(New Position(0, (DimM.Value * 0.25) / 2, -(DimC.Value * 0.3 / 2) / 2, False))
+                positionList.Add(New Position(0, (DimM.Value * 0.25) / 2, (DimC.Value * 0.3 / 2) / 2, False))
+                positionList.Add(New Position(0, -(DimM.Value * 0.25) / 2, (DimC.Value * 0.3 / 2) / 2, False))
+                positionList.Add(New Position(0, -(DimM.Value * 0.25) / 2, -(DimC.Value * 0.3 / 2) / 2, False))
+                outputGeometry = New Projection3d(New LineString3d(positionList), New Vector(1, 0, 0), DimM.Value * 0.2, True)
                 outputGeometry.Transform(localMatrix)
                 Me.SimplePhysical.Outputs("HingeBox1") = outputGeometry
             End If
@@ -411,13 +411,13 @@ Imports Ingr.SP3D.Equipment.Middle.Services
                 localMatrix = bodyMatrix * localMatrix
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4())
 
-                backbox1positionList = New Collection(Of Position)()
-                backbox1positionList.Add(New Position(0, -(DimM.Value * 0.25) / 2, -(DimC.Value * 0.3 / 2) / 2, False))
-                backbox1positionList.Add(New Position(0, (DimM.Value * 0.25) / 2, -(DimC.Value * 0.3 / 2) / 2, False))
-                backbox1positionList.Add(New Position(0, (DimM.Value * 0.25) / 2, (DimC.Value * 0.3 / 2) / 2, False))
-                backbox1positionList.Add(New Position(0, -(DimM.Value * 0.25) / 2, (DimC.Value * 0.3 / 2) / 2, False))
-                backbox1positionList.Add(New Position(0, -(DimM.Value * 0.25) / 2, -(DimC.Value * 0.3 / 2) / 2, False))
-                outputGeometry = New Projection3d(New LineString3d(backbox1positionList), New Vector(1, 0, 0), DimM.Value * 0.2, True)
+                positionList = New Collection(Of Position)()
+                positionList.Add(New Position(0, -(DimM.Value * 0.25) / 2, -(DimC.Value * 0.3 / 2) / 2, False))
+                positionList.Add(New Position(0, (DimM.Value * 0.25) / 2, -(DimC.Value * 0.3 / 2) / 2, False))
+                positionList.Add(New Position(0, (DimM.Value * 0.25) / 2, (DimC.Value * 0.3 / 2) / 2, False))
+                positionList.Add(New Position(0, -(DimM.Value * 0.25) / 2, (DimC.Value * 0.3 / 2) / 2, False))
+                positionList.Add(New Position(0, -(DimM.Value * 0.25) / 2, -(DimC.Value * 0.3 / 2) / 2, False))
+                outputGeometry = New Projection3d(New LineString3d(positionList), New Vector(1, 0, 0), DimM.Value * 0.2, True)
                 outputGeometry.Transform(localMatrix)
                 Me.SimplePhysical.Outputs("HingeBox2") = outputGeometry
             End If
@@ -432,13 +432,13 @@ Imports Ingr.SP3D.Equipment.Middle.Services
                 localMatrix = bodyMatrix * localMatrix
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4())
 
-                backbox1positionList = New Collection(Of Position)()
-                backbox1positionList.Add(New Position(0, -DimE.Value / 2, -DimC.Value / 2, False))
-                backbox1positionList.Add(New Position(0, DimE.Value / 2, -DimC.Value / 2, False))
-                backbox1positionList.Add(New Position(0, DimE.Value / 2, DimC.Value / 2, False))
-                backbox1positionList.Add(New Position(0, -DimE.Value / 2, DimC.Value / 2, False))
-                backbox1positionList.Add(New Position(0, -DimE.Value / 2, -DimC.Value / 2, False))
-                outputGeometry = New Projection3d(New LineString3d(backbox1positionList), New Vector(1, 0, 0), DimM.Value * 0.2, True)
+                positionList = New Collection(Of Position)()
+                positionList.Add(New Position(0, -DimE.Value / 2, -DimC.Value / 2, False))
+                positionList.Add(New Position(0, DimE.Value / 2, -DimC.Value / 2, False))
+                positionList.Add(New Position(0, DimE.Value / 2, DimC.Value / 2, False))
+                positionList.Add(New Position(0, -DimE.Value / 2, DimC.Value / 2, False))
+                positionList.Add(New Position(0, -DimE.Value / 2, -DimC.Value / 2, False))
+                outputGeometry = New Projection3d(New LineString3d(positionList), New Vector(1, 0, 0), DimM.Value * 0.2, True)
                 outputGeometry.Transform(localMatrix)
                 Me.SimplePhysical.Outputs("MidBox1") = outputGeometry
             End If
@@ -463,18 +463,18 @@ Imports Ingr.SP3D.Equipment.Middle.Services
                 localMatrix = mount1BodyMatrix * localMatrix
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4())
 
-                backbox1positionList = New Collection(Of Position)()
+                positionList = New Collection(Of Position)()
                 ' Outline 3(A - B) wide in y and 0.05M thick, which is 0.0762 by 0.0130175 with
                 ' defaults.
-                backbox1positionList.Add(New Position(0, -((DimA.Value - DimB.Value) * 3) / 2, -(DimM.Value * 0.05) / 2, False))
-                backbox1positionList.Add(New Position(0, ((DimA.Value - DimB.Value) * 3) / 2, -(DimM.Value * 0.05) / 2, False))
-                backbox1positionList.Add(New Position(0, ((DimA.Value - DimB.Value) * 3) / 2, (DimM.Value * 0.05) / 2, False))
-                backbox1positionList.Add(New Position(0, -((DimA.Value - DimB.Value) * 3) / 2, (DimM.Value * 0.05) / 2, False))
-                backbox1positionList.Add(New Position(0, -((DimA.Value - DimB.Value) * 3) / 2, -(DimM.Value * 0.05) / 2, False))
+                positionList.Add(New Position(0, -((DimA.Value - DimB.Value) * 3) / 2, -(DimM.Value * 0.05) / 2, False))
+                positionList.Add(New Position(0, ((DimA.Value - DimB.Value) * 3) / 2, -(DimM.Value * 0.05) / 2, False))
+                positionList.Add(New Position(0, ((DimA.Value - DimB.Value) * 3) / 2, (DimM.Value * 0.05) / 2, False))
+                positionList.Add(New Position(0, -((DimA.Value - DimB.Value) * 3) / 2, (DimM.Value * 0.05) / 2, False))
+                positionList.Add(New Position(0, -((DimA.Value - DimB.Value) * 3) / 2, -(DimM.Value * 0.05) / 2, False))
                 ' Box1 starts (A - B) nearer the centre than boxes 2 and 3 and is (A - B) shorter,
                 ' so all three end at z = 0.35A. With defaults that is 0.206375 - 0.0441325 =
                 ' 0.231775 - 0.0695325 = 0.1622425.
-                outputGeometry = New Projection3d(New LineString3d(backbox1positionList), New Vector(1, 0, 0), DimA.Value * 0.15 - (DimA.Value - DimB.Value), True)
+                outputGeometry = New Projection3d(New LineString3d(positionList), New Vector(1, 0, 0), DimA.Value * 0.15 - (DimA.Value - DimB.Value), True)
                 outputGeometry.Transform(localMatrix)
                 Me.SimplePhysical.Outputs("Mount1Box1") = outputGeometry
             End If
@@ -491,13 +491,13 @@ Imports Ingr.SP3D.Equipment.Middle.Services
                 localMatrix = mount1BodyMatrix * localMatrix
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4())
 
-                backbox1positionList = New Collection(Of Position)()
-                backbox1positionList.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, -(DimM.Value * 0.05) / 2, False))
-                backbox1positionList.Add(New Position(0, (DimA.Value - DimB.Value) / 2, -(DimM.Value * 0.05) / 2, False))
-                backbox1positionList.Add(New Position(0, (DimA.Value - DimB.Value) / 2, (DimM.Value * 0.05) / 2, False))
-                backbox1positionList.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, (DimM.Value * 0.05) / 2, False))
-                backbox1positionList.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, -(DimM.Value * 0.05) / 2, False))
-                outputGeometry = New Projection3d(New LineString3d(backbox1positionList), New Vector(1, 0, 0), DimA.Value * 0.15, True)
+                positionList = New Collection(Of Position)()
+                positionList.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, -(DimM.Value * 0.05) / 2, False))
+                positionList.Add(New Position(0, (DimA.Value - DimB.Value) / 2, -(DimM.Value * 0.05) / 2, False))
+                positionList.Add(New Position(0, (DimA.Value - DimB.Value) / 2, (DimM.Value * 0.05) / 2, False))
+                positionList.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, (DimM.Value * 0.05) / 2, False))
+                positionList.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, -(DimM.Value * 0.05) / 2, False))
+                outputGeometry = New Projection3d(New LineString3d(positionList), New Vector(1, 0, 0), DimA.Value * 0.15, True)
                 outputGeometry.Transform(localMatrix)
                 Me.SimplePhysical.Outputs("Mount1Box2") = outputGeometry
             End If
@@ -510,13 +510,13 @@ Imports Ingr.SP3D.Equipment.Middle.Services
                 localMatrix = mount1BodyMatrix * localMatrix
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4())
 
-                backbox1positionList = New Collection(Of Position)()
-                backbox1positionList.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, -(DimM.Value * 0.05) / 2, False))
-                backbox1positionList.Add(New Position(0, (DimA.Value - DimB.Value) / 2, -(DimM.Value * 0.05) / 2, False))
-                backbox1positionList.Add(New Position(0, (DimA.Value - DimB.Value) / 2, (DimM.Value * 0.05) / 2, False))
-                backbox1positionList.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, (DimM.Value * 0.05) / 2, False))
-                backbox1positionList.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, -(DimM.Value * 0.05) / 2, False))
-                outputGeometry = New Projection3d(New LineString3d(backbox1positionList), New Vector(1, 0, 0), DimA.Value * 0.15, True)
+                positionList = New Collection(Of Position)()
+                positionList.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, -(DimM.Value * 0.05) / 2, False))
+                positionList.Add(New Position(0, (DimA.Value - DimB.Value) / 2, -(DimM.Value * 0.05) / 2, False))
+                positionList.Add(New Position(0, (DimA.Value - DimB.Value) / 2, (DimM.Value * 0.05) / 2, False))
+                positionList.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, (DimM.Value * 0.05) / 2, False))
+                positionList.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, -(DimM.Value * 0.05) / 2, False))
+                outputGeometry = New Projection3d(New LineString3d(positionList), New Vector(1, 0, 0), DimA.Value * 0.15, True)
                 outputGeometry.Transform(localMatrix)
                 Me.SimplePhysical.Outputs("Mount1Box3") = outputGeometry
             End If
@@ -534,13 +534,13 @@ Imports Ingr.SP3D.Equipment.Middle.Services
                 localMatrix = mount2BodyMatrix * localMatrix
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4())
 
-                backbox1positionList = New Collection(Of Position)()
-                backbox1positionList.Add(New Position(0, -((DimA.Value - DimB.Value) * 3) / 2, -(DimM.Value * 0.05) / 2, False))
-                backbox1positionList.Add(New Position(0, ((DimA.Value - DimB.Value) * 3) / 2, -(DimM.Value * 0.05) / 2, False))
-                backbox1positionList.Add(New Position(0, ((DimA.Value - DimB.Value) * 3) / 2, (DimM.Value * 0.05) / 2, False))
-                backbox1positionList.Add(New Position(0, -((DimA.Value - DimB.Value) * 3) / 2, (DimM.Value * 0.05) / 2, False))
-                backbox1positionList.Add(New Position(0, -((DimA.Value - DimB.Value) * 3) / 2, -(DimM.Value * 0.05) / 2, False))
-                outputGeometry = New Projection3d(New LineString3d(backbox1positionList), New Vector(1, 0, 0), DimA.Value * 0.15 - (DimA.Value - DimB.Value), True)
+                positionList = New Collection(Of Position)()
+                positionList.Add(New Position(0, -((DimA.Value - DimB.Value) * 3) / 2, -(DimM.Value * 0.05) / 2, False))
+                positionList.Add(New Position(0, ((DimA.Value - DimB.Value) * 3) / 2, -(DimM.Value * 0.05) / 2, False))
+                positionList.Add(New Position(0, ((DimA.Value - DimB.Value) * 3) / 2, (DimM.Value * 0.05) / 2, False))
+                positionList.Add(New Position(0, -((DimA.Value - DimB.Value) * 3) / 2, (DimM.Value * 0.05) / 2, False))
+                positionList.Add(New Position(0, -((DimA.Value - DimB.Value) * 3) / 2, -(DimM.Value * 0.05) / 2, False))
+                outputGeometry = New Projection3d(New LineString3d(positionList), New Vector(1, 0, 0), DimA.Value * 0.15 - (DimA.Value - DimB.Value), True)
                 outputGeometry.Transform(localMatrix)
                 Me.SimplePhysical.Outputs("Mount2Box1") = outputGeometry
             End If
@@ -553,13 +553,13 @@ Imports Ingr.SP3D.Equipment.Middle.Services
                 localMatrix = mount2BodyMatrix * localMatrix
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4())
 
-                backbox1positionList = New Collection(Of Position)()
-                backbox1positionList.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, -(DimM.Value * 0.05) / 2, False))
-                backbox1positionList.Add(New Position(0, (DimA.Value - DimB.Value) / 2, -(DimM.Value * 0.05) / 2, False))
-                backbox1positionList.Add(New Position(0, (DimA.Value - DimB.Value) / 2, (DimM.Value * 0.05) / 2, False))
-                backbox1positionList.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, (DimM.Value * 0.05) / 2, False))
-                backbox1positionList.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, -(DimM.Value * 0.05) / 2, False))
-                outputGeometry = New Projection3d(New LineString3d(backbox1positionList), New Vector(1, 0, 0), DimA.Value * 0.15, True)
+                positionList = New Collection(Of Position)()
+                positionList.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, -(DimM.Value * 0.05) / 2, False))
+                positionList.Add(New Position(0, (DimA.Value - DimB.Value) / 2, -(DimM.Value * 0.05) / 2, False))
+                positionList.Add(New Position(0, (DimA.Value - DimB.Value) / 2, (DimM.Value * 0.05) / 2, False))
+                positionList.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, (DimM.Value * 0.05) / 2, False))
+                positionList.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, -(DimM.Value * 0.05) / 2, False))
+                outputGeometry = New Projection3d(New LineString3d(positionList), New Vector(1, 0, 0), DimA.Value * 0.15, True)
                 outputGeometry.Transform(localMatrix)
                 Me.SimplePhysical.Outputs("Mount2Box2") = outputGeometry
             End If
@@ -572,13 +572,13 @@ Imports Ingr.SP3D.Equipment.Middle.Services
                 localMatrix = mount2BodyMatrix * localMatrix
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4())
 
-                backbox1positionList = New Collection(Of Position)()
-                backbox1positionList.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, -(DimM.Value * 0.05) / 2, False))
-                backbox1positionList.Add(New Position(0, (DimA.Value - DimB.Value) / 2, -(DimM.Value * 0.05) / 2, False))
-                backbox1positionList.Add(New Position(0, (DimA.Value - DimB.Value) / 2, (DimM.Value * 0.05) / 2, False))
-                backbox1positionList.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, (DimM.Value * 0.05) / 2, False))
-                backbox1positionList.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, -(DimM.Value * 0.05) / 2, False))
-                outputGeometry = New Projection3d(New LineString3d(backbox1positionList), New Vector(1, 0, 0), DimA.Value * 0.15, True)
+                positionList = New Collection(Of Position)()
+                positionList.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, -(DimM.Value * 0.05) / 2, False))
+                positionList.Add(New Position(0, (DimA.Value - DimB.Value) / 2, -(DimM.Value * 0.05) / 2, False))
+                positionList.Add(New Position(0, (DimA.Value - DimB.Value) / 2, (DimM.Value * 0.05) / 2, False))
+                positionList.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, (DimM.Value * 0.05) / 2, False))
+                positionList.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, -(DimM.Value * 0.05) / 2, False))
+                outputGeometry = New Projection3d(New LineString3d(positionList), New Vector(1, 0, 0), DimA.Value * 0.15, True)
                 outputGeometry.Transform(localMatrix)
                 Me.SimplePhysical.Outputs("Mount2Box3") = outputGeometry
             End If
@@ -598,13 +598,13 @@ Imports Ingr.SP3D.Equipment.Middle.Services
                 localMatrix = mount3BodyMatrix * localMatrix
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4())
 
-                backbox1positionList = New Collection(Of Position)()
-                backbox1positionList.Add(New Position(0, -((DimA.Value - DimB.Value) * 3) / 2, -(DimM.Value * 0.05) / 2, False))
-                backbox1positionList.Add(New Position(0, ((DimA.Value - DimB.Value) * 3) / 2, -(DimM.Value * 0.05) / 2, False))
-                backbox1positionList.Add(New Position(0, ((DimA.Value - DimB.Value) * 3) / 2, (DimM.Value * 0.05) / 2, False))
-                backbox1positionList.Add(New Position(0, -((DimA.Value - DimB.Value) * 3) / 2, (DimM.Value * 0.05) / 2, False))
-                backbox1positionList.Add(New Position(0, -((DimA.Value - DimB.Value) * 3) / 2, -(DimM.Value * 0.05) / 2, False))
-                outputGeometry = New Projection3d(New LineString3d(backbox1positionList), New Vector(1, 0, 0), DimA.Value * 0.15 - (DimA.Value - DimB.Value), True)
+                positionList = New Collection(Of Position)()
+                positionList.Add(New Position(0, -((DimA.Value - DimB.Value) * 3) / 2, -(DimM.Value * 0.05) / 2, False))
+                positionList.Add(New Position(0, ((DimA.Value - DimB.Value) * 3) / 2, -(DimM.Value * 0.05) / 2, False))
+                positionList.Add(New Position(0, ((DimA.Value - DimB.Value) * 3) / 2, (DimM.Value * 0.05) / 2, False))
+                positionList.Add(New Position(0, -((DimA.Value - DimB.Value) * 3) / 2, (DimM.Value * 0.05) / 2, False))
+                positionList.Add(New Position(0, -((DimA.Value - DimB.Value) * 3) / 2, -(DimM.Value * 0.05) / 2, False))
+                outputGeometry = New Projection3d(New LineString3d(positionList), New Vector(1, 0, 0), DimA.Value * 0.15 - (DimA.Value - DimB.Value), True)
                 outputGeometry.Transform(localMatrix)
                 Me.SimplePhysical.Outputs("Mount3Box1") = outputGeometry
             End If
@@ -617,13 +617,13 @@ Imports Ingr.SP3D.Equipment.Middle.Services
                 localMatrix = mount3BodyMatrix * localMatrix
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4())
 
-                backbox1positionList = New Collection(Of Position)()
-                backbox1positionList.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, -(DimM.Value * 0.05) / 2, False))
-                backbox1positionList.Add(New Position(0, (DimA.Value - DimB.Value) / 2, -(DimM.Value * 0.05) / 2, False))
-                backbox1positionList.Add(New Position(0, (DimA.Value - DimB.Value) / 2, (DimM.Value * 0.05) / 2, False))
-                backbox1positionList.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, (DimM.Value * 0.05) / 2, False))
-                backbox1positionList.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, -(DimM.Value * 0.05) / 2, False))
-                outputGeometry = New Projection3d(New LineString3d(backbox1positionList), New Vector(1, 0, 0), DimA.Value * 0.15, True)
+                positionList = New Collection(Of Position)()
+                positionList.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, -(DimM.Value * 0.05) / 2, False))
+                positionList.Add(New Position(0, (DimA.Value - DimB.Value) / 2, -(DimM.Value * 0.05) / 2, False))
+                positionList.Add(New Position(0, (DimA.Value - DimB.Value) / 2, (DimM.Value * 0.05) / 2, False))
+                positionList.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, (DimM.Value * 0.05) / 2, False))
+                positionList.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, -(DimM.Value * 0.05) / 2, False))
+                outputGeometry = New Projection3d(New LineString3d(positionList), New Vector(1, 0, 0), DimA.Value * 0.15, True)
                 outputGeometry.Transform(localMatrix)
                 Me.SimplePhysical.Outputs("Mount3Box2") = outputGeometry
             End If
@@ -636,13 +636,13 @@ Imports Ingr.SP3D.Equipment.Middle.Services
                 localMatrix = mount3BodyMatrix * localMatrix
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4())
 
-                backbox1positionList = New Collection(Of Position)()
-                backbox1positionList.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, -(DimM.Value * 0.05) / 2, False))
-                backbox1positionList.Add(New Position(0, (DimA.Value - DimB.Value) / 2, -(DimM.Value * 0.05) / 2, False))
-                backbox1positionList.Add(New Position(0, (DimA.Value - DimB.Value) / 2, (DimM.Value * 0.05) / 2, False))
-                backbox1positionList.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, (DimM.Value * 0.05) / 2, False))
-                backbox1positionList.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, -(DimM.Value * 0.05) / 2, False))
-                outputGeometry = New Projection3d(New LineString3d(backbox1positionList), New Vector(1, 0, 0), DimA.Value * 0.15, True)
+                positionList = New Collection(Of Position)()
+                positionList.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, -(DimM.Value * 0.05) / 2, False))
+                positionList.Add(New Position(0, (DimA.Value - DimB.Value) / 2, -(DimM.Value * 0.05) / 2, False))
+                positionList.Add(New Position(0, (DimA.Value - DimB.Value) / 2, (DimM.Value * 0.05) / 2, False))
+                positionList.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, (DimM.Value * 0.05) / 2, False))
+                positionList.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, -(DimM.Value * 0.05) / 2, False))
+                outputGeometry = New Projection3d(New LineString3d(positionList), New Vector(1, 0, 0), DimA.Value * 0.15, True)
                 outputGeometry.Transform(localMatrix)
                 Me.SimplePhysical.Outputs("Mount3Box3") = outputGeometry
             End If
@@ -660,13 +660,13 @@ Imports Ingr.SP3D.Equipment.Middle.Services
                 localMatrix = mount4BodyMatrix * localMatrix
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4())
 
-                backbox1positionList = New Collection(Of Position)()
-                backbox1positionList.Add(New Position(0, -((DimA.Value - DimB.Value) * 3) / 2, -(DimM.Value * 0.05) / 2, False))
-                backbox1positionList.Add(New Position(0, ((DimA.Value - DimB.Value) * 3) / 2, -(DimM.Value * 0.05) / 2, False))
-                backbox1positionList.Add(New Position(0, ((DimA.Value - DimB.Value) * 3) / 2, (DimM.Value * 0.05) / 2, False))
-                backbox1positionList.Add(New Position(0, -((DimA.Value - DimB.Value) * 3) / 2, (DimM.Value * 0.05) / 2, False))
-                backbox1positionList.Add(New Position(0, -((DimA.Value - DimB.Value) * 3) / 2, -(DimM.Value * 0.05) / 2, False))
-                outputGeometry = New Projection3d(New LineString3d(backbox1positionList), New Vector(1, 0, 0), DimA.Value * 0.15 - (DimA.Value - DimB.Value), True)
+                positionList = New Collection(Of Position)()
+                positionList.Add(New Position(0, -((DimA.Value - DimB.Value) * 3) / 2, -(DimM.Value * 0.05) / 2, False))
+                positionList.Add(New Position(0, ((DimA.Value - DimB.Value) * 3) / 2, -(DimM.Value * 0.05) / 2, False))
+                positionList.Add(New Position(0, ((DimA.Value - DimB.Value) * 3) / 2, (DimM.Value * 0.05) / 2, False))
+                positionList.Add(New Position(0, -((DimA.Value - DimB.Value) * 3) / 2, (DimM.Value * 0.05) / 2, False))
+                positionList.Add(New Position(0, -((DimA.Value - DimB.Value) * 3) / 2, -(DimM.Value * 0.05) / 2, False))
+                outputGeometry = New Projection3d(New LineString3d(positionList), New Vector(1, 0, 0), DimA.Value * 0.15 - (DimA.Value - DimB.Value), True)
                 outputGeometry.Transform(localMatrix)
                 Me.SimplePhysical.Outputs("Mount4Box1") = outputGeometry
             End If
@@ -679,13 +679,13 @@ Imports Ingr.SP3D.Equipment.Middle.Services
                 localMatrix = mount4BodyMatrix * localMatrix
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4())
 
-                backbox1positionList = New Collection(Of Position)()
-                backbox1positionList.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, -(DimM.Value * 0.05) / 2, False))
-                backbox1positionList.Add(New Position(0, (DimA.Value - DimB.Value) / 2, -(DimM.Value * 0.05) / 2, False))
-                backbox1positionList.Add(New Position(0, (DimA.Value - DimB.Value) / 2, (DimM.Value * 0.05) / 2, False))
-                backbox1positionList.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, (DimM.Value * 0.05) / 2, False))
-                backbox1positionList.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, -(DimM.Value * 0.05) / 2, False))
-                outputGeometry = New Projection3d(New LineString3d(backbox1positionList), New Vector(1, 0, 0), DimA.Value * 0.15, True)
+                positionList = New Collection(Of Position)()
+                positionList.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, -(DimM.Value * 0.05) / 2, False))
+                positionList.Add(New Position(0, (DimA.Value - DimB.Value) / 2, -(DimM.Value * 0.05) / 2, False))
+                positionList.Add(New Position(0, (DimA.Value - DimB.Value) / 2, (DimM.Value * 0.05) / 2, False))
+                positionList.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, (DimM.Value * 0.05) / 2, False))
+                positionList.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, -(DimM.Value * 0.05) / 2, False))
+                outputGeometry = New Projection3d(New LineString3d(positionList), New Vector(1, 0, 0), DimA.Value * 0.15, True)
                 outputGeometry.Transform(localMatrix)
                 Me.SimplePhysical.Outputs("Mount4Box2") = outputGeometry
             End If
@@ -698,13 +698,13 @@ Imports Ingr.SP3D.Equipment.Middle.Services
                 localMatrix = mount4BodyMatrix * localMatrix
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4())
 
-                backbox1positionList = New Collection(Of Position)()
-                backbox1positionList.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, -(DimM.Value * 0.05) / 2, False))
-                backbox1positionList.Add(New Position(0, (DimA.Value - DimB.Value) / 2, -(DimM.Value * 0.05) / 2, False))
-                backbox1positionList.Add(New Position(0, (DimA.Value - DimB.Value) / 2, (DimM.Value * 0.05) / 2, False))
-                backbox1positionList.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, (DimM.Value * 0.05) / 2, False))
-                backbox1positionList.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, -(DimM.Value * 0.05) / 2, False))
-                outputGeometry = New Projection3d(New LineString3d(backbox1positionList), New Vector(1, 0, 0), DimA.Value * 0.15, True)
+                positionList = New Collection(Of Position)()
+                positionList.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, -(DimM.Value * 0.05) / 2, False))
+                positionList.Add(New Position(0, (DimA.Value - DimB.Value) / 2, -(DimM.Value * 0.05) / 2, False))
+                positionList.Add(New Position(0, (DimA.Value - DimB.Value) / 2, (DimM.Value * 0.05) / 2, False))
+                positionList.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, (DimM.Value * 0.05) / 2, False))
+                positionList.Add(New Position(0, -(DimA.Value - DimB.Value) / 2, -(DimM.Value * 0.05) / 2, False))
+                outputGeometry = New Projection3d(New LineString3d(positionList), New Vector(1, 0, 0), DimA.Value * 0.15, True)
                 outputGeometry.Transform(localMatrix)
                 Me.SimplePhysical.Outputs("Mount4Box3") = outputGeometry
             End If
@@ -727,13 +727,13 @@ Imports Ingr.SP3D.Equipment.Middle.Services
                 localMatrix = sideMountBodyMatrix * localMatrix
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4())
 
-                backbox1positionList = New Collection(Of Position)()
-                backbox1positionList.Add(New Position(0, -(DimM.Value * 0.05) / 2, -(DimC.Value * 0.1) / 2, False))
-                backbox1positionList.Add(New Position(0, (DimM.Value * 0.05) / 2, -(DimC.Value * 0.1) / 2, False))
-                backbox1positionList.Add(New Position(0, (DimM.Value * 0.05) / 2, (DimC.Value * 0.1) / 2, False))
-                backbox1positionList.Add(New Position(0, -(DimM.Value * 0.05) / 2, (DimC.Value * 0.1) / 2, False))
-                backbox1positionList.Add(New Position(0, -(DimM.Value * 0.05) / 2, -(DimC.Value * 0.1) / 2, False))
-                outputGeometry = New Projection3d(New LineString3d(backbox1positionList), New Vector(1, 0, 0), DimE.Value * 0.2, True)
+                positionList = New Collection(Of Position)()
+                positionList.Add(New Position(0, -(DimM.Value * 0.05) / 2, -(DimC.Value * 0.1) / 2, False))
+                positionList.Add(New Position(0, (DimM.Value * 0.05) / 2, -(DimC.Value * 0.1) / 2, False))
+                positionList.Add(New Position(0, (DimM.Value * 0.05) / 2, (DimC.Value * 0.1) / 2, False))
+                positionList.Add(New Position(0, -(DimM.Value * 0.05) / 2, (DimC.Value * 0.1) / 2, False))
+                positionList.Add(New Position(0, -(DimM.Value * 0.05) / 2, -(DimC.Value * 0.1) / 2, False))
+                outputGeometry = New Projection3d(New LineString3d(positionList), New Vector(1, 0, 0), DimE.Value * 0.2, True)
                 outputGeometry.Transform(localMatrix)
                 Me.SimplePhysical.Outputs("SideMountBox1") = outputGeometry
             End If
@@ -746,13 +746,13 @@ Imports Ingr.SP3D.Equipment.Middle.Services
                 localMatrix = sideMountBodyMatrix * localMatrix
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4())
 
-                backbox1positionList = New Collection(Of Position)()
-                backbox1positionList.Add(New Position(0, -(DimM.Value * 0.05) / 2, -(DimC.Value * 0.1) / 2, False))
-                backbox1positionList.Add(New Position(0, (DimM.Value * 0.05) / 2, -(DimC.Value * 0.1) / 2, False))
-                backbox1positionList.Add(New Position(0, (DimM.Value * 0.05) / 2, (DimC.Value * 0.1) / 2, False))
-                backbox1positionList.Add(New Position(0, -(DimM.Value * 0.05) / 2, (DimC.Value * 0.1) / 2, False))
-                backbox1positionList.Add(New Position(0, -(DimM.Value * 0.05) / 2, -(DimC.Value * 0.1) / 2, False))
-                outputGeometry = New Projection3d(New LineString3d(backbox1positionList), New Vector(1, 0, 0), DimE.Value * 0.2, True)
+                positionList = New Collection(Of Position)()
+                positionList.Add(New Position(0, -(DimM.Value * 0.05) / 2, -(DimC.Value * 0.1) / 2, False))
+                positionList.Add(New Position(0, (DimM.Value * 0.05) / 2, -(DimC.Value * 0.1) / 2, False))
+                positionList.Add(New Position(0, (DimM.Value * 0.05) / 2, (DimC.Value * 0.1) / 2, False))
+                positionList.Add(New Position(0, -(DimM.Value * 0.05) / 2, (DimC.Value * 0.1) / 2, False))
+                positionList.Add(New Position(0, -(DimM.Value * 0.05) / 2, -(DimC.Value * 0.1) / 2, False))
+                outputGeometry = New Projection3d(New LineString3d(positionList), New Vector(1, 0, 0), DimE.Value * 0.2, True)
                 outputGeometry.Transform(localMatrix)
                 Me.SimplePhysical.Outputs("SideMountBox2") = outputGeometry
             End If

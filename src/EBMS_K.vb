@@ -1025,11 +1025,11 @@ Public Class EBMS_K
 
     'Evaluate DatumPoint1
     Private Sub EvaluateDatumPoint1(ByVal businessObject As BusinessObject)
-        Dim currentPort As GenericShape = DirectCast(businessObject, GenericShape)
+        Dim currentDatum As GenericShape = DirectCast(businessObject, GenericShape)
         Dim Centerpos As Position = New Position(0, 0, 0)
         ' Each evaluation pins the datum back to the parent origin. A user-controlled datum is
         ' not evaluated and keeps its own position.
-        SetChildPositonRelativeToParent(currentPort, Centerpos)
+        SetChildPositonRelativeToParent(currentDatum, Centerpos)
     End Sub
 #End Region
 

@@ -1095,12 +1095,12 @@ Public Class EBMXD : Inherits EquipmentAssemblyDefinition : Implements ICustomWe
         ' the equipment's position and orientation. Origin then becomes the port location and
         ' XAxis the port normal. The CType is needed because GetTransformationMatrix returns
         ' Object.
-        Dim cabelPortMatrix As Matrix4X4 = _equipment.Matrix * CType(GetTransformationMatrix(translationControlConduit, rotationControlConduit), Matrix4X4)
-        cablePort.Location = cabelPortMatrix.Origin
+        Dim cablePortMatrix As Matrix4X4 = _equipment.Matrix * CType(GetTransformationMatrix(translationControlConduit, rotationControlConduit), Matrix4X4)
+        cablePort.Location = cablePortMatrix.Origin
         ' With the PI/2 pitch, the local X axis is (0,0,-1) before the equipment transform is
         ' applied. All six ports share this rotation, so they all get the same normal direction,
         ' whichever end they sit at.
-        cablePort.NormalVector = cabelPortMatrix.XAxis
+        cablePort.NormalVector = cablePortMatrix.XAxis
     End Sub
 
     Private Function CreateCablePort2() As BusinessObject
@@ -1118,9 +1118,9 @@ Public Class EBMXD : Inherits EquipmentAssemblyDefinition : Implements ICustomWe
         'Also set location and normal vector, as it is used in Cable Tray, JB, Trace path.
         Dim translationControlConduit As Vector = New Vector(-DimK.Value, DimJ.Value, DimE.Value / 2.0)
         Dim rotationControlConduit As Vector = New Vector(0, Math.PI / 2, 0)
-        Dim cabelPortMatrix As Matrix4X4 = _equipment.Matrix * CType(GetTransformationMatrix(translationControlConduit, rotationControlConduit), Matrix4X4)
-        cablePort.Location = cabelPortMatrix.Origin
-        cablePort.NormalVector = cabelPortMatrix.XAxis
+        Dim cablePortMatrix As Matrix4X4 = _equipment.Matrix * CType(GetTransformationMatrix(translationControlConduit, rotationControlConduit), Matrix4X4)
+        cablePort.Location = cablePortMatrix.Origin
+        cablePort.NormalVector = cablePortMatrix.XAxis
     End Sub
 
     Private Function CreateCablePort3() As BusinessObject
@@ -1138,9 +1138,9 @@ Public Class EBMXD : Inherits EquipmentAssemblyDefinition : Implements ICustomWe
         'Also set location and normal vector, as it is used in Cable Tray, JB, Trace path.
         Dim translationControlConduit As Vector = New Vector(-DimK.Value - DimK.Value / 3.0, -DimJ.Value, DimE.Value / 2.0)
         Dim rotationControlConduit As Vector = New Vector(0, Math.PI / 2, 0)
-        Dim cabelPortMatrix As Matrix4X4 = _equipment.Matrix * CType(GetTransformationMatrix(translationControlConduit, rotationControlConduit), Matrix4X4)
-        cablePort.Location = cabelPortMatrix.Origin
-        cablePort.NormalVector = cabelPortMatrix.XAxis
+        Dim cablePortMatrix As Matrix4X4 = _equipment.Matrix * CType(GetTransformationMatrix(translationControlConduit, rotationControlConduit), Matrix4X4)
+        cablePort.Location = cablePortMatrix.Origin
+        cablePort.NormalVector = cablePortMatrix.XAxis
     End Sub
 
     Private Function CreateCablePort4() As BusinessObject
@@ -1162,9 +1162,9 @@ Public Class EBMXD : Inherits EquipmentAssemblyDefinition : Implements ICustomWe
         ' Ports 4-6 repeat the X/Y offsets of ports 1-3 at z = -E/2 instead of +E/2. Only the sign
         ' of the Z offset differs.
         Dim rotationControlConduit As Vector = New Vector(0, Math.PI / 2, 0)
-        Dim cabelPortMatrix As Matrix4X4 = _equipment.Matrix * CType(GetTransformationMatrix(translationControlConduit, rotationControlConduit), Matrix4X4)
-        cablePort.Location = cabelPortMatrix.Origin
-        cablePort.NormalVector = cabelPortMatrix.XAxis
+        Dim cablePortMatrix As Matrix4X4 = _equipment.Matrix * CType(GetTransformationMatrix(translationControlConduit, rotationControlConduit), Matrix4X4)
+        cablePort.Location = cablePortMatrix.Origin
+        cablePort.NormalVector = cablePortMatrix.XAxis
     End Sub
 
     Private Function CreateCablePort5() As BusinessObject
@@ -1182,9 +1182,9 @@ Public Class EBMXD : Inherits EquipmentAssemblyDefinition : Implements ICustomWe
         'Also set location and normal vector, as it is used in Cable Tray, JB, Trace path.
         Dim translationControlConduit As Vector = New Vector(-DimK.Value, DimJ.Value, -DimE.Value / 2.0)
         Dim rotationControlConduit As Vector = New Vector(0, Math.PI / 2, 0)
-        Dim cabelPortMatrix As Matrix4X4 = _equipment.Matrix * CType(GetTransformationMatrix(translationControlConduit, rotationControlConduit), Matrix4X4)
-        cablePort.Location = cabelPortMatrix.Origin
-        cablePort.NormalVector = cabelPortMatrix.XAxis
+        Dim cablePortMatrix As Matrix4X4 = _equipment.Matrix * CType(GetTransformationMatrix(translationControlConduit, rotationControlConduit), Matrix4X4)
+        cablePort.Location = cablePortMatrix.Origin
+        cablePort.NormalVector = cablePortMatrix.XAxis
     End Sub
 
     Private Function CreateCablePort6() As BusinessObject
@@ -1202,9 +1202,9 @@ Public Class EBMXD : Inherits EquipmentAssemblyDefinition : Implements ICustomWe
         'Also set location and normal vector, as it is used in Cable Tray, JB, Trace path.
         Dim translationControlConduit As Vector = New Vector(-DimK.Value - DimK.Value / 3.0, -DimJ.Value, -DimE.Value / 2.0)
         Dim rotationControlConduit As Vector = New Vector(0, Math.PI / 2, 0)
-        Dim cabelPortMatrix As Matrix4X4 = _equipment.Matrix * CType(GetTransformationMatrix(translationControlConduit, rotationControlConduit), Matrix4X4)
-        cablePort.Location = cabelPortMatrix.Origin
-        cablePort.NormalVector = cabelPortMatrix.XAxis
+        Dim cablePortMatrix As Matrix4X4 = _equipment.Matrix * CType(GetTransformationMatrix(translationControlConduit, rotationControlConduit), Matrix4X4)
+        cablePort.Location = cablePortMatrix.Origin
+        cablePort.NormalVector = cablePortMatrix.XAxis
     End Sub
 #End Region
 

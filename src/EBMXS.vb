@@ -182,10 +182,10 @@ Public Class EBMXS
 
                 ' The radius is D × 0.15 / 4 = 0.0375 D, about 0.01225 with the default D of
                 ' 0.326644.
-                Dim myceB11 As Geometry3d = symbolGeometryHelper.CreateCylinder(OccurrenceConnection, (DimD.Value * 0.15) / 2 / 2, DimA.Value)
+                Dim myClampBolt1 As Geometry3d = symbolGeometryHelper.CreateCylinder(OccurrenceConnection, (DimD.Value * 0.15) / 2 / 2, DimA.Value)
 
-                myceB11.Transform(transformationMatrix1)
-                SimplePhysical.Outputs("ClampBolt1") = myceB11
+                myClampBolt1.Transform(transformationMatrix1)
+                SimplePhysical.Outputs("ClampBolt1") = myClampBolt1
             End If
 
             ' Clamp Bolts
@@ -197,10 +197,10 @@ Public Class EBMXS
                 transformationMatrix1 = transformationMatBaseplatePoints * transformationMatrix1
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4())
 
-                Dim myceB12 As Geometry3d = symbolGeometryHelper.CreateCylinder(OccurrenceConnection, (DimD.Value * 0.15) / 2 / 2, DimB.Value)
+                Dim myClampBolt2 As Geometry3d = symbolGeometryHelper.CreateCylinder(OccurrenceConnection, (DimD.Value * 0.15) / 2 / 2, DimB.Value)
 
-                myceB12.Transform(transformationMatrix1)
-                SimplePhysical.Outputs("ClampBolt2") = myceB12
+                myClampBolt2.Transform(transformationMatrix1)
+                SimplePhysical.Outputs("ClampBolt2") = myClampBolt2
             End If
 
             ' The test is the same expression as the projection length below, so the box is
@@ -447,17 +447,17 @@ Public Class EBMXS
                 transformationMatrix1 = transformationMatEnclosurePoints * transformationMatrix1
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4())
 
-                Dim myMountBoxSPoints As New Collection(Of Position)
+                Dim myEnclosureBoxSPoints As New Collection(Of Position)
                 ' The half-height (E − (C − E)) / 2 equals E − C/2. With defaults that is ≈
                 ' 0.20599, so the face is ≈ 0.41199 high and 0.6 B ≈ 0.24354 wide. Only D is
                 ' tested, so a C of 2E or more gives a zero or inverted profile.
-                myMountBoxSPoints.Add(New Position(0, -DimB.Value * 0.6 / 2, -(DimE.Value - (DimC.Value - DimE.Value)) / 2, False))
-                myMountBoxSPoints.Add(New Position(0, DimB.Value * 0.6 / 2, -(DimE.Value - (DimC.Value - DimE.Value)) / 2, False))
-                myMountBoxSPoints.Add(New Position(0, DimB.Value * 0.6 / 2, (DimE.Value - (DimC.Value - DimE.Value)) / 2, False))
-                myMountBoxSPoints.Add(New Position(0, -DimB.Value * 0.6 / 2, (DimE.Value - (DimC.Value - DimE.Value)) / 2, False))
-                myMountBoxSPoints.Add(New Position(0, -DimB.Value * 0.6 / 2, -(DimE.Value - (DimC.Value - DimE.Value)) / 2, False))
+                myEnclosureBoxSPoints.Add(New Position(0, -DimB.Value * 0.6 / 2, -(DimE.Value - (DimC.Value - DimE.Value)) / 2, False))
+                myEnclosureBoxSPoints.Add(New Position(0, DimB.Value * 0.6 / 2, -(DimE.Value - (DimC.Value - DimE.Value)) / 2, False))
+                myEnclosureBoxSPoints.Add(New Position(0, DimB.Value * 0.6 / 2, (DimE.Value - (DimC.Value - DimE.Value)) / 2, False))
+                myEnclosureBoxSPoints.Add(New Position(0, -DimB.Value * 0.6 / 2, (DimE.Value - (DimC.Value - DimE.Value)) / 2, False))
+                myEnclosureBoxSPoints.Add(New Position(0, -DimB.Value * 0.6 / 2, -(DimE.Value - (DimC.Value - DimE.Value)) / 2, False))
 
-                Dim myProjection As Geometry3d = New Projection3d(New LineString3d(myMountBoxSPoints), New Vector(1, 0, 0), DimD.Value * 0.4, True)
+                Dim myProjection As Geometry3d = New Projection3d(New LineString3d(myEnclosureBoxSPoints), New Vector(1, 0, 0), DimD.Value * 0.4, True)
 
                 myProjection.Transform(transformationMatrix1)
                 SimplePhysical.Outputs("EnclosureBox1") = myProjection
@@ -471,16 +471,16 @@ Public Class EBMXS
                 transformationMatrix1 = transformationMatEnclosurePoints * transformationMatrix1
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4())
 
-                Dim myMountBoxSPoints As New Collection(Of Position)
+                Dim myEnclosureBoxSPoints As New Collection(Of Position)
                 ' Box 2 is the widest part, ±0.4 B by ±0.45 A (about ±0.16236 by ±0.25272 by
                 ' default). Enclosure boxes 4 and 5 are placed against its +Y face.
-                myMountBoxSPoints.Add(New Position(0, -DimB.Value * 0.8 / 2, -DimA.Value * 0.9 / 2, False))
-                myMountBoxSPoints.Add(New Position(0, DimB.Value * 0.8 / 2, -DimA.Value * 0.9 / 2, False))
-                myMountBoxSPoints.Add(New Position(0, DimB.Value * 0.8 / 2, DimA.Value * 0.9 / 2, False))
-                myMountBoxSPoints.Add(New Position(0, -DimB.Value * 0.8 / 2, DimA.Value * 0.9 / 2, False))
-                myMountBoxSPoints.Add(New Position(0, -DimB.Value * 0.8 / 2, -DimA.Value * 0.9 / 2, False))
+                myEnclosureBoxSPoints.Add(New Position(0, -DimB.Value * 0.8 / 2, -DimA.Value * 0.9 / 2, False))
+                myEnclosureBoxSPoints.Add(New Position(0, DimB.Value * 0.8 / 2, -DimA.Value * 0.9 / 2, False))
+                myEnclosureBoxSPoints.Add(New Position(0, DimB.Value * 0.8 / 2, DimA.Value * 0.9 / 2, False))
+                myEnclosureBoxSPoints.Add(New Position(0, -DimB.Value * 0.8 / 2, DimA.Value * 0.9 / 2, False))
+                myEnclosureBoxSPoints.Add(New Position(0, -DimB.Value * 0.8 / 2, -DimA.Value * 0.9 / 2, False))
 
-                Dim myProjection As Geometry3d = New Projection3d(New LineString3d(myMountBoxSPoints), New Vector(1, 0, 0), DimD.Value * 0.15, True)
+                Dim myProjection As Geometry3d = New Projection3d(New LineString3d(myEnclosureBoxSPoints), New Vector(1, 0, 0), DimD.Value * 0.15, True)
 
                 myProjection.Transform(transformationMatrix1)
                 SimplePhysical.Outputs("EnclosureBox2") = myProjection
@@ -495,14 +495,14 @@ Public Class EBMXS
                 transformationMatrix1 = transformationMatEnclosurePoints * transformationMatrix1
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4())
 
-                Dim myMountBoxSPoints As New Collection(Of Position)
-                myMountBoxSPoints.Add(New Position(0, -DimB.Value * 0.6 / 2, -(DimE.Value - (DimC.Value - DimE.Value)) / 2, False))
-                myMountBoxSPoints.Add(New Position(0, DimB.Value * 0.6 / 2, -(DimE.Value - (DimC.Value - DimE.Value)) / 2, False))
-                myMountBoxSPoints.Add(New Position(0, DimB.Value * 0.6 / 2, (DimE.Value - (DimC.Value - DimE.Value)) / 2, False))
-                myMountBoxSPoints.Add(New Position(0, -DimB.Value * 0.6 / 2, (DimE.Value - (DimC.Value - DimE.Value)) / 2, False))
-                myMountBoxSPoints.Add(New Position(0, -DimB.Value * 0.6 / 2, -(DimE.Value - (DimC.Value - DimE.Value)) / 2, False))
+                Dim myEnclosureBoxSPoints As New Collection(Of Position)
+                myEnclosureBoxSPoints.Add(New Position(0, -DimB.Value * 0.6 / 2, -(DimE.Value - (DimC.Value - DimE.Value)) / 2, False))
+                myEnclosureBoxSPoints.Add(New Position(0, DimB.Value * 0.6 / 2, -(DimE.Value - (DimC.Value - DimE.Value)) / 2, False))
+                myEnclosureBoxSPoints.Add(New Position(0, DimB.Value * 0.6 / 2, (DimE.Value - (DimC.Value - DimE.Value)) / 2, False))
+                myEnclosureBoxSPoints.Add(New Position(0, -DimB.Value * 0.6 / 2, (DimE.Value - (DimC.Value - DimE.Value)) / 2, False))
+                myEnclosureBoxSPoints.Add(New Position(0, -DimB.Value * 0.6 / 2, -(DimE.Value - (DimC.Value - DimE.Value)) / 2, False))
 
-                Dim myProjection As Geometry3d = New Projection3d(New LineString3d(myMountBoxSPoints), New Vector(1, 0, 0), DimD.Value * 0.2, True)
+                Dim myProjection As Geometry3d = New Projection3d(New LineString3d(myEnclosureBoxSPoints), New Vector(1, 0, 0), DimD.Value * 0.2, True)
 
                 myProjection.Transform(transformationMatrix1)
                 SimplePhysical.Outputs("EnclosureBox3") = myProjection

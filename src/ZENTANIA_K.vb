@@ -165,21 +165,21 @@ Public Class ZENTANIA_K
             Dim t5 As New Ingr.SP3D.Common.Middle.Matrix4X4
             Dim t6 As New Ingr.SP3D.Common.Middle.Matrix4X4
             Dim origin As New Ingr.SP3D.Common.Middle.Vector(0, 0, 0)
-            Dim normal As New Ingr.SP3D.Common.Middle.Vector(0, 0, 0)
+            Dim rotation As New Ingr.SP3D.Common.Middle.Vector(0, 0, 0)
             ' A zero offset with zero angles gives the identity. Until the mount groups, t1 = t2 *
             ' transformationMatrix therefore equals transformationMatrix.
-            t2 = DirectCast(GetTransformationMatrix(origin, normal), Matrix4X4)
+            t2 = DirectCast(GetTransformationMatrix(origin, rotation), Matrix4X4)
             ' Each solid is built only when its extrusion length or height is positive. A zero or
             ' negative catalogue value drops that piece rather than building it with no depth.
             If DimM.Value * 0.4500000000000000 > 0 Then
-                Dim direction As Vector
+                Dim translation As Vector
                 Dim points As Collection(Of Position)
                 ' The back box profile is extruded 0.45M along +X, turned by PI about Y and
                 ' shifted -0.05M. It therefore covers X from -0.05M to -0.5M, which is -0.0136906
                 ' to -0.136906 with the default M = 0.273812.
-                direction = New Vector(-DimM.Value * 0.0500000000000000, 0, 0)
-                normal = New Vector(0, PI, 0)
-                transformationMatrix = DirectCast(GetTransformationMatrix(direction, normal), Matrix4X4)
+                translation = New Vector(-DimM.Value * 0.0500000000000000, 0, 0)
+                rotation = New Vector(0, PI, 0)
+                transformationMatrix = DirectCast(GetTransformationMatrix(translation, rotation), Matrix4X4)
                 t1 = t2 * transformationMatrix
                 ' The helper's active matrix is reset before each piece, and placement comes only
                 ' from the Transform call that follows.
@@ -203,8 +203,8 @@ Public Class ZENTANIA_K
             If DimB.Value > 0 Then
                 Dim geometry As Geometry3d
                 origin = New Vector(-DimK.Value + DimV.Value, 0, (DimB.Value * 0.5000000000000000))
-                normal = New Vector(0, PI / 2, 0)
-                transformationMatrix = DirectCast(GetTransformationMatrix(origin, normal), Matrix4X4)
+                rotation = New Vector(0, PI / 2, 0)
+                transformationMatrix = DirectCast(GetTransformationMatrix(origin, rotation), Matrix4X4)
                 t1 = t2 * transformationMatrix
                 geometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4)
                 ' The radius here is J/4, half that of the other two conduit cylinders, which use
@@ -216,8 +216,8 @@ Public Class ZENTANIA_K
             If DimB.Value > 0 Then
                 Dim geometry As Geometry3d
                 origin = New Vector(-DimK.Value, -DimL.Value, (DimB.Value * 0.5000000000000000))
-                normal = New Vector(0, PI / 2, 0)
-                transformationMatrix = DirectCast(GetTransformationMatrix(origin, normal), Matrix4X4)
+                rotation = New Vector(0, PI / 2, 0)
+                transformationMatrix = DirectCast(GetTransformationMatrix(origin, rotation), Matrix4X4)
                 t1 = t2 * transformationMatrix
                 geometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4)
                 geometry = geometryHelper.CreateCylinder(Me.OccurrenceConnection, DimJ.Value / 2, DimB.Value)
@@ -227,8 +227,8 @@ Public Class ZENTANIA_K
             If DimB.Value > 0 Then
                 Dim geometry As Geometry3d
                 origin = New Vector(-DimK.Value, DimL.Value, (DimB.Value * 0.5000000000000000))
-                normal = New Vector(0, PI / 2, 0)
-                transformationMatrix = DirectCast(GetTransformationMatrix(origin, normal), Matrix4X4)
+                rotation = New Vector(0, PI / 2, 0)
+                transformationMatrix = DirectCast(GetTransformationMatrix(origin, rotation), Matrix4X4)
                 t1 = t2 * transformationMatrix
                 geometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4)
                 geometry = geometryHelper.CreateCylinder(Me.OccurrenceConnection, DimJ.Value / 2, DimB.Value)
@@ -242,8 +242,8 @@ Public Class ZENTANIA_K
             If DimG.Value - DimM.Value > 0 Then
                 Dim geometry As Geometry3d
                 origin = New Vector(-DimM.Value, DimL.Value / 2, (DimC.Value * 0.1250000000000000))
-                normal = New Vector(0, PI, 0)
-                transformationMatrix = DirectCast(GetTransformationMatrix(origin, normal), Matrix4X4)
+                rotation = New Vector(0, PI, 0)
+                transformationMatrix = DirectCast(GetTransformationMatrix(origin, rotation), Matrix4X4)
                 t1 = t2 * transformationMatrix
                 geometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4)
                 geometry = geometryHelper.CreateCylinder(Me.OccurrenceConnection, DimJ.Value / 2 / 2, DimG.Value - DimM.Value)
@@ -253,8 +253,8 @@ Public Class ZENTANIA_K
             If DimG.Value - DimM.Value > 0 Then
                 Dim geometry As Geometry3d
                 origin = New Vector(-DimM.Value, DimL.Value / 2, (DimC.Value * 0.2000000000000000))
-                normal = New Vector(0, PI, 0)
-                transformationMatrix = DirectCast(GetTransformationMatrix(origin, normal), Matrix4X4)
+                rotation = New Vector(0, PI, 0)
+                transformationMatrix = DirectCast(GetTransformationMatrix(origin, rotation), Matrix4X4)
                 t1 = t2 * transformationMatrix
                 geometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4)
                 geometry = geometryHelper.CreateCylinder(Me.OccurrenceConnection, DimJ.Value / 2 / 2, DimG.Value - DimM.Value)
@@ -264,8 +264,8 @@ Public Class ZENTANIA_K
             If DimG.Value - DimM.Value > 0 Then
                 Dim geometry As Geometry3d
                 origin = New Vector(-DimM.Value, DimL.Value / 2, (DimC.Value * 0.2750000000000000))
-                normal = New Vector(0, PI, 0)
-                transformationMatrix = DirectCast(GetTransformationMatrix(origin, normal), Matrix4X4)
+                rotation = New Vector(0, PI, 0)
+                transformationMatrix = DirectCast(GetTransformationMatrix(origin, rotation), Matrix4X4)
                 t1 = t2 * transformationMatrix
                 geometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4)
                 geometry = geometryHelper.CreateCylinder(Me.OccurrenceConnection, DimJ.Value / 2 / 2, DimG.Value - DimM.Value)
@@ -275,8 +275,8 @@ Public Class ZENTANIA_K
             If DimG.Value - DimM.Value > 0 Then
                 Dim geometry As Geometry3d
                 origin = New Vector(-DimM.Value, DimL.Value / 2, (DimC.Value * 0.3500000000000000))
-                normal = New Vector(0, PI, 0)
-                transformationMatrix = DirectCast(GetTransformationMatrix(origin, normal), Matrix4X4)
+                rotation = New Vector(0, PI, 0)
+                transformationMatrix = DirectCast(GetTransformationMatrix(origin, rotation), Matrix4X4)
                 t1 = t2 * transformationMatrix
                 geometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4)
                 geometry = geometryHelper.CreateCylinder(Me.OccurrenceConnection, DimJ.Value / 2 / 2, DimG.Value - DimM.Value)
@@ -290,8 +290,8 @@ Public Class ZENTANIA_K
             Dim origin_Trapezoid As Vector
             ' The prism is placed at X = -0.7M, where the mid box ends.
             origin_Trapezoid = New Vector(-DimM.Value * 0.7000000000000000, 0, 0)
-            normal = New Vector(0, PI, 0)
-            transformationMatrix = DirectCast(GetTransformationMatrix(origin_Trapezoid, normal), Matrix4X4)
+            rotation = New Vector(0, PI, 0)
+            transformationMatrix = DirectCast(GetTransformationMatrix(origin_Trapezoid, rotation), Matrix4X4)
             t1 = t2 * transformationMatrix
             geometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4)
             geometryTrapezoid = geometryHelper.CreateTrapezoid(Me.OccurrenceConnection, (DimE.Value * 0.7000000000000000), (DimB.Value - (DimA.Value - DimB.Value)), (DimE.Value * 0.6000000000000000), ((DimB.Value - (DimA.Value - DimB.Value)) * 0.9000000000000000), ((DimM.Value * 0.3000000000000000)), isEnclosedTrapezoid)
@@ -309,8 +309,8 @@ Public Class ZENTANIA_K
             ' -0.2419985. X and Z are the same as SwitchCylinder1's, so the prism and the handle
             ' cylinder must be moved together.
             origin_Trapezoid1 = New Vector((-DimM.Value * 0.5000000000000000) + (DimC.Value * 0.05000000000000000 / 2), DimF.Value / 4 - DimE.Value / 4 - DimF.Value * 0.5000000000000000, (-DimB.Value * 0.5000000000000000) + DimP.Value)
-            normal = New Vector(0, PI, 0)
-            transformationMatrix = DirectCast(GetTransformationMatrix(origin_Trapezoid1, normal), Matrix4X4)
+            rotation = New Vector(0, PI, 0)
+            transformationMatrix = DirectCast(GetTransformationMatrix(origin_Trapezoid1, rotation), Matrix4X4)
             t1 = t2 * transformationMatrix
             geometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4)
             ' The width (F - E)/2 is the gap between the E and F half-widths, 0.035687 with the
@@ -319,14 +319,14 @@ Public Class ZENTANIA_K
             geometryTrapezoid1.Transform(t1 * New Ingr.SP3D.Common.Middle.Matrix4X4(New Double() {0, 1, 0, 0, 0, 0, 1, 0, 1, 0, 0, 0, 0, 0, 0, 1}, True))
             SimplePhysical.Outputs("FrontPrism2") = geometryTrapezoid1
             If DimM.Value * 0.2000000000000000 > 0 Then
-                Dim direction As Vector
+                Dim translation As Vector
                 Dim points As Collection(Of Position)
                 ' The hinge boxes sit at X = -0.125M - 0.5M = -0.625M and Y = F/2, at Z = +0.375C
                 ' and -0.375C. Only the Z sign differs between HingeBox1 and HingeBox2. Defaults:
                 ' X = -0.1711325, Z = ±0.40624125.
-                direction = New Vector((-DimM.Value * 0.2500000000000000 / 2) - (DimM.Value * 0.5000000000000000), (DimF.Value * 0.5000000000000000), (DimC.Value * 0.3750000000000000))
-                normal = New Vector(0, 0, -(PI / 2))
-                transformationMatrix = DirectCast(GetTransformationMatrix(direction, normal), Matrix4X4)
+                translation = New Vector((-DimM.Value * 0.2500000000000000 / 2) - (DimM.Value * 0.5000000000000000), (DimF.Value * 0.5000000000000000), (DimC.Value * 0.3750000000000000))
+                rotation = New Vector(0, 0, -(PI / 2))
+                transformationMatrix = DirectCast(GetTransformationMatrix(translation, rotation), Matrix4X4)
                 t1 = t2 * transformationMatrix
                 geometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4)
                 points = New Collection(Of Position)
@@ -341,11 +341,11 @@ Public Class ZENTANIA_K
                 SimplePhysical.Outputs("HingeBox1") = geometry
             End If
             If DimM.Value * 0.2000000000000000 > 0 Then
-                Dim direction As Vector
+                Dim translation As Vector
                 Dim points As Collection(Of Position)
-                direction = New Vector((-DimM.Value * 0.2500000000000000 / 2) - (DimM.Value * 0.5000000000000000), (DimF.Value * 0.5000000000000000), (-DimC.Value * 0.3750000000000000))
-                normal = New Vector(0, 0, -(PI / 2))
-                transformationMatrix = DirectCast(GetTransformationMatrix(direction, normal), Matrix4X4)
+                translation = New Vector((-DimM.Value * 0.2500000000000000 / 2) - (DimM.Value * 0.5000000000000000), (DimF.Value * 0.5000000000000000), (-DimC.Value * 0.3750000000000000))
+                rotation = New Vector(0, 0, -(PI / 2))
+                transformationMatrix = DirectCast(GetTransformationMatrix(translation, rotation), Matrix4X4)
                 t1 = t2 * transformationMatrix
                 geometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4)
                 points = New Collection(Of Position)
@@ -360,14 +360,14 @@ Public Class ZENTANIA_K
                 SimplePhysical.Outputs("HingeBox2") = geometry
             End If
             If DimM.Value * 0.2000000000000000 > 0 Then
-                Dim direction As Vector
+                Dim translation As Vector
                 Dim points As Collection(Of Position)
                 ' The mid box is extruded 0.2M and turned by PI about Y from X = -0.5M. It covers
                 ' X from -0.5M to -0.7M and meets the back box at -0.5M. Its profile is the full E
                 ' by C face.
-                direction = New Vector(-DimM.Value * 0.5000000000000000, 0, 0)
-                normal = New Vector(0, PI, 0)
-                transformationMatrix = DirectCast(GetTransformationMatrix(direction, normal), Matrix4X4)
+                translation = New Vector(-DimM.Value * 0.5000000000000000, 0, 0)
+                rotation = New Vector(0, PI, 0)
+                transformationMatrix = DirectCast(GetTransformationMatrix(translation, rotation), Matrix4X4)
                 t1 = t2 * transformationMatrix
                 geometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4)
                 points = New Collection(Of Position)
@@ -388,8 +388,8 @@ Public Class ZENTANIA_K
                 ' X and Z match FrontPrism2, and Y is at the F edge. With the defaults X =
                 ' -0.10982325 and Z = -0.019812.
                 origin = New Vector((-DimM.Value * 0.5000000000000000) + (DimC.Value * 0.05000000000000000 / 2), (-DimF.Value * 0.5000000000000000), (-DimB.Value * 0.5000000000000000) + DimP.Value)
-                normal = New Vector(0, 0, PI / 2)
-                transformationMatrix = DirectCast(GetTransformationMatrix(origin, normal), Matrix4X4)
+                rotation = New Vector(0, 0, PI / 2)
+                transformationMatrix = DirectCast(GetTransformationMatrix(origin, rotation), Matrix4X4)
                 t1 = t2 * transformationMatrix
                 geometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4)
                 geometry = geometryHelper.CreateCylinder(Me.OccurrenceConnection, (DimC.Value * 0.05000000000000000) / 2, ((DimF.Value - DimE.Value) / 2 + DimE.Value * 0.10000000000000001))
@@ -407,8 +407,8 @@ Public Class ZENTANIA_K
             If DimA.Value * 0.15000000000000001 - (DimA.Value - DimB.Value) > 0 Then
                 Dim geometry As Geometry3d
                 origin = New Vector(0, DimD.Value * 0.5000000000000000, (DimB.Value * 0.5000000000000000) - ((DimA.Value - DimB.Value) / 2))
-                normal = New Vector(0, PI / 2, 0)
-                transformationMatrix = DirectCast(GetTransformationMatrix(origin, normal), Matrix4X4)
+                rotation = New Vector(0, PI / 2, 0)
+                transformationMatrix = DirectCast(GetTransformationMatrix(origin, rotation), Matrix4X4)
                 t2 = t1 * transformationMatrix
                 geometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4)
                 Dim points As New Collection(Of Position)
@@ -431,8 +431,8 @@ Public Class ZENTANIA_K
                 ' 0.041148. These blocks are placed at Z = A/2 (0.547624), while the first block
                 ' is at B/2 - (A - B)/2 (0.506476).
                 origin = New Vector(0, DimD.Value * 0.5000000000000000 - ((DimA.Value - DimB.Value) / 2) + ((DimA.Value - DimB.Value) * 1.5000000000000000), (DimA.Value * 0.5000000000000000))
-                normal = New Vector(0, PI / 2, 0)
-                transformationMatrix = DirectCast(GetTransformationMatrix(origin, normal), Matrix4X4)
+                rotation = New Vector(0, PI / 2, 0)
+                transformationMatrix = DirectCast(GetTransformationMatrix(origin, rotation), Matrix4X4)
                 t2 = t1 * transformationMatrix
                 geometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4)
                 Dim points As New Collection(Of Position)
@@ -448,8 +448,8 @@ Public Class ZENTANIA_K
             If DimA.Value * 0.15000000000000001 > 0 Then
                 Dim geometry As Geometry3d
                 origin = New Vector(0, DimD.Value * 0.5000000000000000 + ((DimA.Value - DimB.Value) / 2) - ((DimA.Value - DimB.Value) * 1.5000000000000000), (DimA.Value * 0.5000000000000000))
-                normal = New Vector(0, PI / 2, 0)
-                transformationMatrix = DirectCast(GetTransformationMatrix(origin, normal), Matrix4X4)
+                rotation = New Vector(0, PI / 2, 0)
+                transformationMatrix = DirectCast(GetTransformationMatrix(origin, rotation), Matrix4X4)
                 t2 = t1 * transformationMatrix
                 geometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4)
                 Dim points As New Collection(Of Position)
@@ -467,8 +467,8 @@ Public Class ZENTANIA_K
             If DimA.Value * 0.15000000000000001 - (DimA.Value - DimB.Value) > 0 Then
                 Dim geometry As Geometry3d
                 origin = New Vector(0, DimD.Value * 0.5000000000000000, (DimB.Value * 0.5000000000000000) - ((DimA.Value - DimB.Value) / 2))
-                normal = New Vector(0, PI / 2, 0)
-                transformationMatrix = DirectCast(GetTransformationMatrix(origin, normal), Matrix4X4)
+                rotation = New Vector(0, PI / 2, 0)
+                transformationMatrix = DirectCast(GetTransformationMatrix(origin, rotation), Matrix4X4)
                 t2 = t1 * transformationMatrix
                 geometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4)
                 Dim points As New Collection(Of Position)
@@ -484,8 +484,8 @@ Public Class ZENTANIA_K
             If DimA.Value * 0.15000000000000001 > 0 Then
                 Dim geometry As Geometry3d
                 origin = New Vector(0, DimD.Value * 0.5000000000000000 - ((DimA.Value - DimB.Value) / 2) + ((DimA.Value - DimB.Value) * 1.5000000000000000), (DimA.Value * 0.5000000000000000))
-                normal = New Vector(0, PI / 2, 0)
-                transformationMatrix = DirectCast(GetTransformationMatrix(origin, normal), Matrix4X4)
+                rotation = New Vector(0, PI / 2, 0)
+                transformationMatrix = DirectCast(GetTransformationMatrix(origin, rotation), Matrix4X4)
                 t2 = t1 * transformationMatrix
                 geometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4)
                 Dim points As New Collection(Of Position)
@@ -501,8 +501,8 @@ Public Class ZENTANIA_K
             If DimA.Value * 0.15000000000000001 > 0 Then
                 Dim geometry As Geometry3d
                 origin = New Vector(0, DimD.Value * 0.5000000000000000 + ((DimA.Value - DimB.Value) / 2) - ((DimA.Value - DimB.Value) * 1.5000000000000000), (DimA.Value * 0.5000000000000000))
-                normal = New Vector(0, PI / 2, 0)
-                transformationMatrix = DirectCast(GetTransformationMatrix(origin, normal), Matrix4X4)
+                rotation = New Vector(0, PI / 2, 0)
+                transformationMatrix = DirectCast(GetTransformationMatrix(origin, rotation), Matrix4X4)
                 t2 = t1 * transformationMatrix
                 geometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4)
                 Dim points As New Collection(Of Position)
@@ -520,8 +520,8 @@ Public Class ZENTANIA_K
             If DimA.Value * 0.15000000000000001 - (DimA.Value - DimB.Value) > 0 Then
                 Dim geometry As Geometry3d
                 origin = New Vector(0, DimD.Value * 0.5000000000000000, (DimB.Value * 0.5000000000000000) - ((DimA.Value - DimB.Value) / 2))
-                normal = New Vector(0, PI / 2, 0)
-                transformationMatrix = DirectCast(GetTransformationMatrix(origin, normal), Matrix4X4)
+                rotation = New Vector(0, PI / 2, 0)
+                transformationMatrix = DirectCast(GetTransformationMatrix(origin, rotation), Matrix4X4)
                 t2 = t1 * transformationMatrix
                 geometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4)
                 Dim points As New Collection(Of Position)
@@ -537,8 +537,8 @@ Public Class ZENTANIA_K
             If DimA.Value * 0.15000000000000001 > 0 Then
                 Dim geometry As Geometry3d
                 origin = New Vector(0, DimD.Value * 0.5000000000000000 - ((DimA.Value - DimB.Value) / 2) + ((DimA.Value - DimB.Value) * 1.5000000000000000), (DimA.Value * 0.5000000000000000))
-                normal = New Vector(0, PI / 2, 0)
-                transformationMatrix = DirectCast(GetTransformationMatrix(origin, normal), Matrix4X4)
+                rotation = New Vector(0, PI / 2, 0)
+                transformationMatrix = DirectCast(GetTransformationMatrix(origin, rotation), Matrix4X4)
                 t2 = t1 * transformationMatrix
                 geometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4)
                 Dim points As New Collection(Of Position)
@@ -554,8 +554,8 @@ Public Class ZENTANIA_K
             If DimA.Value * 0.15000000000000001 > 0 Then
                 Dim geometry As Geometry3d
                 origin = New Vector(0, DimD.Value * 0.5000000000000000 + ((DimA.Value - DimB.Value) / 2) - ((DimA.Value - DimB.Value) * 1.5000000000000000), (DimA.Value * 0.5000000000000000))
-                normal = New Vector(0, PI / 2, 0)
-                transformationMatrix = DirectCast(GetTransformationMatrix(origin, normal), Matrix4X4)
+                rotation = New Vector(0, PI / 2, 0)
+                transformationMatrix = DirectCast(GetTransformationMatrix(origin, rotation), Matrix4X4)
                 t2 = t1 * transformationMatrix
                 geometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4)
                 Dim points As New Collection(Of Position)
@@ -573,8 +573,8 @@ Public Class ZENTANIA_K
             If DimA.Value * 0.15000000000000001 - (DimA.Value - DimB.Value) > 0 Then
                 Dim geometry As Geometry3d
                 origin = New Vector(0, DimD.Value * 0.5000000000000000, (DimB.Value * 0.5000000000000000) - ((DimA.Value - DimB.Value) / 2))
-                normal = New Vector(0, PI / 2, 0)
-                transformationMatrix = DirectCast(GetTransformationMatrix(origin, normal), Matrix4X4)
+                rotation = New Vector(0, PI / 2, 0)
+                transformationMatrix = DirectCast(GetTransformationMatrix(origin, rotation), Matrix4X4)
                 t2 = t1 * transformationMatrix
                 geometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4)
                 Dim points As New Collection(Of Position)
@@ -590,8 +590,8 @@ Public Class ZENTANIA_K
             If DimA.Value * 0.15000000000000001 > 0 Then
                 Dim geometry As Geometry3d
                 origin = New Vector(0, DimD.Value * 0.5000000000000000 - ((DimA.Value - DimB.Value) / 2) + ((DimA.Value - DimB.Value) * 1.5000000000000000), (DimA.Value * 0.5000000000000000))
-                normal = New Vector(0, PI / 2, 0)
-                transformationMatrix = DirectCast(GetTransformationMatrix(origin, normal), Matrix4X4)
+                rotation = New Vector(0, PI / 2, 0)
+                transformationMatrix = DirectCast(GetTransformationMatrix(origin, rotation), Matrix4X4)
                 t2 = t1 * transformationMatrix
                 geometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4)
                 Dim points As New Collection(Of Position)
@@ -607,8 +607,8 @@ Public Class ZENTANIA_K
             If DimA.Value * 0.15000000000000001 > 0 Then
                 Dim geometry As Geometry3d
                 origin = New Vector(0, DimD.Value * 0.5000000000000000 + ((DimA.Value - DimB.Value) / 2) - ((DimA.Value - DimB.Value) * 1.5000000000000000), (DimA.Value * 0.5000000000000000))
-                normal = New Vector(0, PI / 2, 0)
-                transformationMatrix = DirectCast(GetTransformationMatrix(origin, normal), Matrix4X4)
+                rotation = New Vector(0, PI / 2, 0)
+                transformationMatrix = DirectCast(GetTransformationMatrix(origin, rotation), Matrix4X4)
                 t2 = t1 * transformationMatrix
                 geometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4)
                 Dim points As New Collection(Of Position)
@@ -628,8 +628,8 @@ Public Class ZENTANIA_K
             If DimE.Value * 0.20000000000000001 > 0 Then
                 Dim geometry As Geometry3d
                 origin = New Vector(0, (-DimF.Value * 0.5000000000000000), (DimC.Value * 0.1500000000000000))
-                normal = New Vector(0, 0, PI / 2)
-                transformationMatrix = DirectCast(GetTransformationMatrix(origin, normal), Matrix4X4)
+                rotation = New Vector(0, 0, PI / 2)
+                transformationMatrix = DirectCast(GetTransformationMatrix(origin, rotation), Matrix4X4)
                 t2 = t1 * transformationMatrix
                 geometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4)
                 Dim points As New Collection(Of Position)
@@ -645,8 +645,8 @@ Public Class ZENTANIA_K
             If DimE.Value * 0.20000000000000001 > 0 Then
                 Dim geometry As Geometry3d
                 origin = New Vector(0, DimF.Value * 0.5000000000000000, (DimC.Value * 0.1500000000000000))
-                normal = New Vector(0, 0, -(PI / 2))
-                transformationMatrix = DirectCast(GetTransformationMatrix(origin, normal), Matrix4X4)
+                rotation = New Vector(0, 0, -(PI / 2))
+                transformationMatrix = DirectCast(GetTransformationMatrix(origin, rotation), Matrix4X4)
                 t2 = t1 * transformationMatrix
                 geometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4)
                 Dim points As New Collection(Of Position)
@@ -802,15 +802,15 @@ Public Class ZENTANIA_K
         Dim port As CablePort = CType(portObject, CablePort)
         port.PortConstraint.PortPlacementType = CType(9, PortPlacementType)
         Dim origin As Vector
-        Dim normal As Vector
+        Dim rotation As Vector
         ' Same offset as the origin of ConduitCylinder2.
         origin = New Vector(-DimK.Value, -DimL.Value, (DimB.Value * 0.5000000000000000))
-        normal = New Vector(0, PI / 2, 0)
+        rotation = New Vector(0, PI / 2, 0)
         ' The local offset is combined with the equipment matrix, so location and normal are
         ' recomputed from the equipment's placement on every evaluation. The PI/2 turn about Y
         ' sets the first three local entries to (0, 0, -1). NormalVector takes the X axis of the
         ' combined matrix.
-        Dim localMatrix As Matrix4X4 = _equipment.Matrix * CType(GetTransformationMatrix(origin, normal), Matrix4X4)
+        Dim localMatrix As Matrix4X4 = _equipment.Matrix * CType(GetTransformationMatrix(origin, rotation), Matrix4X4)
         port.Location = localMatrix.Origin
         port.NormalVector = localMatrix.XAxis
     End Sub
@@ -827,10 +827,10 @@ Public Class ZENTANIA_K
         Dim port As CablePort = CType(portObject, CablePort)
         port.PortConstraint.PortPlacementType = CType(9, PortPlacementType)
         Dim origin As Vector
-        Dim normal As Vector
+        Dim rotation As Vector
         origin = New Vector(-DimK.Value, -DimL.Value, (-DimB.Value * 0.5000000000000000))
-        normal = New Vector(0, PI / 2, 0)
-        Dim localMatrix As Matrix4X4 = _equipment.Matrix * CType(GetTransformationMatrix(origin, normal), Matrix4X4)
+        rotation = New Vector(0, PI / 2, 0)
+        Dim localMatrix As Matrix4X4 = _equipment.Matrix * CType(GetTransformationMatrix(origin, rotation), Matrix4X4)
         port.Location = localMatrix.Origin
         port.NormalVector = localMatrix.XAxis
     End Sub
@@ -847,11 +847,11 @@ Public Class ZENTANIA_K
         Dim port As CablePort = CType(portObject, CablePort)
         port.PortConstraint.PortPlacementType = CType(9, PortPlacementType)
         Dim origin As Vector
-        Dim normal As Vector
+        Dim rotation As Vector
         ' Same offset as the origin of ConduitCylinder1. V affects only ports 3 and 4.
         origin = New Vector((-DimK.Value + DimV.Value), 0, (DimB.Value * 0.5000000000000000))
-        normal = New Vector(0, PI / 2, 0)
-        Dim localMatrix As Matrix4X4 = _equipment.Matrix * CType(GetTransformationMatrix(origin, normal), Matrix4X4)
+        rotation = New Vector(0, PI / 2, 0)
+        Dim localMatrix As Matrix4X4 = _equipment.Matrix * CType(GetTransformationMatrix(origin, rotation), Matrix4X4)
         port.Location = localMatrix.Origin
         port.NormalVector = localMatrix.XAxis
     End Sub
@@ -868,10 +868,10 @@ Public Class ZENTANIA_K
         Dim port As CablePort = CType(portObject, CablePort)
         port.PortConstraint.PortPlacementType = CType(9, PortPlacementType)
         Dim origin As Vector
-        Dim normal As Vector
+        Dim rotation As Vector
         origin = New Vector((-DimK.Value + DimV.Value), 0, (-DimB.Value * 0.5000000000000000))
-        normal = New Vector(0, PI / 2, 0)
-        Dim localMatrix As Matrix4X4 = _equipment.Matrix * CType(GetTransformationMatrix(origin, normal), Matrix4X4)
+        rotation = New Vector(0, PI / 2, 0)
+        Dim localMatrix As Matrix4X4 = _equipment.Matrix * CType(GetTransformationMatrix(origin, rotation), Matrix4X4)
         port.Location = localMatrix.Origin
         port.NormalVector = localMatrix.XAxis
     End Sub
@@ -888,11 +888,11 @@ Public Class ZENTANIA_K
         Dim port As CablePort = CType(portObject, CablePort)
         port.PortConstraint.PortPlacementType = CType(9, PortPlacementType)
         Dim origin As Vector
-        Dim normal As Vector
+        Dim rotation As Vector
         ' Same offset as the origin of ConduitCylinder3.
         origin = New Vector(-DimK.Value, DimL.Value, (DimB.Value * 0.5000000000000000))
-        normal = New Vector(0, PI / 2, 0)
-        Dim localMatrix As Matrix4X4 = _equipment.Matrix * CType(GetTransformationMatrix(origin, normal), Matrix4X4)
+        rotation = New Vector(0, PI / 2, 0)
+        Dim localMatrix As Matrix4X4 = _equipment.Matrix * CType(GetTransformationMatrix(origin, rotation), Matrix4X4)
         port.Location = localMatrix.Origin
         port.NormalVector = localMatrix.XAxis
     End Sub
@@ -909,10 +909,10 @@ Public Class ZENTANIA_K
         Dim port As CablePort = CType(portObject, CablePort)
         port.PortConstraint.PortPlacementType = CType(9, PortPlacementType)
         Dim origin As Vector
-        Dim normal As Vector
+        Dim rotation As Vector
         origin = New Vector(-DimK.Value, DimL.Value, (-DimB.Value * 0.5000000000000000))
-        normal = New Vector(0, PI / 2, 0)
-        Dim localMatrix As Matrix4X4 = _equipment.Matrix * CType(GetTransformationMatrix(origin, normal), Matrix4X4)
+        rotation = New Vector(0, PI / 2, 0)
+        Dim localMatrix As Matrix4X4 = _equipment.Matrix * CType(GetTransformationMatrix(origin, rotation), Matrix4X4)
         port.Location = localMatrix.Origin
         port.NormalVector = localMatrix.XAxis
     End Sub

@@ -981,13 +981,13 @@ Public Class ZENTANIA_LM
     Private Sub EvaluateDatumPoint1(ByVal BusinessObject As BusinessObject)
         '## Insert Code: Construct Datum Point 1
         'Cast from BusinessObject to GenericShape
-        Dim cylinderBody As GenericShape
-        cylinderBody = CType(BusinessObject, GenericShape)
+        Dim datumShape As GenericShape
+        datumShape = CType(BusinessObject, GenericShape)
         Dim position1 As Position
         position1 = New Position(0, 0, 0)
         ' This resets the datum to the origin on every evaluation. EvaluateAssembly skips the
         ' call once the user controls the datum, so a user move survives only then.
-        Me.SetChildPositonRelativeToParent(cylinderBody, position1)
+        Me.SetChildPositonRelativeToParent(datumShape, position1)
         '## End Insert
     End Sub
     Private Function ArcTan(ByVal d As Double) As Double
