@@ -97,21 +97,21 @@ Public Class EBMB_L
     ''' </summary>
     Private Function GetTransformationMatrix( _
         ByVal translation As Vector, ByVal eulerAngles As Vector) As Object
-        Dim y As Double = Math.Sin(eulerAngles.Y / 2)
-        Dim w As Double = Math.Cos(eulerAngles.Y / 2)
-        Dim z As Double = Math.Sin(eulerAngles.Z / 2)
-        Dim x As Double = Math.Cos(eulerAngles.Z / 2)
-        Dim v As Double = Math.Sin(eulerAngles.X / 2)
-        Dim u As Double = Math.Cos(eulerAngles.X / 2)
-        Dim wx = w * x
-        Dim yz = y * z
+        Dim sy As Double = Math.Sin(eulerAngles.Y / 2)
+        Dim cy As Double = Math.Cos(eulerAngles.Y / 2)
+        Dim sz As Double = Math.Sin(eulerAngles.Z / 2)
+        Dim cz As Double = Math.Cos(eulerAngles.Z / 2)
+        Dim sx As Double = Math.Sin(eulerAngles.X / 2)
+        Dim cx As Double = Math.Cos(eulerAngles.X / 2)
+        Dim cycz = cy * cz
+        Dim sysz = sy * sz
         ' These four lines are the roll, pitch and yaw to quaternion formulas, with X as roll, Y
         ' as pitch and Z as yaw. Changing a sign here changes the rotation order or direction of
         ' every shape and port built with this function.
-        Dim xx As Double = v * wx - u * yz
-        Dim yy As Double = u * y * x + v * w * z
-        Dim zz As Double = u * w * z - v * y * x
-        Dim ww As Double = u * wx + v * yz
+        Dim xx As Double = sx * cycz - cx * sysz
+        Dim yy As Double = cx * sy * cz + sx * cy * sz
+        Dim zz As Double = cx * cy * sz - sx * sy * cz
+        Dim ww As Double = cx * cycz + sx * sysz
 
         Dim matrix = New Matrix4X4
         ' The diagonal is written as ww² + xx² - yy² - zz² and not as 1 - 2(yy² + zz²). The two

@@ -83,18 +83,18 @@ Public Class EBMXC : Inherits EquipmentAssemblyDefinition : Implements ICustomWe
 
 	Private Function GetTransformationMatrix(translation As Vector, eulerAngles As Vector)
 		'Create rotation matrix based on provided euler angles 
-		Dim cy As Double = Math.Sin(eulerAngles.Y * 0.5)
-		Dim dy As Double = Math.Cos(eulerAngles.Y * 0.5)
-		Dim cz As Double = Math.Sin(eulerAngles.Z * 0.5)
-		Dim dz As Double = Math.Cos(eulerAngles.Z * 0.5)
-		Dim cx As Double = Math.Sin(eulerAngles.X * 0.5)
-		Dim dx As Double = Math.Cos(eulerAngles.X * 0.5)
-		Dim dydz As Double = dy * dz
+		Dim sy As Double = Math.Sin(eulerAngles.Y * 0.5)
+		Dim cy As Double = Math.Cos(eulerAngles.Y * 0.5)
+		Dim sz As Double = Math.Sin(eulerAngles.Z * 0.5)
+		Dim cz As Double = Math.Cos(eulerAngles.Z * 0.5)
+		Dim sx As Double = Math.Sin(eulerAngles.X * 0.5)
+		Dim cx As Double = Math.Cos(eulerAngles.X * 0.5)
 		Dim cycz As Double = cy * cz
-		Dim qx As Double = cx * dydz - dx * cycz
-		Dim qy As Double = dx * cy * dz + cx * dy * cz
-		Dim qz As Double = dx * dy * cz - cx * cy * dz
-		Dim qw As Double = dx * dydz + cx * cycz
+		Dim sysz As Double = sy * sz
+		Dim qx As Double = sx * cycz - cx * sysz
+		Dim qy As Double = cx * sy * cz + sx * cy * sz
+		Dim qz As Double = cx * cy * sz - sx * sy * cz
+		Dim qw As Double = cx * cycz + sx * sysz
 		Dim vQT As New Matrix4X4()
 		vQT.SetIndexValue(0, qw * qw + qx * qx - qy * qy - qz * qz)
 		vQT.SetIndexValue(1, 2 * qx * qy + 2 * qw * qz)

@@ -37,15 +37,15 @@ Public Class ZENTANIA
         Dim cosYcosZ As Double = cosAngleY * cosAngleZ
         Dim sinYsinZ As Double = sinAngleY * sinAngleZ
 
-        ' This value is the quaternion's x part and the next two are its y and z parts. QX1_QX0 is
+        ' This value is the quaternion's x part and the next two are its y and z parts. qw is
         ' the scalar part, and the c-entries below use each one in that role.
-        Dim QX0_QX1 As Double = sinAngleX * cosYcosZ - cosAngleX * sinYsinZ
+        Dim qx As Double = sinAngleX * cosYcosZ - cosAngleX * sinYsinZ
 
-        Dim QX2_QX3 As Double = cosAngleX * sinAngleY * cosAngleZ + sinAngleX * cosAngleY * sinAngleZ
+        Dim qy As Double = cosAngleX * sinAngleY * cosAngleZ + sinAngleX * cosAngleY * sinAngleZ
 
-        Dim QX3_QX2 As Double = cosAngleX * cosAngleY * sinAngleZ - sinAngleX * sinAngleY * cosAngleZ
+        Dim qz As Double = cosAngleX * cosAngleY * sinAngleZ - sinAngleX * sinAngleY * cosAngleZ
 
-        Dim QX1_QX0 As Double = cosAngleX * cosYcosZ + sinAngleX * sinYsinZ
+        Dim qw As Double = cosAngleX * cosYcosZ + sinAngleX * sinYsinZ
 
         ' Indices 0-2, 4-6 and 8-10 receive the images of the X, Y and Z axes, and 12-14 the
         ' translation, so a point is turned first and then shifted. Entries 3, 7 and 11 are 0 and
@@ -55,29 +55,29 @@ Public Class ZENTANIA
         Dim Transformation As New Matrix4X4
 
         '   c11
-        Transformation.SetIndexValue(0, (((QX1_QX0 * QX1_QX0) + (QX0_QX1 * QX0_QX1)) - (QX2_QX3 * QX2_QX3)) - (QX3_QX2 * QX3_QX2))
+        Transformation.SetIndexValue(0, (((qw * qw) + (qx * qx)) - (qy * qy)) - (qz * qz))
         '   c12
-        Transformation.SetIndexValue(1, (2 * QX0_QX1 * QX2_QX3) + (2 * QX1_QX0 * QX3_QX2))
+        Transformation.SetIndexValue(1, (2 * qx * qy) + (2 * qw * qz))
         '   c13
-        Transformation.SetIndexValue(2, (2 * QX0_QX1 * QX3_QX2) - (2 * QX1_QX0 * QX2_QX3))
+        Transformation.SetIndexValue(2, (2 * qx * qz) - (2 * qw * qy))
         '   c14
         Transformation.SetIndexValue(3, 0)
 
         '   c21
-        Transformation.SetIndexValue(4, (2 * QX0_QX1 * QX2_QX3) - (2 * QX1_QX0 * QX3_QX2))
+        Transformation.SetIndexValue(4, (2 * qx * qy) - (2 * qw * qz))
         '   c22
-        Transformation.SetIndexValue(5, ((QX1_QX0 * QX1_QX0) - (QX0_QX1 * QX0_QX1)) + (QX2_QX3 * QX2_QX3) - (QX3_QX2 * QX3_QX2))
+        Transformation.SetIndexValue(5, ((qw * qw) - (qx * qx)) + (qy * qy) - (qz * qz))
         '   c23
-        Transformation.SetIndexValue(6, (2 * QX2_QX3 * QX3_QX2) + (2 * QX1_QX0 * QX0_QX1))
+        Transformation.SetIndexValue(6, (2 * qy * qz) + (2 * qw * qx))
         '   c24
         Transformation.SetIndexValue(7, 0)
 
         '   c31
-        Transformation.SetIndexValue(8, (2 * QX0_QX1 * QX3_QX2) + (2 * QX1_QX0 * QX2_QX3))
+        Transformation.SetIndexValue(8, (2 * qx * qz) + (2 * qw * qy))
         '   c32
-        Transformation.SetIndexValue(9, (2 * QX2_QX3 * QX3_QX2) - (2 * QX1_QX0 * QX0_QX1))
+        Transformation.SetIndexValue(9, (2 * qy * qz) - (2 * qw * qx))
         '   c33
-        Transformation.SetIndexValue(10, ((QX1_QX0 * QX1_QX0) - (QX0_QX1 * QX0_QX1)) - (QX2_QX3 * QX2_QX3) + (QX3_QX2 * QX3_QX2))
+        Transformation.SetIndexValue(10, ((qw * qw) - (qx * qx)) - (qy * qy) + (qz * qz))
         '   c34
         Transformation.SetIndexValue(11, 0)
 

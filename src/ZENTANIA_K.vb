@@ -109,23 +109,23 @@ Public Class ZENTANIA_K
     ''' result to Matrix4X4.
     ''' </summary>
     Private Function GetTransformationMatrix(ByVal translation As Vector, ByVal eulerAngles As Vector) As Object
-        Dim x As Double = Sin(eulerAngles.Y / 2)
-        Dim w As Double = Cos(eulerAngles.Y / 2)
+        Dim sy As Double = Sin(eulerAngles.Y / 2)
+        Dim cy As Double = Cos(eulerAngles.Y / 2)
 
-        Dim z As Double = Sin(eulerAngles.Z / 2)
-        Dim y As Double = Cos(eulerAngles.Z / 2)
+        Dim sz As Double = Sin(eulerAngles.Z / 2)
+        Dim cz As Double = Cos(eulerAngles.Z / 2)
 
-        Dim v As Double = Sin(eulerAngles.X / 2)
-        Dim u As Double = Cos(eulerAngles.X / 2)
+        Dim sx As Double = Sin(eulerAngles.X / 2)
+        Dim cx As Double = Cos(eulerAngles.X / 2)
 
-        ' X_, Y_, Z_ and W_ are the quaternion parts. For angles (0, PI, 0): x = 1, y = 1, u = 1
+        ' X_, Y_, Z_ and W_ are the quaternion parts. For angles (0, PI, 0): sy = 1, cz = 1, cx = 1
         ' and the rest are 0, so Y_ = 1 and X_ = Z_ = W_ = 0.
-        Dim X1 = w * y
-        Dim X2 = x * z
-        Dim X_ = v * X1 - u * X2
-        Dim Y_ = u * x * y + v * w * z
-        Dim Z_ = u * w * z - v * x * y
-        Dim W_ = u * X1 + v * X2
+        Dim cycz = cy * cz
+        Dim sysz = sy * sz
+        Dim X_ = sx * cycz - cx * sysz
+        Dim Y_ = cx * sy * cz + sx * cy * sz
+        Dim Z_ = cx * cy * sz - sx * sy * cz
+        Dim W_ = cx * cycz + sx * sysz
 
         'We will create a transformation matrix from the above quaternion
         Dim transformationMatrix As New Matrix4X4

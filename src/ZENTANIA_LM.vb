@@ -66,21 +66,21 @@ Public Class ZENTANIA_LM
     ''' </summary>
     Private Function GetTransformationMatrix(ByVal translation As Vector, ByVal eulerAngles As Vector)
         ' XYZ Euler transformation
-        Dim c2 As Double = System.Math.Sin(eulerAngles.Y / 2)
-        Dim s2 As Double = System.Math.Cos(eulerAngles.Y / 2)
-        Dim c3 As Double = System.Math.Sin(eulerAngles.Z / 2)
-        Dim s3 As Double = System.Math.Cos(eulerAngles.Z / 2)
-        Dim c1 As Double = System.Math.Sin(eulerAngles.X / 2)
-        Dim s1 As Double = System.Math.Cos(eulerAngles.X / 2)
-        Dim mulS1S2 As Double = s2 * s3
-        Dim mulC1C2 As Double = c2 * c3
-        Dim x As Double = (c1 * mulS1S2) - (s1 * mulC1C2)
-        Dim y As Double = (s1 * c2 * s3) + (c1 * s2 * c3)
-        Dim z As Double = (s1 * s2 * c3) - (c1 * c2 * s3)
-        ' Worked example for Y = π alone: c2 = 1, s2 = 0, c1 = c3 = 0 and s1 = s3 = 1, so x =
+        Dim s2 As Double = System.Math.Sin(eulerAngles.Y / 2)
+        Dim c2 As Double = System.Math.Cos(eulerAngles.Y / 2)
+        Dim s3 As Double = System.Math.Sin(eulerAngles.Z / 2)
+        Dim c3 As Double = System.Math.Cos(eulerAngles.Z / 2)
+        Dim s1 As Double = System.Math.Sin(eulerAngles.X / 2)
+        Dim c1 As Double = System.Math.Cos(eulerAngles.X / 2)
+        Dim mulC2C3 As Double = c2 * c3
+        Dim mulS2S3 As Double = s2 * s3
+        Dim x As Double = (s1 * mulC2C3) - (c1 * mulS2S3)
+        Dim y As Double = (c1 * s2 * c3) + (s1 * c2 * s3)
+        Dim z As Double = (c1 * c2 * s3) - (s1 * s2 * c3)
+        ' Worked example for Y = π alone: s2 = 1, c2 = 0, s1 = s3 = 0 and c1 = c3 = 1, so x =
         ' 0, y = 1, z = 0, w = 0. The diagonal then comes out as -1, 1, -1, which negates X
         ' and Z and keeps Y.
-        Dim w As Double = (s1 * mulS1S2) + (c1 * mulC1C2)
+        Dim w As Double = (c1 * mulC2C3) + (s1 * mulS2S3)
         Dim matrix As New Matrix4X4()
         ' For Y = π/2 alone, y = w = 0.7071 and x = z = 0, so elements 0-2 become (0, 0, -1)
         ' and elements 8-10 become (1, 0, 0).
