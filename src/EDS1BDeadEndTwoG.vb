@@ -151,7 +151,7 @@ Public Class EDS1BDeadEndTwoG
 
             'Initialize helper
             Dim smbHelper As New SymbolGeometryHelper
-            Dim bodyGeometry As Geometry3d
+            Dim geometry As Geometry3d
             Dim translation As Vector
             Dim orientation As Vector
             Dim pos As Collection(Of Position)
@@ -182,9 +182,9 @@ Public Class EDS1BDeadEndTwoG
                 pos.Add(New Position(0, (DimWid.Value) / 2, (DimLen.Value) / 2, False))
                 pos.Add(New Position(0, (-DimWid.Value) / 2, (DimLen.Value) / 2, False))
                 pos.Add(New Position(0, (-DimWid.Value) / 2, (-DimLen.Value) / 2, False))
-                bodyGeometry = New Projection3d(New LineString3d(pos), New Vector(1, 0, 0), (DimDep.Value - (DimDep.Value - DimInDep.Value)), True)
-                bodyGeometry.Transform(transform100)
-                SimplePhysical.Outputs("BodyBox1") = bodyGeometry
+                geometry = New Projection3d(New LineString3d(pos), New Vector(1, 0, 0), (DimDep.Value - (DimDep.Value - DimInDep.Value)), True)
+                geometry.Transform(transform100)
+                SimplePhysical.Outputs("BodyBox1") = geometry
             End If
 
             'Hub
@@ -199,9 +199,9 @@ Public Class EDS1BDeadEndTwoG
                 ' The helper matrix is reset before each cylinder so that only the Transform
                 ' call positions the shape.
                 smbHelper.SetActiveMatrix(New Matrix4X4)
-                bodyGeometry = smbHelper.CreateCylinder(OccurrenceConnection, (DimHubD.Value * 1.25) / 2, DimLen.Value + DimHubH.Value)
-                bodyGeometry.Transform(transform102)
-                SimplePhysical.Outputs("HubCylinder1") = bodyGeometry
+                geometry = smbHelper.CreateCylinder(OccurrenceConnection, (DimHubD.Value * 1.25) / 2, DimLen.Value + DimHubH.Value)
+                geometry.Transform(transform102)
+                SimplePhysical.Outputs("HubCylinder1") = geometry
             End If
 
             'Enclosure mounting
@@ -223,9 +223,9 @@ Public Class EDS1BDeadEndTwoG
                 transform102 = GetTransformationMatrix(translation, orientation)
                 transform102 = transform103 * transform102
                 smbHelper.SetActiveMatrix(New Matrix4X4)
-                bodyGeometry = smbHelper.CreateCylinder(OccurrenceConnection, (DimBoltDia.Value) / 2, DimMThk.Value)
-                bodyGeometry.Transform(transform102)
-                SimplePhysical.Outputs("Bolt1") = bodyGeometry
+                geometry = smbHelper.CreateCylinder(OccurrenceConnection, (DimBoltDia.Value) / 2, DimMThk.Value)
+                geometry.Transform(transform102)
+                SimplePhysical.Outputs("Bolt1") = geometry
             End If
             'left top
             If DimMThk.Value > 0 Then
@@ -234,9 +234,9 @@ Public Class EDS1BDeadEndTwoG
                 transform102 = GetTransformationMatrix(translation, orientation)
                 transform102 = transform103 * transform102
                 smbHelper.SetActiveMatrix(New Matrix4X4)
-                bodyGeometry = smbHelper.CreateCylinder(OccurrenceConnection, (DimBoltDia.Value) / 2, DimMThk.Value)
-                bodyGeometry.Transform(transform102)
-                SimplePhysical.Outputs("Bolt2") = bodyGeometry
+                geometry = smbHelper.CreateCylinder(OccurrenceConnection, (DimBoltDia.Value) / 2, DimMThk.Value)
+                geometry.Transform(transform102)
+                SimplePhysical.Outputs("Bolt2") = geometry
             End If
 
             'Mount Box 1
@@ -257,9 +257,9 @@ Public Class EDS1BDeadEndTwoG
                 pos.Add(New Position(0, ((DimSW.Value) / 4) / 2, (DimMThk.Value) / 2, False))
                 pos.Add(New Position(0, (-(DimSW.Value / 4)) / 2, (DimMThk.Value) / 2, False))
                 pos.Add(New Position(0, (-(DimSW.Value / 4)) / 2, (-DimMThk.Value) / 2, False))
-                bodyGeometry = New Projection3d(New LineString3d(pos), New Vector(1, 0, 0), (DimHubH.Value * 1.25), True)
-                bodyGeometry.Transform(transform102)
-                SimplePhysical.Outputs("MountBox1") = bodyGeometry
+                geometry = New Projection3d(New LineString3d(pos), New Vector(1, 0, 0), (DimHubH.Value * 1.25), True)
+                geometry.Transform(transform102)
+                SimplePhysical.Outputs("MountBox1") = geometry
             End If
 
             'Mount Box 2
@@ -281,9 +281,9 @@ Public Class EDS1BDeadEndTwoG
                 pos.Add(New Position(0, ((DimSW.Value / 2 + (DimHubD.Value * 1.25) / 2) / 2), (DimMThk.Value) / 2, False))
                 pos.Add(New Position(0, (-(DimSW.Value / 2 + (DimHubD.Value * 1.25) / 2) / 2), (DimMThk.Value) / 2, False))
                 pos.Add(New Position(0, (-(DimSW.Value / 2 + (DimHubD.Value * 1.25) / 2) / 2), (-DimMThk.Value) / 2, False))
-                bodyGeometry = New Projection3d(New LineString3d(pos), New Vector(1, 0, 0), (DimHubH.Value * 1.25), True)
-                bodyGeometry.Transform(transform102)
-                SimplePhysical.Outputs("MountBox2") = bodyGeometry
+                geometry = New Projection3d(New LineString3d(pos), New Vector(1, 0, 0), (DimHubH.Value * 1.25), True)
+                geometry.Transform(transform102)
+                SimplePhysical.Outputs("MountBox2") = geometry
             End If
 
             'left width/2 for the surface cover
@@ -316,9 +316,9 @@ Public Class EDS1BDeadEndTwoG
                 pos.Add(New Position(0, DimSW.Value / 2, (DimLen.Value) / 2, False))
                 pos.Add(New Position(0, -DimSW.Value / 2, DimLen.Value / 2, False))
                 pos.Add(New Position(0, -DimSW.Value / 2, (-DimLen.Value) / 2, False))
-                bodyGeometry = New Projection3d(New LineString3d(pos), New Vector(1, 0, 0), (DimSThk.Value * 0.25), True)
-                bodyGeometry.Transform(transform102)
-                SimplePhysical.Outputs("SurfaceCoverBox1") = bodyGeometry
+                geometry = New Projection3d(New LineString3d(pos), New Vector(1, 0, 0), (DimSThk.Value * 0.25), True)
+                geometry.Transform(transform102)
+                SimplePhysical.Outputs("SurfaceCoverBox1") = geometry
             End If
 
             'Left surface cover corners (two corners going up, and two going down. Tack onto side of dimSW.  Need two corners for enclosures without circle surface)
@@ -339,9 +339,9 @@ Public Class EDS1BDeadEndTwoG
                 pos.Add(New Position(0, ((DimSW.Value) * 0.7) / 2, (DimLen.Value * 0.7) / 2, False))
                 pos.Add(New Position(0, (-(DimSW.Value * 0.7)) / 2, (DimLen.Value * 0.7) / 2, False))
                 pos.Add(New Position(0, (-(DimSW.Value * 0.7)) / 2, (-(DimLen.Value * 0.7)) / 2, False))
-                bodyGeometry = New Projection3d(New LineString3d(pos), New Vector(1, 0, 0), (DimSThk.Value * 0.25), True)
-                bodyGeometry.Transform(transform102)
-                SimplePhysical.Outputs("SurfaceCoverBox2") = bodyGeometry
+                geometry = New Projection3d(New LineString3d(pos), New Vector(1, 0, 0), (DimSThk.Value * 0.25), True)
+                geometry.Transform(transform102)
+                SimplePhysical.Outputs("SurfaceCoverBox2") = geometry
             End If
 
             'Surface cover cylinder
@@ -353,9 +353,9 @@ Public Class EDS1BDeadEndTwoG
                 smbHelper.SetActiveMatrix(New Matrix4X4)
                 ' The radius is 0.1 * DimLen, 0.012938125 with defaults, and does not depend
                 ' on DimSW.
-                bodyGeometry = smbHelper.CreateCylinder(OccurrenceConnection, (DimLen.Value * 0.2) / 2, ((DimSThk.Value) * 0.5))
-                bodyGeometry.Transform(transform102)
-                SimplePhysical.Outputs("SurfaceCylinder1") = bodyGeometry
+                geometry = smbHelper.CreateCylinder(OccurrenceConnection, (DimLen.Value * 0.2) / 2, ((DimSThk.Value) * 0.5))
+                geometry.Transform(transform102)
+                SimplePhysical.Outputs("SurfaceCylinder1") = geometry
             End If
 
 
@@ -374,9 +374,9 @@ Public Class EDS1BDeadEndTwoG
                 transform102 = GetTransformationMatrix(translation, orientation)
                 transform102 = transform104 * transform102
                 smbHelper.SetActiveMatrix(New Matrix4X4)
-                bodyGeometry = smbHelper.CreateCylinder(OccurrenceConnection, (DimLen.Value * 0.2) / 2, ((DimSThk.Value) * 0.5))
-                bodyGeometry.Transform(transform102)
-                SimplePhysical.Outputs("Surface2Cylinder1") = bodyGeometry
+                geometry = smbHelper.CreateCylinder(OccurrenceConnection, (DimLen.Value * 0.2) / 2, ((DimSThk.Value) * 0.5))
+                geometry.Transform(transform102)
+                SimplePhysical.Outputs("Surface2Cylinder1") = geometry
             End If
 
             'RIGHT addition to surface cover to round off
@@ -394,9 +394,9 @@ Public Class EDS1BDeadEndTwoG
                 pos.Add(New Position(0, DimSW.Value / 2, (DimLen.Value) / 2, False))
                 pos.Add(New Position(0, -DimSW.Value / 2, DimLen.Value / 2, False))
                 pos.Add(New Position(0, -DimSW.Value / 2, (-DimLen.Value) / 2, False))
-                bodyGeometry = New Projection3d(New LineString3d(pos), New Vector(1, 0, 0), (DimSThk.Value * 0.25), True)
-                bodyGeometry.Transform(transform102)
-                SimplePhysical.Outputs("SurfaceCover2Box1") = bodyGeometry
+                geometry = New Projection3d(New LineString3d(pos), New Vector(1, 0, 0), (DimSThk.Value * 0.25), True)
+                geometry.Transform(transform102)
+                SimplePhysical.Outputs("SurfaceCover2Box1") = geometry
             End If
 
             'RIGHT surface cover corners (two corners going up, and two going down. Tack onto side of dimSW.  Need two corners for enclosures without circle surface)
@@ -415,9 +415,9 @@ Public Class EDS1BDeadEndTwoG
                 pos.Add(New Position(0, ((DimSW.Value) * 0.7) / 2, (DimLen.Value * 0.7) / 2, False))
                 pos.Add(New Position(0, (-(DimSW.Value * 0.7)) / 2, (DimLen.Value * 0.7) / 2, False))
                 pos.Add(New Position(0, (-(DimSW.Value * 0.7)) / 2, (-(DimLen.Value * 0.7)) / 2, False))
-                bodyGeometry = New Projection3d(New LineString3d(pos), New Vector(1, 0, 0), (DimSThk.Value * 0.25), True)
-                bodyGeometry.Transform(transform102)
-                SimplePhysical.Outputs("SurfaceCover2Box2") = bodyGeometry
+                geometry = New Projection3d(New LineString3d(pos), New Vector(1, 0, 0), (DimSThk.Value * 0.25), True)
+                geometry.Transform(transform102)
+                SimplePhysical.Outputs("SurfaceCover2Box2") = geometry
             End If
 
         Catch ex As Exception
@@ -517,10 +517,10 @@ Public Class EDS1BDeadEndTwoG
     ''' Creates the datum point
     ''' </summary>
     Private Function CreateDatumPoint1() As BusinessObject
-        Dim port0 As New Position(0, 0, 0)
+        Dim origin As New Position(0, 0, 0)
         Dim businessObject As BusinessObject = _
         CreateDatumShape("DatumPoint1", AspectID.Structure, _
-                         AxisDirection.XAxis, port0, False)
+                         AxisDirection.XAxis, origin, False)
         EvaluateDatumPoint1(businessObject)
         Return businessObject
     End Function
@@ -531,11 +531,11 @@ Public Class EDS1BDeadEndTwoG
     Private Sub EvaluateDatumPoint1(ByVal businessObject As BusinessObject)
         ' This pins the datum to the parent origin each time it is evaluated, which happens
         ' only while the user does not control it.
-        Dim cone As GenericShape = businessObject
+        Dim datumShape As GenericShape = businessObject
         ' It is recommended to use the CreateDatumShape from 
         ' Ingr.SP3D.Equipment.Middle.EquipmentAssemblyDefinition
         ' to create a datum
-        SetChildPositonRelativeToParent(cone, New Position(0, 0, 0))
+        SetChildPositonRelativeToParent(datumShape, New Position(0, 0, 0))
     End Sub
 
     Private Function ArcTan(ByVal d As Double) As Double

@@ -120,18 +120,18 @@ Public Class EDS1BThruFeedTwoG
     ''' -1, 1, -1 (a half turn that flips X and Z). Y = π/2 turns the X axis onto the Z line.
     ''' </summary>
     Private Function GetTransformationMatrix(ByVal translation As Vector, ByVal eulerAngles As Vector)
-        Dim c2 As Double = Math.Sin(eulerAngles.Y / 2)
-        Dim s2 As Double = Math.Cos(eulerAngles.Y / 2)
-        Dim c3 As Double = Math.Sin(eulerAngles.Z / 2)
-        Dim s3 As Double = Math.Cos(eulerAngles.Z / 2)
-        Dim c1 As Double = Math.Sin(eulerAngles.X / 2)
-        Dim s1 As Double = Math.Cos(eulerAngles.X / 2)
-        Dim c2c3 As Double = s2 * s3
-        Dim s2s3 As Double = c2 * c3
-        Dim w As Double = c1 * c2c3 - s1 * s2s3
-        Dim x As Double = s1 * c2 * s3 + c1 * s2 * c3
-        Dim y As Double = s1 * s2 * c3 - c1 * c2 * s3
-        Dim z As Double = s1 * c2c3 + c1 * s2s3
+        Dim s2 As Double = Math.Sin(eulerAngles.Y / 2)
+        Dim c2 As Double = Math.Cos(eulerAngles.Y / 2)
+        Dim s3 As Double = Math.Sin(eulerAngles.Z / 2)
+        Dim c3 As Double = Math.Cos(eulerAngles.Z / 2)
+        Dim s1 As Double = Math.Sin(eulerAngles.X / 2)
+        Dim c1 As Double = Math.Cos(eulerAngles.X / 2)
+        Dim c2c3 As Double = c2 * c3
+        Dim s2s3 As Double = s2 * s3
+        Dim w As Double = s1 * c2c3 - c1 * s2s3
+        Dim x As Double = c1 * s2 * c3 + s1 * c2 * s3
+        Dim y As Double = c1 * c2 * s3 - s1 * s2 * c3
+        Dim z As Double = c1 * c2c3 + s1 * s2s3
 
         Dim transformationMatrix As New Matrix4X4
         transformationMatrix.SetIndexValue(0, z * z + w * w - x * x - y * y)
@@ -163,12 +163,12 @@ Public Class EDS1BThruFeedTwoG
             Dim symbolGeometryHelper As New SymbolGeometryHelper
             Dim symbolTranslation As Vector
             Dim symbolEulerAngles As Vector
-            Dim hubMatrix As New Matrix4X4 'No Translation or Rotation
-            Dim bodyMatrix As New Matrix4X4 'No Translation or Rotation
+            Dim symbolMatrix As New Matrix4X4 'No Translation or Rotation
+            Dim mountMatrix As New Matrix4X4 'No Translation or Rotation
             Dim surfaceMatrix As New Matrix4X4 'No Translation or Rotation
             Dim surface2Matrix As New Matrix4X4 'No Translation or Rotation
             Dim bodyOutput As Projection3d
-            Dim hubOutput As Projection3d
+            Dim hubAndMountOutput As Projection3d
             Dim boltOutput As Projection3d
             ' This test reduces to DimInDep > 0, and the projection length also reduces to
             ' DimInDep. With the defaults, the offset is -(0.0777875 - 0.0682625) = -0.009525.
@@ -177,7 +177,7 @@ Public Class EDS1BThruFeedTwoG
             If DimDep.Value - (DimDep.Value - DimInDep.Value) > 0 Then
                 symbolTranslation = New Vector(0 - (DimDep.Value - DimInDep.Value), 0, 0)
                 symbolEulerAngles = New Vector(0, 180 * Math.PI / 180, 0)
-                hubMatrix = GetTransformationMatrix(symbolTranslation, symbolEulerAngles)
+                symbolMatrix = GetTransformationMatrix(symbolTranslation, symbolEulerAngles)
 
                 ' The helper is reset before each primitive, so the only placement a primitive
                 ' gets is the Transform call that follows it.
@@ -190,7 +190,7 @@ Public Class EDS1BThruFeedTwoG
                 controlPoints.Add(New Position(0, 0 - (DimWid.Value / 2), 0 - (DimLen.Value / 2)))
                 bodyOutput = New Projection3d(New LineString3d(controlPoints), New Vector(1.0, 0.0, 0.0), DimDep.Value - (DimDep.Value - DimInDep.Value), True)
 
-                bodyOutput.Transform(hubMatrix)
+                bodyOutput.Transform(symbolMatrix)
                 SimplePhysical.Outputs.Item("BodyBox1") = bodyOutput
             End If
 
@@ -201,45 +201,45 @@ Public Class EDS1BThruFeedTwoG
                 ' 0.12938125 + 2 × 0.0206375 = 0.17065625, so Z = 0.085328125.
                 symbolTranslation = New Vector(0 - DimHubDist.Value, 0, (DimLen.Value + (2 * DimHubH.Value)) / 2)
                 symbolEulerAngles = New Vector(0, 90 * Math.PI / 180, 0)
-                hubMatrix = GetTransformationMatrix(symbolTranslation, symbolEulerAngles)
+                symbolMatrix = GetTransformationMatrix(symbolTranslation, symbolEulerAngles)
 
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
                 ' The hub radius is 1.25 × DimHubD / 2, which is 0.0079375 with the defaults. It
                 ' is drawn larger than DimHubD, and the mount boxes below use the same 1.25
                 ' factor.
-                hubOutput = symbolGeometryHelper.CreateCylinder(OccurrenceConnection, ((DimHubD.Value * 1.25) / 2), DimLen.Value + (2 * DimHubH.Value))
+                hubAndMountOutput = symbolGeometryHelper.CreateCylinder(OccurrenceConnection, ((DimHubD.Value * 1.25) / 2), DimLen.Value + (2 * DimHubH.Value))
 
-                hubOutput.Transform(hubMatrix)
-                SimplePhysical.Outputs.Item("HubCylinder1") = hubOutput
+                hubAndMountOutput.Transform(symbolMatrix)
+                SimplePhysical.Outputs.Item("HubCylinder1") = hubAndMountOutput
             End If
 
             symbolTranslation = New Vector(0, 0, 0)
             symbolEulerAngles = New Vector(0, 0, 0)
-            bodyMatrix = GetTransformationMatrix(symbolTranslation, symbolEulerAngles)
+            mountMatrix = GetTransformationMatrix(symbolTranslation, symbolEulerAngles)
             If DimMThk.Value > 0 Then
                 ' The two bolts sit at (±DimBoltH, ±DimBoltV / 2) with matching signs, on
                 ' diagonally opposite corners. Each is DimMThk long, so both are skipped when
                 ' DimMThk is 0.
                 symbolTranslation = New Vector(0, DimBoltH.Value, (DimBoltV.Value) / 2)
                 symbolEulerAngles = New Vector(0, 180 * Math.PI / 180, 0)
-                hubMatrix = GetTransformationMatrix(symbolTranslation, symbolEulerAngles)
-                ' bodyMatrix is identity here (zero translation and angles), so this product
-                ' leaves the bolt placement unchanged. A change to bodyMatrix moves the bolts and
+                symbolMatrix = GetTransformationMatrix(symbolTranslation, symbolEulerAngles)
+                ' mountMatrix is identity here (zero translation and angles), so this product
+                ' leaves the bolt placement unchanged. A change to mountMatrix moves the bolts and
                 ' mount boxes together.
-                hubMatrix = bodyMatrix * hubMatrix
+                symbolMatrix = mountMatrix * symbolMatrix
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
                 boltOutput = symbolGeometryHelper.CreateCylinder(OccurrenceConnection, DimBoltDia.Value / 2, DimMThk.Value)
-                boltOutput.Transform(hubMatrix)
+                boltOutput.Transform(symbolMatrix)
                 SimplePhysical.Outputs.Item("Bolt1") = boltOutput
             End If
             If DimMThk.Value > 0 Then
                 symbolTranslation = New Vector(0, 0 - DimBoltH.Value, 0 - (DimBoltV.Value) / 2)
                 symbolEulerAngles = New Vector(0, 180 * Math.PI / 180, 0)
-                hubMatrix = GetTransformationMatrix(symbolTranslation, symbolEulerAngles)
-                hubMatrix = bodyMatrix * hubMatrix
+                symbolMatrix = GetTransformationMatrix(symbolTranslation, symbolEulerAngles)
+                symbolMatrix = mountMatrix * symbolMatrix
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
                 boltOutput = symbolGeometryHelper.CreateCylinder(OccurrenceConnection, DimBoltDia.Value / 2, DimMThk.Value)
-                boltOutput.Transform(hubMatrix)
+                boltOutput.Transform(symbolMatrix)
                 SimplePhysical.Outputs.Item("Bolt2") = boltOutput
             End If
             ' Multiplying by 1.25 does not change the sign, so this only tests DimHubH > 0.
@@ -249,8 +249,8 @@ Public Class EDS1BThruFeedTwoG
                 ' MountBox2 mirrors this in Y and Z and turns by -90° instead of +90°.
                 symbolTranslation = New Vector(0 - (DimMThk.Value / 2), (DimSW.Value / 4) - (((DimHubD.Value * 1.25) / 4)), (DimLen.Value / 2) + DimHubH.Value)
                 symbolEulerAngles = New Vector(0, 90 * Math.PI / 180, 0)
-                hubMatrix = GetTransformationMatrix(symbolTranslation, symbolEulerAngles)
-                hubMatrix = bodyMatrix * hubMatrix
+                symbolMatrix = GetTransformationMatrix(symbolTranslation, symbolEulerAngles)
+                symbolMatrix = mountMatrix * symbolMatrix
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
                 Dim controlPoints As New System.Collections.ObjectModel.Collection(Of Position)
                 ' The profile half-width is (DimSW / 2 + 1.25 × DimHubD / 2) / 2. With the
@@ -261,15 +261,15 @@ Public Class EDS1BThruFeedTwoG
                 controlPoints.Add(New Position(0, 0 + (((DimSW.Value / 2) + ((DimHubD.Value * 1.25) / 2)) / 2), 0 + (DimMThk.Value / 2)))
                 controlPoints.Add(New Position(0, 0 - (((DimSW.Value / 2) + ((DimHubD.Value * 1.25) / 2)) / 2), 0 + (DimMThk.Value / 2)))
                 controlPoints.Add(New Position(0, 0 - (((DimSW.Value / 2) + ((DimHubD.Value * 1.25) / 2)) / 2), 0 - (DimMThk.Value / 2)))
-                hubOutput = New Projection3d(New LineString3d(controlPoints), New Vector(1.0, 0.0, 0.0), DimHubH.Value * 1.25, True)
-                hubOutput.Transform(hubMatrix)
-                SimplePhysical.Outputs.Item("MountBox1") = hubOutput
+                hubAndMountOutput = New Projection3d(New LineString3d(controlPoints), New Vector(1.0, 0.0, 0.0), DimHubH.Value * 1.25, True)
+                hubAndMountOutput.Transform(symbolMatrix)
+                SimplePhysical.Outputs.Item("MountBox1") = hubAndMountOutput
             End If
             If DimHubH.Value * 1.25 > 0 Then
                 symbolTranslation = New Vector(0 - (DimMThk.Value / 2), 0 - (DimSW.Value / 4) + (((DimHubD.Value * 1.25) / 4)), 0 - (DimLen.Value / 2) - DimHubH.Value)
                 symbolEulerAngles = New Vector(0, -90 * Math.PI / 180, 0)
-                hubMatrix = GetTransformationMatrix(symbolTranslation, symbolEulerAngles)
-                hubMatrix = bodyMatrix * hubMatrix
+                symbolMatrix = GetTransformationMatrix(symbolTranslation, symbolEulerAngles)
+                symbolMatrix = mountMatrix * symbolMatrix
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
                 Dim controlPoints As New System.Collections.ObjectModel.Collection(Of Position)
                 controlPoints.Add(New Position(0, 0 - (((DimSW.Value / 2) + ((DimHubD.Value * 1.25) / 2)) / 2), 0 - (DimMThk.Value / 2)))
@@ -277,9 +277,9 @@ Public Class EDS1BThruFeedTwoG
                 controlPoints.Add(New Position(0, 0 + (((DimSW.Value / 2) + ((DimHubD.Value * 1.25) / 2)) / 2), 0 + (DimMThk.Value / 2)))
                 controlPoints.Add(New Position(0, 0 - (((DimSW.Value / 2) + ((DimHubD.Value * 1.25) / 2)) / 2), 0 + (DimMThk.Value / 2)))
                 controlPoints.Add(New Position(0, 0 - (((DimSW.Value / 2) + ((DimHubD.Value * 1.25) / 2)) / 2), 0 - (DimMThk.Value / 2)))
-                hubOutput = New Projection3d(New LineString3d(controlPoints), New Vector(1.0, 0.0, 0.0), DimHubH.Value * 1.25, True)
-                hubOutput.Transform(hubMatrix)
-                SimplePhysical.Outputs.Item("MountBox2") = hubOutput
+                hubAndMountOutput = New Projection3d(New LineString3d(controlPoints), New Vector(1.0, 0.0, 0.0), DimHubH.Value * 1.25, True)
+                hubAndMountOutput.Transform(symbolMatrix)
+                SimplePhysical.Outputs.Item("MountBox2") = hubAndMountOutput
             End If
 
             'Surface Cover 1
@@ -298,8 +298,8 @@ Public Class EDS1BThruFeedTwoG
             If DimSThk.Value * 0.25 > 0 Then
                 symbolTranslation = New Vector(0 - DimDep.Value, 0, 0)
                 symbolEulerAngles = New Vector(0, 180 * Math.PI / 180, 0)
-                hubMatrix = GetTransformationMatrix(symbolTranslation, symbolEulerAngles)
-                hubMatrix = surfaceMatrix * hubMatrix
+                symbolMatrix = GetTransformationMatrix(symbolTranslation, symbolEulerAngles)
+                symbolMatrix = surfaceMatrix * symbolMatrix
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
                 Dim controlPoints As New System.Collections.ObjectModel.Collection(Of Position)
                 controlPoints.Add(New Position(0, 0 - (DimSW.Value / 2), 0 - (DimLen.Value / 2)))
@@ -308,14 +308,14 @@ Public Class EDS1BThruFeedTwoG
                 controlPoints.Add(New Position(0, 0 - (DimSW.Value / 2), 0 + (DimLen.Value / 2)))
                 controlPoints.Add(New Position(0, 0 - (DimSW.Value / 2), 0 - (DimLen.Value / 2)))
                 surfaceOutput = New Projection3d(New LineString3d(controlPoints), New Vector(1.0, 0.0, 0.0), DimSThk.Value * (1 / 4), True)
-                surfaceOutput.Transform(hubMatrix)
+                surfaceOutput.Transform(symbolMatrix)
                 SimplePhysical.Outputs.Item("SurfaceCoverBox1") = surfaceOutput
             End If
             If DimSThk.Value * 0.25 > 0 Then
                 symbolTranslation = New Vector(0 - DimDep.Value - (DimSThk.Value * (1 / 4)), 0, 0)
                 symbolEulerAngles = New Vector(0, 180 * Math.PI / 180, 0)
-                hubMatrix = GetTransformationMatrix(symbolTranslation, symbolEulerAngles)
-                hubMatrix = surfaceMatrix * hubMatrix
+                symbolMatrix = GetTransformationMatrix(symbolTranslation, symbolEulerAngles)
+                symbolMatrix = surfaceMatrix * symbolMatrix
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
                 Dim controlPoints As New System.Collections.ObjectModel.Collection(Of Position)
                 ' The second layer uses 70% of DimSW and DimLen, so it sits inside the first
@@ -326,19 +326,19 @@ Public Class EDS1BThruFeedTwoG
                 controlPoints.Add(New Position(0, 0 - ((DimSW.Value * 0.7) / 2), 0 + ((DimLen.Value * 0.7) / 2)))
                 controlPoints.Add(New Position(0, 0 - ((DimSW.Value * 0.7) / 2), 0 - ((DimLen.Value * 0.7) / 2)))
                 surfaceOutput = New Projection3d(New LineString3d(controlPoints), New Vector(1.0, 0.0, 0.0), DimSThk.Value * (1 / 4), True)
-                surfaceOutput.Transform(hubMatrix)
+                surfaceOutput.Transform(symbolMatrix)
                 SimplePhysical.Outputs.Item("SurfaceCoverBox2") = surfaceOutput
             End If
 
             If DimSThk.Value * 0.5 > 0 Then
                 symbolTranslation = New Vector(0 - DimDep.Value - (DimSThk.Value * (1 / 2)), 0, 0)
                 symbolEulerAngles = New Vector(0, 180 * Math.PI / 180, 0)
-                hubMatrix = GetTransformationMatrix(symbolTranslation, symbolEulerAngles)
-                hubMatrix = surfaceMatrix * hubMatrix
+                symbolMatrix = GetTransformationMatrix(symbolTranslation, symbolEulerAngles)
+                symbolMatrix = surfaceMatrix * symbolMatrix
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
                 ' The cylinder radius is DimLen × 0.1 (0.012938125 with the defaults).
                 surfaceOutput = symbolGeometryHelper.CreateCylinder(OccurrenceConnection, ((DimLen.Value * 0.2) / 2), DimSThk.Value * (1 / 2))
-                surfaceOutput.Transform(hubMatrix)
+                surfaceOutput.Transform(symbolMatrix)
                 SimplePhysical.Outputs.Item("SurfaceCylinder1") = surfaceOutput
             End If
 
@@ -353,18 +353,18 @@ Public Class EDS1BThruFeedTwoG
             If DimSThk.Value * 0.5 > 0 Then
                 symbolTranslation = New Vector(0 - DimDep.Value - (DimSThk.Value * (1 / 2)), 0, 0)
                 symbolEulerAngles = New Vector(0, 180 * Math.PI / 180, 0)
-                hubMatrix = GetTransformationMatrix(symbolTranslation, symbolEulerAngles)
-                hubMatrix = surface2Matrix * hubMatrix
+                symbolMatrix = GetTransformationMatrix(symbolTranslation, symbolEulerAngles)
+                symbolMatrix = surface2Matrix * symbolMatrix
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
                 surface2Output = symbolGeometryHelper.CreateCylinder(OccurrenceConnection, ((DimLen.Value * 0.2) / 2), DimSThk.Value * (1 / 2))
-                surface2Output.Transform(hubMatrix)
+                surface2Output.Transform(symbolMatrix)
                 SimplePhysical.Outputs.Item("Surface2Cylinder1") = surface2Output
             End If
             If DimSThk.Value * 0.25 > 0 Then
                 symbolTranslation = New Vector(0 - DimDep.Value, 0, 0)
                 symbolEulerAngles = New Vector(0, 180 * Math.PI / 180, 0)
-                hubMatrix = GetTransformationMatrix(symbolTranslation, symbolEulerAngles)
-                hubMatrix = surface2Matrix * hubMatrix
+                symbolMatrix = GetTransformationMatrix(symbolTranslation, symbolEulerAngles)
+                symbolMatrix = surface2Matrix * symbolMatrix
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
                 Dim controlPoints As New System.Collections.ObjectModel.Collection(Of Position)
                 controlPoints.Add(New Position(0, 0 - (DimSW.Value / 2), 0 - (DimLen.Value / 2)))
@@ -373,14 +373,14 @@ Public Class EDS1BThruFeedTwoG
                 controlPoints.Add(New Position(0, 0 - (DimSW.Value / 2), 0 + (DimLen.Value / 2)))
                 controlPoints.Add(New Position(0, 0 - (DimSW.Value / 2), 0 - (DimLen.Value / 2)))
                 surface2Output = New Projection3d(New LineString3d(controlPoints), New Vector(1.0, 0.0, 0.0), DimSThk.Value * (1 / 4), True)
-                surface2Output.Transform(hubMatrix)
+                surface2Output.Transform(symbolMatrix)
                 SimplePhysical.Outputs.Item("SurfaceCover2Box1") = surface2Output
             End If
             If DimSThk.Value * 0.25 > 0 Then
                 symbolTranslation = New Vector(0 - DimDep.Value - (DimSThk.Value * (1 / 4)), 0, 0)
                 symbolEulerAngles = New Vector(0, 180 * Math.PI / 180, 0)
-                hubMatrix = GetTransformationMatrix(symbolTranslation, symbolEulerAngles)
-                hubMatrix = surface2Matrix * hubMatrix
+                symbolMatrix = GetTransformationMatrix(symbolTranslation, symbolEulerAngles)
+                symbolMatrix = surface2Matrix * symbolMatrix
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
                 Dim controlPoints As New System.Collections.ObjectModel.Collection(Of Position)
                 controlPoints.Add(New Position(0, 0 - ((DimSW.Value * 0.7) / 2), 0 - ((DimLen.Value * 0.7) / 2)))
@@ -389,13 +389,13 @@ Public Class EDS1BThruFeedTwoG
                 controlPoints.Add(New Position(0, 0 - ((DimSW.Value * 0.7) / 2), 0 + ((DimLen.Value * 0.7) / 2)))
                 controlPoints.Add(New Position(0, 0 - ((DimSW.Value * 0.7) / 2), 0 - ((DimLen.Value * 0.7) / 2)))
                 surface2Output = New Projection3d(New LineString3d(controlPoints), New Vector(1.0, 0.0, 0.0), DimSThk.Value * (1 / 4), True)
-                surface2Output.Transform(hubMatrix)
+                surface2Output.Transform(symbolMatrix)
                 SimplePhysical.Outputs.Item("SurfaceCover2Box2") = surface2Output
             End If
 
             symbolTranslation = New Vector(0, 0, 0)
             symbolEulerAngles = New Vector(0, 0, 0)
-            bodyMatrix = GetTransformationMatrix(symbolTranslation, symbolEulerAngles)
+            mountMatrix = GetTransformationMatrix(symbolTranslation, symbolEulerAngles)
             symbolTranslation = New Vector(0, 0 - (DimSW.Value / 2) + (DimWid.Value / 2), 0)
             symbolEulerAngles = New Vector(0, 0, 0)
             surfaceMatrix = GetTransformationMatrix(symbolTranslation, symbolEulerAngles)
@@ -405,7 +405,7 @@ Public Class EDS1BThruFeedTwoG
 
             symbolTranslation = New Vector(0, 0, 0)
             symbolEulerAngles = New Vector(0, 0, 0)
-            bodyMatrix = GetTransformationMatrix(symbolTranslation, symbolEulerAngles)
+            mountMatrix = GetTransformationMatrix(symbolTranslation, symbolEulerAngles)
             symbolTranslation = New Vector(0, 0 - (DimSW.Value / 2) + (DimWid.Value / 2), 0)
             symbolEulerAngles = New Vector(0, 0, 0)
             surfaceMatrix = GetTransformationMatrix(symbolTranslation, symbolEulerAngles)
@@ -415,7 +415,7 @@ Public Class EDS1BThruFeedTwoG
 
             symbolTranslation = New Vector(0, 0, 0)
             symbolEulerAngles = New Vector(0, 0, 0)
-            bodyMatrix = GetTransformationMatrix(symbolTranslation, symbolEulerAngles)
+            mountMatrix = GetTransformationMatrix(symbolTranslation, symbolEulerAngles)
             symbolTranslation = New Vector(0, 0 - (DimSW.Value / 2) + (DimWid.Value / 2), 0)
             symbolEulerAngles = New Vector(0, 0, 0)
             surfaceMatrix = GetTransformationMatrix(symbolTranslation, symbolEulerAngles)
@@ -425,7 +425,7 @@ Public Class EDS1BThruFeedTwoG
 
             symbolTranslation = New Vector(0, 0, 0)
             symbolEulerAngles = New Vector(0, 0, 0)
-            bodyMatrix = GetTransformationMatrix(symbolTranslation, symbolEulerAngles)
+            mountMatrix = GetTransformationMatrix(symbolTranslation, symbolEulerAngles)
             symbolTranslation = New Vector(0, 0 - (DimSW.Value / 2) + (DimWid.Value / 2), 0)
             symbolEulerAngles = New Vector(0, 0, 0)
             surfaceMatrix = GetTransformationMatrix(symbolTranslation, symbolEulerAngles)
@@ -435,7 +435,7 @@ Public Class EDS1BThruFeedTwoG
 
             symbolTranslation = New Vector(0, 0, 0)
             symbolEulerAngles = New Vector(0, 0, 0)
-            bodyMatrix = GetTransformationMatrix(symbolTranslation, symbolEulerAngles)
+            mountMatrix = GetTransformationMatrix(symbolTranslation, symbolEulerAngles)
             symbolTranslation = New Vector(0, 0 - (DimSW.Value / 2) + (DimWid.Value / 2), 0)
             symbolEulerAngles = New Vector(0, 0, 0)
             surfaceMatrix = GetTransformationMatrix(symbolTranslation, symbolEulerAngles)

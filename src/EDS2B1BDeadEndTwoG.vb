@@ -125,7 +125,7 @@ Public Class EDS2B1BDeadEndTwoG
         Dim translation As Vector
         Dim eulerAngles As Vector
         Dim ctrlPoint As ControlPoint
-        Dim boxGeometry As Geometry3d
+        Dim geometry As Geometry3d
         Dim boxTrace As BusinessObject
         Dim pointList As List(Of Position)
         Dim positions As Collection(Of Position)
@@ -163,11 +163,11 @@ Public Class EDS2B1BDeadEndTwoG
                 positions.Add(New Position(0, DimWid.Value / 2, DimLen.Value / 2, False))
                 positions.Add(New Position(0, -DimWid.Value / 2, DimLen.Value / 2, False))
                 positions.Add(New Position(0, -DimWid.Value / 2, -DimLen.Value / 2, False))
-                boxGeometry = New Projection3d(New LineString3d(positions), New Vector(1, 0, 0), DimDep.Value - (DimDep.Value - DimInDep.Value), True)
+                geometry = New Projection3d(New LineString3d(positions), New Vector(1, 0, 0), DimDep.Value - (DimDep.Value - DimInDep.Value), True)
 
-                boxGeometry.Transform(transformMat)
+                geometry.Transform(transformMat)
 
-                Me.SimplePhysical.Outputs("BodyBox1") = boxGeometry
+                Me.SimplePhysical.Outputs("BodyBox1") = geometry
 
             End If
 
@@ -183,10 +183,10 @@ Public Class EDS2B1BDeadEndTwoG
 
                 geometryHelper.SetActiveMatrix(New Matrix4X4())
 
-                boxGeometry = geometryHelper.CreateCylinder(OccurrenceConnection, DimHubD.Value * 1.25 / 2, DimLen.Value + DimHubH.Value)
-                boxGeometry.Transform(transformMat)
+                geometry = geometryHelper.CreateCylinder(OccurrenceConnection, DimHubD.Value * 1.25 / 2, DimLen.Value + DimHubH.Value)
+                geometry.Transform(transformMat)
 
-                Me.SimplePhysical.Outputs("HubCylinder1") = boxGeometry
+                Me.SimplePhysical.Outputs("HubCylinder1") = geometry
 
             End If
 
@@ -210,10 +210,10 @@ Public Class EDS2B1BDeadEndTwoG
                 transformMat = cableMat * transformMat
 
                 geometryHelper.SetActiveMatrix(New Matrix4X4())
-                boxGeometry = geometryHelper.CreateCylinder(OccurrenceConnection, DimBoltDia.Value / 2, DimMThk.Value)
-                boxGeometry.Transform(transformMat)
+                geometry = geometryHelper.CreateCylinder(OccurrenceConnection, DimBoltDia.Value / 2, DimMThk.Value)
+                geometry.Transform(transformMat)
 
-                Me.SimplePhysical.Outputs("Bolt1") = boxGeometry
+                Me.SimplePhysical.Outputs("Bolt1") = geometry
 
             End If
 
@@ -225,10 +225,10 @@ Public Class EDS2B1BDeadEndTwoG
                 transformMat = cableMat * transformMat
 
                 geometryHelper.SetActiveMatrix(New Matrix4X4())
-                boxGeometry = geometryHelper.CreateCylinder(OccurrenceConnection, DimBoltDia.Value / 2, DimMThk.Value)
-                boxGeometry.Transform(transformMat)
+                geometry = geometryHelper.CreateCylinder(OccurrenceConnection, DimBoltDia.Value / 2, DimMThk.Value)
+                geometry.Transform(transformMat)
 
-                Me.SimplePhysical.Outputs("Bolt2") = boxGeometry
+                Me.SimplePhysical.Outputs("Bolt2") = geometry
             End If
 
 
@@ -257,10 +257,10 @@ Public Class EDS2B1BDeadEndTwoG
                 positions.Add(New Position(0, -(DimSW.Value / 4) / 2, DimMThk.Value / 2, False))
                 positions.Add(New Position(0, -(DimSW.Value / 4) / 2, -DimMThk.Value / 2, False))
 
-                boxGeometry = New Projection3d(New LineString3d(positions), New Vector(1.0, 0.0, 0.0), DimHubH.Value * 1.25, True)
-                boxGeometry.Transform(transformMat)
+                geometry = New Projection3d(New LineString3d(positions), New Vector(1.0, 0.0, 0.0), DimHubH.Value * 1.25, True)
+                geometry.Transform(transformMat)
 
-                Me.SimplePhysical.Outputs("MountBox1") = boxGeometry
+                Me.SimplePhysical.Outputs("MountBox1") = geometry
 
             End If
 
@@ -288,10 +288,10 @@ Public Class EDS2B1BDeadEndTwoG
                 positions.Add(New Position(0, -(DimSW.Value / 2 + DimHubD.Value * 1.25 / 2) / 2, DimMThk.Value / 2, False))
                 positions.Add(New Position(0, -(DimSW.Value / 2 + DimHubD.Value * 1.25 / 2) / 2, -DimMThk.Value / 2, False))
 
-                boxGeometry = New Projection3d(New LineString3d(positions), New Vector(1.0, 0.0, 0.0), DimHubH.Value * 1.25, True)
-                boxGeometry.Transform(transformMat)
+                geometry = New Projection3d(New LineString3d(positions), New Vector(1.0, 0.0, 0.0), DimHubH.Value * 1.25, True)
+                geometry.Transform(transformMat)
 
-                Me.SimplePhysical.Outputs("MountBox2") = boxGeometry
+                Me.SimplePhysical.Outputs("MountBox2") = geometry
 
             End If
 
@@ -322,9 +322,9 @@ Public Class EDS2B1BDeadEndTwoG
                 positions.Add(New Position(0, -DimSW.Value / 2, DimLen.Value / 2, False))
                 positions.Add(New Position(0, -DimSW.Value / 2, -DimLen.Value / 2, False))
 
-                boxGeometry = New Projection3d(New LineString3d(positions), New Vector(1.0, 0.0, 0.0), DimSThk.Value * 0.25, True)
-                boxGeometry.Transform(transformMat)
-                Me.SimplePhysical.Outputs("SurfaceCoverBox1") = boxGeometry
+                geometry = New Projection3d(New LineString3d(positions), New Vector(1.0, 0.0, 0.0), DimSThk.Value * 0.25, True)
+                geometry.Transform(transformMat)
+                Me.SimplePhysical.Outputs("SurfaceCoverBox1") = geometry
             End If
 
             If (DimSThk.Value * 0.25 > 0) Then
@@ -346,9 +346,9 @@ Public Class EDS2B1BDeadEndTwoG
                 positions.Add(New Position(0, -(DimSW.Value * 0.7) / 2, DimLen.Value * 0.7 / 2, False))
                 positions.Add(New Position(0, -(DimSW.Value * 0.7) / 2, -(DimLen.Value * 0.7) / 2, False))
 
-                boxGeometry = New Projection3d(New LineString3d(positions), New Vector(1.0, 0.0, 0.0), DimSThk.Value * 0.25, True)
-                boxGeometry.Transform(transformMat)
-                Me.SimplePhysical.Outputs("SurfaceCoverBox2") = boxGeometry
+                geometry = New Projection3d(New LineString3d(positions), New Vector(1.0, 0.0, 0.0), DimSThk.Value * 0.25, True)
+                geometry.Transform(transformMat)
+                Me.SimplePhysical.Outputs("SurfaceCoverBox2") = geometry
             End If
 
             If (DimSThk.Value * 0.5 > 0) Then
@@ -362,10 +362,10 @@ Public Class EDS2B1BDeadEndTwoG
 
                 ' The cylinder radius is a tenth of DimLen (0.012938125). The first cover has
                 ' one cylinder, at Z = 0.
-                boxGeometry = geometryHelper.CreateCylinder(OccurrenceConnection, DimLen.Value * 0.2 / 2, DimSThk.Value * 0.5)
-                boxGeometry.Transform(transformMat)
+                geometry = geometryHelper.CreateCylinder(OccurrenceConnection, DimLen.Value * 0.2 / 2, DimSThk.Value * 0.5)
+                geometry.Transform(transformMat)
 
-                Me.SimplePhysical.Outputs("SurfaceCylinder1") = boxGeometry
+                Me.SimplePhysical.Outputs("SurfaceCylinder1") = geometry
 
             End If
 
@@ -386,10 +386,10 @@ Public Class EDS2B1BDeadEndTwoG
 
                 geometryHelper.SetActiveMatrix(New Matrix4X4())
 
-                boxGeometry = geometryHelper.CreateCylinder(OccurrenceConnection, DimLen.Value * 0.2 / 2, DimSThk.Value * 0.5)
-                boxGeometry.Transform(transformMat)
+                geometry = geometryHelper.CreateCylinder(OccurrenceConnection, DimLen.Value * 0.2 / 2, DimSThk.Value * 0.5)
+                geometry.Transform(transformMat)
 
-                Me.SimplePhysical.Outputs("Surface2Cylinder1") = boxGeometry
+                Me.SimplePhysical.Outputs("Surface2Cylinder1") = geometry
 
             End If
 
@@ -404,10 +404,10 @@ Public Class EDS2B1BDeadEndTwoG
 
                 geometryHelper.SetActiveMatrix(New Matrix4X4())
 
-                boxGeometry = geometryHelper.CreateCylinder(OccurrenceConnection, DimLen.Value * 0.2 / 2, DimSThk.Value * 0.5)
-                boxGeometry.Transform(transformMat)
+                geometry = geometryHelper.CreateCylinder(OccurrenceConnection, DimLen.Value * 0.2 / 2, DimSThk.Value * 0.5)
+                geometry.Transform(transformMat)
 
-                Me.SimplePhysical.Outputs("Surface2Cylinder2") = boxGeometry
+                Me.SimplePhysical.Outputs("Surface2Cylinder2") = geometry
 
             End If
 
@@ -430,9 +430,9 @@ Public Class EDS2B1BDeadEndTwoG
                 positions.Add(New Position(0, -DimSW.Value / 2, DimLen.Value / 2, False))
                 positions.Add(New Position(0, -DimSW.Value / 2, -DimLen.Value / 2, False))
 
-                boxGeometry = New Projection3d(New LineString3d(positions), New Vector(1.0, 0.0, 0.0), DimSThk.Value * 0.25, True)
-                boxGeometry.Transform(transformMat)
-                Me.SimplePhysical.Outputs("SurfaceCover2Box1") = boxGeometry
+                geometry = New Projection3d(New LineString3d(positions), New Vector(1.0, 0.0, 0.0), DimSThk.Value * 0.25, True)
+                geometry.Transform(transformMat)
+                Me.SimplePhysical.Outputs("SurfaceCover2Box1") = geometry
             End If
 
             'surface cover box 2 again---------------------------------------
@@ -453,9 +453,9 @@ Public Class EDS2B1BDeadEndTwoG
                 positions.Add(New Position(0, -(DimSW.Value * 0.7) / 2, DimLen.Value * 0.7 / 2, False))
                 positions.Add(New Position(0, -(DimSW.Value * 0.7) / 2, -(DimLen.Value * 0.7) / 2, False))
 
-                boxGeometry = New Projection3d(New LineString3d(positions), New Vector(1.0, 0.0, 0.0), DimSThk.Value * 0.25, True)
-                boxGeometry.Transform(transformMat)
-                Me.SimplePhysical.Outputs("SurfaceCover2Box2") = boxGeometry
+                geometry = New Projection3d(New LineString3d(positions), New Vector(1.0, 0.0, 0.0), DimSThk.Value * 0.25, True)
+                geometry.Transform(transformMat)
+                Me.SimplePhysical.Outputs("SurfaceCover2Box2") = geometry
             End If
 
             'END surface cover 2 ---------------------------------------
@@ -605,10 +605,10 @@ Public Class EDS2B1BDeadEndTwoG
         ' becomes the normal, to -Z. The product with the equipment matrix then carries both
         ' into the model's frame.
         Dim eulerAngles As New Vector(0, Math.PI / 2, 0)
-        Dim port2Matrix As Matrix4X4 = Me._equipment.Matrix * CType(Me.GetTransformationMatrix(translation, eulerAngles), Matrix4X4)
+        Dim portMatrix As Matrix4X4 = Me._equipment.Matrix * CType(Me.GetTransformationMatrix(translation, eulerAngles), Matrix4X4)
 
-        objCablePort.Location = port2Matrix.Origin
-        objCablePort.NormalVector = port2Matrix.XAxis
+        objCablePort.Location = portMatrix.Origin
+        objCablePort.NormalVector = portMatrix.XAxis
     End Sub
 
     ''' <summary>

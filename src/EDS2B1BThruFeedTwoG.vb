@@ -175,7 +175,7 @@ Public Class EDS2B1BThruFeedTwoG
             Dim translation As Vector
             Dim rotation As Vector
             Dim transform As New Matrix4X4
-            Dim xformBolt1 As New Matrix4X4
+            Dim xformMount As New Matrix4X4
             Dim xformSurface1 As New Matrix4X4
             Dim xformSurface2 As New Matrix4X4
 
@@ -222,7 +222,7 @@ Public Class EDS2B1BThruFeedTwoG
 
             translation = New Vector(0, 0, 0)
             rotation = New Vector(0, 0, 0)
-            xformBolt1 = GetTransformationMatrix(translation, rotation)
+            xformMount = GetTransformationMatrix(translation, rotation)
 
             If DimMThk.Value > 0 Then
                 ' The two bolts sit at diagonally opposite points, (0, DimBoltH, DimBoltV/2)
@@ -231,7 +231,7 @@ Public Class EDS2B1BThruFeedTwoG
                 translation = New Vector(0, DimBoltH.Value, DimBoltV.Value / 2)
                 rotation = New Vector(0, Math.PI, 0)
                 transform = GetTransformationMatrix(translation, rotation)
-                transform = xformBolt1 * transform
+                transform = xformMount * transform
                 symbolGeomHelper.SetActiveMatrix(New Matrix4X4)
                 ' Bolt1
                 Dim bolt1 As Geometry3d = symbolGeomHelper.CreateCylinder(OccurrenceConnection, DimBoltDia.Value / 2, DimMThk.Value)
@@ -244,7 +244,7 @@ Public Class EDS2B1BThruFeedTwoG
                 translation = New Vector(0, -DimBoltH.Value, -DimBoltV.Value / 2)
                 rotation = New Vector(0, Math.PI, 0)
                 transform = GetTransformationMatrix(translation, rotation)
-                transform = xformBolt1 * transform
+                transform = xformMount * transform
                 symbolGeomHelper.SetActiveMatrix(New Matrix4X4)
                 ' Bolt2
                 Dim bolt2 As Geometry3d = symbolGeomHelper.CreateCylinder(OccurrenceConnection, DimBoltDia.Value / 2, DimMThk.Value)
@@ -261,7 +261,7 @@ Public Class EDS2B1BThruFeedTwoG
                 translation = New Vector(-DimMThk.Value / 2, DimSW.Value / 4 - DimHubD.Value * 1.25 / 4, DimLen.Value / 2 + DimHubH.Value)
                 rotation = New Vector(0, Math.PI * 0.5, 0)
                 transform = GetTransformationMatrix(translation, rotation)
-                transform = xformBolt1 * transform
+                transform = xformMount * transform
                 symbolGeomHelper.SetActiveMatrix(New Matrix4X4)
 
                 rangePos = New Collection(Of Position)
@@ -286,7 +286,7 @@ Public Class EDS2B1BThruFeedTwoG
                 translation = New Vector(-DimMThk.Value / 2, -DimSW.Value / 4 + DimHubD.Value * 1.25 / 4, -DimLen.Value / 2 - DimHubH.Value)
                 rotation = New Vector(0, -Math.PI * 0.5, 0)
                 transform = GetTransformationMatrix(translation, rotation)
-                transform = xformBolt1 * transform
+                transform = xformMount * transform
                 symbolGeomHelper.SetActiveMatrix(New Matrix4X4)
 
                 rangePos = New Collection(Of Position)
@@ -438,7 +438,7 @@ Public Class EDS2B1BThruFeedTwoG
 
             translation = New Vector(0, 0, 0)
             rotation = New Vector(0, 0, 0)
-            xformBolt1 = GetTransformationMatrix(translation, rotation)
+            xformMount = GetTransformationMatrix(translation, rotation)
 
             translation = New Vector(0, -DimSW.Value / 2 + DimWid.Value / 2, 0)
             rotation = New Vector(0, 0, 0)
@@ -450,7 +450,7 @@ Public Class EDS2B1BThruFeedTwoG
 
             translation = New Vector(0, 0, 0)
             rotation = New Vector(0, 0, 0)
-            xformBolt1 = GetTransformationMatrix(translation, rotation)
+            xformMount = GetTransformationMatrix(translation, rotation)
 
             translation = New Vector(0, -DimSW.Value / 2 + DimWid.Value / 2, 0)
             rotation = New Vector(0, 0, 0)
@@ -462,7 +462,7 @@ Public Class EDS2B1BThruFeedTwoG
 
             translation = New Vector(0, 0, 0)
             rotation = New Vector(0, 0, 0)
-            xformBolt1 = GetTransformationMatrix(translation, rotation)
+            xformMount = GetTransformationMatrix(translation, rotation)
 
             translation = New Vector(0, -DimSW.Value / 2 + DimWid.Value / 2, 0)
             rotation = New Vector(0, 0, 0)
@@ -474,7 +474,7 @@ Public Class EDS2B1BThruFeedTwoG
 
             translation = New Vector(0, 0, 0)
             rotation = New Vector(0, 0, 0)
-            xformBolt1 = GetTransformationMatrix(translation, rotation)
+            xformMount = GetTransformationMatrix(translation, rotation)
 
             translation = New Vector(0, -DimSW.Value / 2 + DimWid.Value / 2, 0)
             rotation = New Vector(0, 0, 0)
@@ -486,7 +486,7 @@ Public Class EDS2B1BThruFeedTwoG
 
             translation = New Vector(0, 0, 0)
             rotation = New Vector(0, 0, 0)
-            xformBolt1 = GetTransformationMatrix(translation, rotation)
+            xformMount = GetTransformationMatrix(translation, rotation)
 
             translation = New Vector(0, -DimSW.Value / 2 + DimWid.Value / 2, 0)
             rotation = New Vector(0, 0, 0)

@@ -199,7 +199,7 @@ Public Class EDS2BDeadEndTwoG
             'Custom Geometry
             Dim Geom3d As Geometry3d
             Dim LineStringPts As Collection(Of Position)
-            Dim SW_W As Double
+            Dim extrusionLength As Double
 
 
             'Enclosure Box
@@ -217,10 +217,10 @@ Public Class EDS2BDeadEndTwoG
                 LineStringPts.Add(New Position(0, DimWid.Value / 2, DimLen.Value / 2, False))
                 LineStringPts.Add(New Position(0, -DimWid.Value / 2, DimLen.Value / 2, False))
                 LineStringPts.Add(New Position(0, -DimWid.Value / 2, -DimLen.Value / 2, False)) ' create an n-sided polygon
-                ' SW_W holds only the extrusion length of the current part and is reassigned
+                ' extrusionLength holds only the extrusion length of the current part and is reassigned
                 ' before each use.
-                SW_W = DimDep.Value - (DimDep.Value - DimInDep.Value)
-                Geom3d = New Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(LineStringPts), New Ingr.SP3D.Common.Middle.Vector(1, 0, 0), SW_W, True)
+                extrusionLength = DimDep.Value - (DimDep.Value - DimInDep.Value)
+                Geom3d = New Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(LineStringPts), New Ingr.SP3D.Common.Middle.Vector(1, 0, 0), extrusionLength, True)
 
                 Geom3d.Transform(geom3dTransformationMatrix)
                 Me.SimplePhysical.Outputs("BodyBox1") = Geom3d
@@ -305,8 +305,8 @@ Public Class EDS2BDeadEndTwoG
                 LineStringPts.Add(New Position(0, DimSW.Value / 4 / 2, DimMThk.Value / 2, False))
                 LineStringPts.Add(New Position(0, -(DimSW.Value / 4) / 2, DimMThk.Value / 2, False))
                 LineStringPts.Add(New Position(0, -(DimSW.Value / 4) / 2, -DimMThk.Value / 2, False)) ' create an n-sided polygon
-                SW_W = DimHubH.Value * 1.25
-                Geom3d = New Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(LineStringPts), New Ingr.SP3D.Common.Middle.Vector(1, 0, 0), SW_W, True)
+                extrusionLength = DimHubH.Value * 1.25
+                Geom3d = New Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(LineStringPts), New Ingr.SP3D.Common.Middle.Vector(1, 0, 0), extrusionLength, True)
 
                 Geom3d.Transform(geom3dTransformationMatrix)
                 Me.SimplePhysical.Outputs("MountBox1") = Geom3d
@@ -332,8 +332,8 @@ Public Class EDS2BDeadEndTwoG
                 LineStringPts.Add(New Position(0, (DimSW.Value / 2 + DimHubD.Value * 1.25 / 2) / 2, DimMThk.Value / 2, False))
                 LineStringPts.Add(New Position(0, -(DimSW.Value / 2 + DimHubD.Value * 1.25 / 2) / 2, DimMThk.Value / 2, False))
                 LineStringPts.Add(New Position(0, -(DimSW.Value / 2 + DimHubD.Value * 1.25 / 2) / 2, -DimMThk.Value / 2, False)) ' create an n-sided polygon
-                SW_W = DimHubH.Value * 1.25
-                Geom3d = New Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(LineStringPts), New Ingr.SP3D.Common.Middle.Vector(1, 0, 0), SW_W, True)
+                extrusionLength = DimHubH.Value * 1.25
+                Geom3d = New Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(LineStringPts), New Ingr.SP3D.Common.Middle.Vector(1, 0, 0), extrusionLength, True)
 
                 Geom3d.Transform(geom3dTransformationMatrix)
                 Me.SimplePhysical.Outputs("MountBox2") = Geom3d
@@ -363,8 +363,8 @@ Public Class EDS2BDeadEndTwoG
                 LineStringPts.Add(New Position(0, DimSW.Value / 2, DimLen.Value / 2, False))
                 LineStringPts.Add(New Position(0, -DimSW.Value / 2, DimLen.Value / 2, False))
                 LineStringPts.Add(New Position(0, -DimSW.Value / 2, -DimLen.Value / 2, False)) ' create an n-sided polygon
-                SW_W = DimSThk.Value * 0.25
-                Geom3d = New Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(LineStringPts), New Ingr.SP3D.Common.Middle.Vector(1, 0, 0), SW_W, True)
+                extrusionLength = DimSThk.Value * 0.25
+                Geom3d = New Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(LineStringPts), New Ingr.SP3D.Common.Middle.Vector(1, 0, 0), extrusionLength, True)
 
                 Geom3d.Transform(geom3dTransformationMatrix)
                 Me.SimplePhysical.Outputs("SurfaceCoverBox1") = Geom3d
@@ -385,8 +385,8 @@ Public Class EDS2BDeadEndTwoG
                 LineStringPts.Add(New Position(0, DimSW.Value * 0.7 / 2, DimLen.Value * 0.7 / 2, False))
                 LineStringPts.Add(New Position(0, -(DimSW.Value * 0.7) / 2, DimLen.Value * 0.7 / 2, False))
                 LineStringPts.Add(New Position(0, -(DimSW.Value * 0.7) / 2, -(DimLen.Value * 0.7) / 2, False)) ' create an n-sided polygon
-                SW_W = DimSThk.Value * 0.25
-                Geom3d = New Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(LineStringPts), New Ingr.SP3D.Common.Middle.Vector(1, 0, 0), SW_W, True)
+                extrusionLength = DimSThk.Value * 0.25
+                Geom3d = New Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(LineStringPts), New Ingr.SP3D.Common.Middle.Vector(1, 0, 0), extrusionLength, True)
 
                 Geom3d.Transform(geom3dTransformationMatrix)
                 Me.SimplePhysical.Outputs("SurfaceCoverBox2") = Geom3d
@@ -476,8 +476,8 @@ Public Class EDS2BDeadEndTwoG
                 LineStringPts.Add(New Position(0, DimSW.Value / 2, DimLen.Value / 2, False))
                 LineStringPts.Add(New Position(0, -DimSW.Value / 2, DimLen.Value / 2, False))
                 LineStringPts.Add(New Position(0, -DimSW.Value / 2, -DimLen.Value / 2, False)) ' create an n-sided polygon
-                SW_W = DimSThk.Value * 0.25
-                Geom3d = New Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(LineStringPts), New Ingr.SP3D.Common.Middle.Vector(1, 0, 0), SW_W, True)
+                extrusionLength = DimSThk.Value * 0.25
+                Geom3d = New Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(LineStringPts), New Ingr.SP3D.Common.Middle.Vector(1, 0, 0), extrusionLength, True)
 
                 Geom3d.Transform(geom3dTransformationMatrix)
                 Me.SimplePhysical.Outputs("SurfaceCover2Box1") = Geom3d
@@ -499,8 +499,8 @@ Public Class EDS2BDeadEndTwoG
                 LineStringPts.Add(New Position(0, DimSW.Value * 0.7 / 2, DimLen.Value * 0.7 / 2, False))
                 LineStringPts.Add(New Position(0, -(DimSW.Value * 0.7) / 2, DimLen.Value * 0.7 / 2, False))
                 LineStringPts.Add(New Position(0, -(DimSW.Value * 0.7) / 2, -(DimLen.Value * 0.7) / 2, False)) ' create an n-sided polygon
-                SW_W = DimSThk.Value * 0.25
-                Geom3d = New Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(LineStringPts), New Ingr.SP3D.Common.Middle.Vector(1, 0, 0), SW_W, True)
+                extrusionLength = DimSThk.Value * 0.25
+                Geom3d = New Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(LineStringPts), New Ingr.SP3D.Common.Middle.Vector(1, 0, 0), extrusionLength, True)
 
                 Geom3d.Transform(geom3dTransformationMatrix)
                 Me.SimplePhysical.Outputs("SurfaceCover2Box2") = Geom3d
@@ -637,10 +637,10 @@ Public Class EDS2BDeadEndTwoG
         Dim anglesVec As New Vector(0, System.Math.PI / 2, 0)
         ' The local frame is combined with the equipment's matrix, so Location and
         ' NormalVector follow the equipment's placement rather than the local origin.
-        Dim geom3dTransformationMatrix As Matrix4X4 = Me._equipment.Matrix * CType(Me.GetTransformationMatrix(translationVec, anglesVec), Matrix4X4)
+        Dim portMatrix As Matrix4X4 = Me._equipment.Matrix * CType(Me.GetTransformationMatrix(translationVec, anglesVec), Matrix4X4)
 
-        port.Location = geom3dTransformationMatrix.Origin
-        port.NormalVector = geom3dTransformationMatrix.XAxis
+        port.Location = portMatrix.Origin
+        port.NormalVector = portMatrix.XAxis
 
     End Sub
 

@@ -91,7 +91,7 @@ Public Class EDS2BThruFeedSingleG
         Const METHOD = "ConstructOutputs"
         Try
             With New SymbolGeometryHelper
-                Dim Transform1, SurfaceCoverTransform, hubTransform As New Matrix4X4
+                Dim Transform1, MountTransform, SurfaceCoverTransform As New Matrix4X4
                 Dim center As Vector
                 Dim rotationKit As Vector
                 Dim objGeom3D As Geometry3d
@@ -142,7 +142,7 @@ Public Class EDS2BThruFeedSingleG
                 ' this is the identity matrix.
                 center = New Vector(0, 0, 0)
                 rotationKit = New Vector(0, 0, 0)
-                SurfaceCoverTransform = GetTransformationMatrix(center, rotationKit)
+                MountTransform = GetTransformationMatrix(center, rotationKit)
                 If DimMThk.Value > 0 Then
                     ' The two bolts sit diagonally opposite at (0, +BoltH, +BoltV/2) and (0,
                     ' -BoltH, -BoltV/2). With the defaults, the first is at (0, 0.0333375,
@@ -150,9 +150,9 @@ Public Class EDS2BThruFeedSingleG
                     center = New Vector(0, DimBoltH.Value, DimBoltV.Value / 2)
                     rotationKit = New Vector(0, PI, 0)
                     Transform1 = GetTransformationMatrix(center, rotationKit)
-                    ' SurfaceCoverTransform is the identity here, so this product leaves
+                    ' MountTransform is the identity here, so this product leaves
                     ' Transform1 unchanged.
-                    Transform1 = SurfaceCoverTransform * Transform1
+                    Transform1 = MountTransform * Transform1
                     .SetActiveMatrix(New Matrix4X4)
                     ' Bolt length is the mount thickness. Both bolts are skipped when DimMThk
                     ' is zero or negative.
@@ -164,7 +164,7 @@ Public Class EDS2BThruFeedSingleG
                     center = New Vector(0, -DimBoltH.Value, -DimBoltV.Value / 2)
                     rotationKit = New Vector(0, PI, 0)
                     Transform1 = GetTransformationMatrix(center, rotationKit)
-                    Transform1 = SurfaceCoverTransform * Transform1
+                    Transform1 = MountTransform * Transform1
                     .SetActiveMatrix(New Matrix4X4)
                     objGeom3D = .CreateCylinder(OccurrenceConnection, DimBoltDia.Value / 2, DimMThk.Value)
                     objGeom3D.Transform(Transform1)
@@ -178,7 +178,7 @@ Public Class EDS2BThruFeedSingleG
                     center = New Vector(-DimMThk.Value / 2, DimSW.Value / 4 - DimHubD.Value * 1.25 / 4, DimLen.Value / 2 + DimHubH.Value)
                     rotationKit = New Vector(0, PI / 2, 0)
                     Transform1 = GetTransformationMatrix(center, rotationKit)
-                    Transform1 = SurfaceCoverTransform * Transform1
+                    Transform1 = MountTransform * Transform1
                     .SetActiveMatrix(New Matrix4X4)
                     positions2 = New Collection(Of Position) From {
                 New Position(0, -((DimSW.Value / 2 + DimHubD.Value * 1.25 / 2) / 2), -(DimMThk.Value / 2), False),
@@ -199,7 +199,7 @@ Public Class EDS2BThruFeedSingleG
                     center = New Vector(-DimMThk.Value / 2, -DimSW.Value / 4 + DimHubD.Value * 1.25 / 4, -DimLen.Value / 2 - DimHubH.Value)
                     rotationKit = New Vector(0, -PI / 2, 0)
                     Transform1 = GetTransformationMatrix(center, rotationKit)
-                    Transform1 = SurfaceCoverTransform * Transform1
+                    Transform1 = MountTransform * Transform1
                     .SetActiveMatrix(New Matrix4X4)
                     positions2 = New Collection(Of Position) From {
                 New Position(0, -((DimSW.Value / 2 + DimHubD.Value * 1.25 / 2) / 2), -(DimMThk.Value / 2), False),
@@ -214,7 +214,7 @@ Public Class EDS2BThruFeedSingleG
                 End If
                 center = New Vector(0, 0, 0)
                 rotationKit = New Vector(0, 0, 0)
-                hubTransform = GetTransformationMatrix(center, rotationKit)
+                SurfaceCoverTransform = GetTransformationMatrix(center, rotationKit)
                 If DimSThk.Value * 0.25 > 0 Then
                     ' The cover starts at the back face x = -DimDep and, after the PI flip,
                     ' extends a further quarter of DimSThk. With the defaults that quarter is
@@ -222,7 +222,7 @@ Public Class EDS2BThruFeedSingleG
                     center = New Vector(-DimDep.Value, 0, 0)
                     rotationKit = New Vector(0, PI, 0)
                     Transform1 = GetTransformationMatrix(center, rotationKit)
-                    Transform1 = hubTransform * Transform1
+                    Transform1 = SurfaceCoverTransform * Transform1
                     .SetActiveMatrix(New Matrix4X4)
                     positions2 = New Collection(Of Position) From {
                 New Position(0, -(DimSW.Value / 2), -(DimLen.Value / 2), False),
@@ -241,7 +241,7 @@ Public Class EDS2BThruFeedSingleG
                     center = New Vector(-DimDep.Value - (DimSThk.Value * 0.25), 0, 0)
                     rotationKit = New Vector(0, PI, 0)
                     Transform1 = GetTransformationMatrix(center, rotationKit)
-                    Transform1 = hubTransform * Transform1
+                    Transform1 = SurfaceCoverTransform * Transform1
                     .SetActiveMatrix(New Matrix4X4)
                     positions2 = New Collection(Of Position) From {
                 New Position(0, -((DimSW.Value * 0.7) / 2), -((DimLen.Value * 0.7) / 2), False),
@@ -261,7 +261,7 @@ Public Class EDS2BThruFeedSingleG
                     center = New Vector(-DimDep.Value - (DimSThk.Value * 0.5), 0, DimLen.Value * 0.15)
                     rotationKit = New Vector(0, PI, 0)
                     Transform1 = GetTransformationMatrix(center, rotationKit)
-                    Transform1 = hubTransform * Transform1
+                    Transform1 = SurfaceCoverTransform * Transform1
                     .SetActiveMatrix(New Matrix4X4)
                     ' Length is half of DimSThk, so the cover stack reaches -DimDep - DimSThk
                     ' in total.
@@ -273,7 +273,7 @@ Public Class EDS2BThruFeedSingleG
                     center = New Vector(-DimDep.Value - (DimSThk.Value * 0.5), 0, -DimLen.Value * 0.15)
                     rotationKit = New Vector(0, PI, 0)
                     Transform1 = GetTransformationMatrix(center, rotationKit)
-                    Transform1 = hubTransform * Transform1
+                    Transform1 = SurfaceCoverTransform * Transform1
                     .SetActiveMatrix(New Matrix4X4)
                     objGeom3D = .CreateCylinder(OccurrenceConnection, (DimLen.Value * 0.2) / 2, (DimSThk.Value * 0.5))
                     objGeom3D.Transform(Transform1)
@@ -281,40 +281,40 @@ Public Class EDS2BThruFeedSingleG
                 End If
                 center = New Vector(0, 0, 0)
                 rotationKit = New Vector(0, 0, 0)
-                SurfaceCoverTransform = GetTransformationMatrix(center, rotationKit)
-                center = New Vector(0, 0, 0)
-                rotationKit = New Vector(0, 0, 0)
-                hubTransform = GetTransformationMatrix(center, rotationKit)
+                MountTransform = GetTransformationMatrix(center, rotationKit)
                 center = New Vector(0, 0, 0)
                 rotationKit = New Vector(0, 0, 0)
                 SurfaceCoverTransform = GetTransformationMatrix(center, rotationKit)
                 center = New Vector(0, 0, 0)
                 rotationKit = New Vector(0, 0, 0)
-                hubTransform = GetTransformationMatrix(center, rotationKit)
+                MountTransform = GetTransformationMatrix(center, rotationKit)
                 center = New Vector(0, 0, 0)
                 rotationKit = New Vector(0, 0, 0)
                 SurfaceCoverTransform = GetTransformationMatrix(center, rotationKit)
                 center = New Vector(0, 0, 0)
                 rotationKit = New Vector(0, 0, 0)
-                hubTransform = GetTransformationMatrix(center, rotationKit)
+                MountTransform = GetTransformationMatrix(center, rotationKit)
                 center = New Vector(0, 0, 0)
                 rotationKit = New Vector(0, 0, 0)
                 SurfaceCoverTransform = GetTransformationMatrix(center, rotationKit)
                 center = New Vector(0, 0, 0)
                 rotationKit = New Vector(0, 0, 0)
-                hubTransform = GetTransformationMatrix(center, rotationKit)
+                MountTransform = GetTransformationMatrix(center, rotationKit)
                 center = New Vector(0, 0, 0)
                 rotationKit = New Vector(0, 0, 0)
                 SurfaceCoverTransform = GetTransformationMatrix(center, rotationKit)
                 center = New Vector(0, 0, 0)
                 rotationKit = New Vector(0, 0, 0)
-                hubTransform = GetTransformationMatrix(center, rotationKit)
+                MountTransform = GetTransformationMatrix(center, rotationKit)
                 center = New Vector(0, 0, 0)
                 rotationKit = New Vector(0, 0, 0)
                 SurfaceCoverTransform = GetTransformationMatrix(center, rotationKit)
                 center = New Vector(0, 0, 0)
                 rotationKit = New Vector(0, 0, 0)
-                hubTransform = GetTransformationMatrix(center, rotationKit)
+                MountTransform = GetTransformationMatrix(center, rotationKit)
+                center = New Vector(0, 0, 0)
+                rotationKit = New Vector(0, 0, 0)
+                SurfaceCoverTransform = GetTransformationMatrix(center, rotationKit)
             End With
         Catch ex As Exception
             ' Throw without an argument rethrows with the original stack trace intact.
@@ -378,14 +378,14 @@ Public Class EDS2BThruFeedSingleG
         Dim port As CablePort = DirectCast(businessObject, CablePort)
         port.PortConstraint.PortPlacementType = CType(9, PortPlacementType)
         Dim center As Vector
-        Dim Kit As Vector
+        Dim rotation As Vector
         Dim Mat As Matrix4X4
         '/* Get position and direction vectors */
         center = New Vector(-DimHubDist.Value, 0, (DimLen.Value + 2 * DimHubH.Value) / 2)
-        Kit = New Vector(0, PI / 2, 0)
+        rotation = New Vector(0, PI / 2, 0)
         ' The local hub frame is composed with the equipment matrix. The port therefore moves
         ' and turns with the equipment, and it is recomputed on every evaluation.
-        Mat = Me._equipment.Matrix * CType(GetTransformationMatrix(center, Kit), Matrix4X4)
+        Mat = Me._equipment.Matrix * CType(GetTransformationMatrix(center, rotation), Matrix4X4)
         port.Location = Mat.Origin
         ' The normal is the rotated local X axis.
         port.NormalVector = Mat.XAxis
@@ -404,12 +404,12 @@ Public Class EDS2BThruFeedSingleG
         Dim port As CablePort = DirectCast(businessObject, CablePort)
         port.PortConstraint.PortPlacementType = CType(9, PortPlacementType)
         Dim center As Vector
-        Dim Kit As Vector
+        Dim rotation As Vector
         Dim Mat As Matrix4X4
         '/* Get position and direction vectors */
         center = New Vector(-DimHubDist.Value, 0, (-DimLen.Value - 2 * DimHubH.Value) / 2)
-        Kit = New Vector(0, PI / 2, 0)
-        Mat = Me._equipment.Matrix * CType(GetTransformationMatrix(center, Kit), Matrix4X4)
+        rotation = New Vector(0, PI / 2, 0)
+        Mat = Me._equipment.Matrix * CType(GetTransformationMatrix(center, rotation), Matrix4X4)
         port.Location = Mat.Origin
         port.NormalVector = Mat.XAxis
     End Sub

@@ -88,31 +88,31 @@ Public Class EDSESDeadEndSingleG
         Dim y As Double = cosPsi * cosPhi * sinThe - sinPsi * sinPhi * cosThe
         Dim z As Double = cosPsi * ab + sinPsi * cd
 
-        Dim I As Matrix4X4 = New Matrix4X4
+        Dim matrix As Matrix4X4 = New Matrix4X4
         ' Entries 0–2, 4–6 and 8–10 hold where the local X, Y and Z axes end up, and 12–14
         ' hold the shift, so geometry is turned about the origin first and then moved.
         ' Rotation (0, π, 0) gives x = 1 and w = y = z = 0, so entries 0 and 10 are -1 and
         ' entry 5 is 1: X and Z flip and Y stays. Rotation (0, π/2, 0) gives x = z ≈ 0.7071,
         ' so X goes to (0, 0, -1) and Z to (1, 0, 0). Rotation (0, -π/2, 0) sends X to (0, 0,
         ' 1) and Z to (-1, 0, 0).
-        I.SetIndexValue(0, z * z + w * w - x * x - y * y)
-        I.SetIndexValue(1, 2 * w * x + 2 * z * y)
-        I.SetIndexValue(2, 2 * w * y - 2 * z * x)
-        I.SetIndexValue(3, 0)
-        I.SetIndexValue(4, 2 * w * x - 2 * z * y)
-        I.SetIndexValue(5, z * z - w * w + x * x - y * y)
-        I.SetIndexValue(6, 2 * x * y + 2 * z * w)
-        I.SetIndexValue(7, 0)
-        I.SetIndexValue(8, 2 * w * y + 2 * z * x)
-        I.SetIndexValue(9, 2 * x * y - 2 * z * w)
-        I.SetIndexValue(10, z * z - w * w - x * x + y * y)
-        I.SetIndexValue(11, 0)
-        I.SetIndexValue(12, translation.X)
-        I.SetIndexValue(13, translation.Y)
-        I.SetIndexValue(14, translation.Z)
-        I.SetIndexValue(15, 1)
+        matrix.SetIndexValue(0, z * z + w * w - x * x - y * y)
+        matrix.SetIndexValue(1, 2 * w * x + 2 * z * y)
+        matrix.SetIndexValue(2, 2 * w * y - 2 * z * x)
+        matrix.SetIndexValue(3, 0)
+        matrix.SetIndexValue(4, 2 * w * x - 2 * z * y)
+        matrix.SetIndexValue(5, z * z - w * w + x * x - y * y)
+        matrix.SetIndexValue(6, 2 * x * y + 2 * z * w)
+        matrix.SetIndexValue(7, 0)
+        matrix.SetIndexValue(8, 2 * w * y + 2 * z * x)
+        matrix.SetIndexValue(9, 2 * x * y - 2 * z * w)
+        matrix.SetIndexValue(10, z * z - w * w - x * x + y * y)
+        matrix.SetIndexValue(11, 0)
+        matrix.SetIndexValue(12, translation.X)
+        matrix.SetIndexValue(13, translation.Y)
+        matrix.SetIndexValue(14, translation.Z)
+        matrix.SetIndexValue(15, 1)
 
-        Return I
+        Return matrix
 
     End Function
 
@@ -126,8 +126,8 @@ Public Class EDSESDeadEndSingleG
             Dim symbolGeometryHelper As New SymbolGeometryHelper()
 
             'create matrix for setting coordinate system
-            Dim Matrix_Zero As Ingr.SP3D.Common.Middle.Matrix4X4
-            Matrix_Zero = New Ingr.SP3D.Common.Middle.Matrix4X4
+            Dim Matrix_Placement As Ingr.SP3D.Common.Middle.Matrix4X4
+            Matrix_Placement = New Ingr.SP3D.Common.Middle.Matrix4X4
             Dim Matrix_BoltPlacement As Ingr.SP3D.Common.Middle.Matrix4X4
             Matrix_BoltPlacement = New Ingr.SP3D.Common.Middle.Matrix4X4
             Dim Matrix_BoxPlacement As Ingr.SP3D.Common.Middle.Matrix4X4
@@ -138,10 +138,10 @@ Public Class EDSESDeadEndSingleG
             If DimDep.Value - (DimDep.Value - DimInDep.Value) > 0 Then
                 Dim tran_s1 As New Vector(-(DimDep.Value - DimInDep.Value), 0, 0)
                 Dim rot_s1 As New Vector(0, Math.PI, 0)
-                Matrix_Zero = GetTransformationMatrix(tran_s1, rot_s1)
+                Matrix_Placement = GetTransformationMatrix(tran_s1, rot_s1)
 
                 ' Resets the helper's active matrix. The box below is a Projection3d built
-                ' outside the helper, so only Matrix_Zero places it.
+                ' outside the helper, so only Matrix_Placement places it.
                 symbolGeometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4())
 
                 Dim profilePoints As Collection(Of Position) = New Collection(Of Position)
@@ -157,7 +157,7 @@ Public Class EDSESDeadEndSingleG
                                      New Vector(1, 0, 0), _
                                      DimDep.Value - (DimDep.Value - DimInDep.Value), True)
                 ' Apply the transformation matrix to the geometry
-                geom1.Transform(Matrix_Zero)
+                geom1.Transform(Matrix_Placement)
                 ' Set output to box
                 SimplePhysical.Outputs("BodyBox1") = geom1
 
@@ -172,16 +172,16 @@ Public Class EDSESDeadEndSingleG
                 '---------------------------------------------------------------------------------------------
                 Dim tran_s1 As New Vector(-(DimHubDist.Value), 0, DimLen.Value / 2)
                 Dim rot_s1 As New Vector(0, (Math.PI / 2), 0)
-                Matrix_Zero = GetTransformationMatrix(tran_s1, rot_s1)
+                Matrix_Placement = GetTransformationMatrix(tran_s1, rot_s1)
 
                 ' An identity active matrix makes CreateCylinder build in local coordinates,
-                ' so only Matrix_Zero positions the cylinder.
+                ' so only Matrix_Placement positions the cylinder.
                 symbolGeometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4())
 
                 Dim geom1 As Geometry3d = _
                     symbolGeometryHelper.CreateCylinder(OccurrenceConnection, DimHubD.Value * 1.25 / 2, DimLen.Value + DimHubH.Value)
                 ' Apply the active matrix to the geometry from CreateCylinder
-                geom1.Transform(Matrix_Zero)
+                geom1.Transform(Matrix_Placement)
                 ' Set output to cylinder
                 SimplePhysical.Outputs("HubCylinder1") = geom1
 
@@ -205,15 +205,15 @@ Public Class EDSESDeadEndSingleG
                 ' = ±0.0746125.
                 Dim tran_s1 As New Vector(0, DimBoltH.Value, (DimBoltV.Value / 2))
                 Dim rot_s1 As New Vector(0, Math.PI, 0)
-                Matrix_Zero = GetTransformationMatrix(tran_s1, rot_s1)
-                Matrix_Zero = Matrix_BoltPlacement * Matrix_Zero
+                Matrix_Placement = GetTransformationMatrix(tran_s1, rot_s1)
+                Matrix_Placement = Matrix_BoltPlacement * Matrix_Placement
                 symbolGeometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4())
 
                 Dim geom2 As Geometry3d = _
                     symbolGeometryHelper.CreateCylinder(OccurrenceConnection, DimBoltDia.Value / 2, DimMThk.Value)
 
                 ' Apply the active matrix to the geometry from CreateCylinder
-                geom2.Transform(Matrix_Zero)
+                geom2.Transform(Matrix_Placement)
                 ' Set output to cylinder
                 SimplePhysical.Outputs("Bolt1") = geom2
 
@@ -224,15 +224,15 @@ Public Class EDSESDeadEndSingleG
 
                 Dim tran_s1 As New Vector(0, -DimBoltH.Value, (-DimBoltV.Value / 2))
                 Dim rot_s1 As New Vector(0, Math.PI, 0)
-                Matrix_Zero = GetTransformationMatrix(tran_s1, rot_s1)
-                Matrix_Zero = Matrix_BoltPlacement * Matrix_Zero
+                Matrix_Placement = GetTransformationMatrix(tran_s1, rot_s1)
+                Matrix_Placement = Matrix_BoltPlacement * Matrix_Placement
                 symbolGeometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4())
 
                 Dim geom2 As Geometry3d = _
                     symbolGeometryHelper.CreateCylinder(OccurrenceConnection, DimBoltDia.Value / 2, DimMThk.Value)
 
                 ' Apply the active matrix to the geometry from CreateCylinder
-                geom2.Transform(Matrix_Zero)
+                geom2.Transform(Matrix_Placement)
                 ' Set output to cylinder
                 SimplePhysical.Outputs("Bolt2") = geom2
 
@@ -245,8 +245,8 @@ Public Class EDSESDeadEndSingleG
                 'CREATE BOX
                 Dim tran_s1 As New Vector(-DimMThk.Value / 2, (-DimSW.Value / 8) + (DimSW.Value * 0.5), DimLen.Value / 2 + DimHubH.Value)
                 Dim rot_s1 As New Vector(0, (Math.PI / 2), 0)
-                Matrix_Zero = GetTransformationMatrix(tran_s1, rot_s1)
-                Matrix_Zero = Matrix_BoltPlacement * Matrix_Zero
+                Matrix_Placement = GetTransformationMatrix(tran_s1, rot_s1)
+                Matrix_Placement = Matrix_BoltPlacement * Matrix_Placement
                 symbolGeometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4())
                 Dim profilePoints As Collection(Of Position) = New Collection(Of Position)
                 profilePoints.Add(New Position(0, -(DimSW.Value / 4) / 2, -DimMThk.Value / 2, False))
@@ -262,7 +262,7 @@ Public Class EDSESDeadEndSingleG
                         New Vector(1, 0, 0), _
                         DimHubH.Value * 1.25, True)
                 ' Apply the transformation matrix to the geometry
-                geom1.Transform(Matrix_Zero)
+                geom1.Transform(Matrix_Placement)
                 ' Set output to box
                 SimplePhysical.Outputs("MountBox1") = geom1
 
@@ -274,8 +274,8 @@ Public Class EDSESDeadEndSingleG
                 'CREATE BOX
                 Dim tran_s1 As New Vector(-DimMThk.Value / 2, (-DimSW.Value / 4) + (DimHubD.Value * 1.25 / 4), -DimLen.Value / 2 - DimHubH.Value)
                 Dim rot_s1 As New Vector(0, -(Math.PI / 2), 0)
-                Matrix_Zero = GetTransformationMatrix(tran_s1, rot_s1)
-                Matrix_Zero = Matrix_BoltPlacement * Matrix_Zero
+                Matrix_Placement = GetTransformationMatrix(tran_s1, rot_s1)
+                Matrix_Placement = Matrix_BoltPlacement * Matrix_Placement
                 symbolGeometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4())
                 Dim profilePoints As Collection(Of Position) = New Collection(Of Position)
                 profilePoints.Add(New Position(0, -((DimSW.Value / 2) + (DimHubD.Value * 1.25 / 2)) / 2, -DimMThk.Value / 2, False))
@@ -291,7 +291,7 @@ Public Class EDSESDeadEndSingleG
                         New Vector(1, 0, 0), _
                         DimHubH.Value * 1.25, True)
                 ' Apply the transformation matrix to the geometry
-                geom1.Transform(Matrix_Zero)
+                geom1.Transform(Matrix_Placement)
                 ' Set output to box
                 SimplePhysical.Outputs("MountBox2") = geom1
 
@@ -313,8 +313,8 @@ Public Class EDSESDeadEndSingleG
                 'CREATE BOX
                 Dim tran_s1 As New Vector(-DimDep.Value, 0, 0)
                 Dim rot_s1 As New Vector(0, Math.PI, 0)
-                Matrix_Zero = GetTransformationMatrix(tran_s1, rot_s1)
-                Matrix_Zero = Matrix_BoxPlacement * Matrix_Zero
+                Matrix_Placement = GetTransformationMatrix(tran_s1, rot_s1)
+                Matrix_Placement = Matrix_BoxPlacement * Matrix_Placement
                 symbolGeometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4())
                 Dim profilePoints As Collection(Of Position) = New Collection(Of Position)
                 profilePoints.Add(New Position(0, -DimSW.Value / 2, -DimLen.Value / 2, False))
@@ -328,7 +328,7 @@ Public Class EDSESDeadEndSingleG
                                      New Vector(1, 0, 0), _
                                      DimSThk.Value * 0.25, True)
                 ' Apply the transformation matrix to the geometry
-                geom1.Transform(Matrix_Zero)
+                geom1.Transform(Matrix_Placement)
                 ' Set output to box
                 SimplePhysical.Outputs("SurfaceCoverBox1") = geom1
 
@@ -341,8 +341,8 @@ Public Class EDSESDeadEndSingleG
                 'CREATE BOX
                 Dim tran_s1 As New Vector(-DimDep.Value - (DimSThk.Value * 0.8), 0, DimSW.Value * 0.6 / 4)
                 Dim rot_s1 As New Vector(0, Math.PI, 0)
-                Matrix_Zero = GetTransformationMatrix(tran_s1, rot_s1)
-                Matrix_Zero = Matrix_BoxPlacement * Matrix_Zero
+                Matrix_Placement = GetTransformationMatrix(tran_s1, rot_s1)
+                Matrix_Placement = Matrix_BoxPlacement * Matrix_Placement
                 symbolGeometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4())
                 Dim profilePoints As Collection(Of Position) = New Collection(Of Position)
                 profilePoints.Add(New Position(0, -(DimSW.Value * 0.05) / 2, -(DimSW.Value * 0.6 / 2) / 2, False))
@@ -356,7 +356,7 @@ Public Class EDSESDeadEndSingleG
                                      New Vector(1, 0, 0), _
                                      DimSThk.Value * 0.05, True)
                 ' Apply the transformation matrix to the geometry
-                geom1.Transform(Matrix_Zero)
+                geom1.Transform(Matrix_Placement)
                 ' Set output to box
                 SimplePhysical.Outputs("SurfaceCoverBox2") = geom1
 
@@ -369,8 +369,8 @@ Public Class EDSESDeadEndSingleG
                 'CREATE BOX
                 Dim tran_s1 As New Vector(-DimDep.Value - (DimSThk.Value * 0.8), 0, 0)
                 Dim rot_s1 As New Vector(0, Math.PI, 0)
-                Matrix_Zero = GetTransformationMatrix(tran_s1, rot_s1)
-                Matrix_Zero = Matrix_BoxPlacement * Matrix_Zero
+                Matrix_Placement = GetTransformationMatrix(tran_s1, rot_s1)
+                Matrix_Placement = Matrix_BoxPlacement * Matrix_Placement
                 symbolGeometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4())
                 Dim profilePoints As Collection(Of Position) = New Collection(Of Position)
                 profilePoints.Add(New Position(0, -(DimSW.Value * 0.25 / 2) / 2, -(DimSW.Value * 0.48) / 2, False))
@@ -384,7 +384,7 @@ Public Class EDSESDeadEndSingleG
                                      New Vector(1, 0, 0), _
                                      DimSThk.Value * 0.2, True)
                 ' Apply the transformation matrix to the geometry
-                geom1.Transform(Matrix_Zero)
+                geom1.Transform(Matrix_Placement)
                 ' Set output to box
                 SimplePhysical.Outputs("SurfaceCoverBox3") = geom1
 
@@ -396,14 +396,14 @@ Public Class EDSESDeadEndSingleG
             If DimSThk.Value * 0.2 > 0 Then 'DIMENIONS ARE NOT ZERO.
                 Dim tran_s1 As New Vector(-DimDep.Value - (DimSThk.Value * 0.6), 0, 0)
                 Dim rot_s1 As New Vector(0, Math.PI, 0)
-                Matrix_Zero = GetTransformationMatrix(tran_s1, rot_s1)
-                Matrix_Zero = Matrix_BoxPlacement * Matrix_Zero
+                Matrix_Placement = GetTransformationMatrix(tran_s1, rot_s1)
+                Matrix_Placement = Matrix_BoxPlacement * Matrix_Placement
                 symbolGeometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4())
 
                 Dim geom1 As Geometry3d = _
                     symbolGeometryHelper.CreateCylinder(OccurrenceConnection, DimSW.Value * 0.5 / 2, DimSThk.Value * 0.2)
                 ' Apply the active matrix to the geometry from CreateCylinder
-                geom1.Transform(Matrix_Zero)
+                geom1.Transform(Matrix_Placement)
                 ' Set output to cylinder
                 SimplePhysical.Outputs("SurfaceCylinder1") = geom1
 
@@ -414,8 +414,8 @@ Public Class EDSESDeadEndSingleG
             If DimSThk.Value * 0.35 > 0 Then 'DIMENIONS ARE NOT ZERO.
                 Dim tran_s1 As New Vector(-DimDep.Value - (DimSThk.Value * 0.25), 0, 0)
                 Dim rot_s1 As New Vector(0, Math.PI, 0)
-                Matrix_Zero = GetTransformationMatrix(tran_s1, rot_s1)
-                Matrix_Zero = Matrix_BoxPlacement * Matrix_Zero
+                Matrix_Placement = GetTransformationMatrix(tran_s1, rot_s1)
+                Matrix_Placement = Matrix_BoxPlacement * Matrix_Placement
                 symbolGeometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4())
                 Dim profilePoints As Collection(Of Position) = New Collection(Of Position)
 
@@ -432,7 +432,7 @@ Public Class EDSESDeadEndSingleG
                                      New Vector(1, 0, 0), _
                                      DimSThk.Value * 0.35, True)
                 ' Apply the transformation matrix to the geometry
-                geom1.Transform(Matrix_Zero)
+                geom1.Transform(Matrix_Placement)
                 ' Set output to hexagonal solid
                 SimplePhysical.Outputs("SurfaceHexagonalSolid1") = geom1
 
@@ -548,17 +548,17 @@ Public Class EDSESDeadEndSingleG
 
         Dim tran_s1 As New Vector(-(DimHubDist.Value), 0, ((-DimLen.Value - (2 * DimHubH.Value)) / 2))
         Dim rot_s1 As New Vector(0, (Math.PI / 2), 0)
-        Dim portMaxtrix As Matrix4X4
-        portMaxtrix = _equipment.Matrix
+        Dim portMatrix As Matrix4X4
+        portMatrix = _equipment.Matrix
         ' The equipment matrix comes first, then the local placement, so the port follows the
         ' equipment when it moves or turns. GetTransformationMatrix declares no return type,
         ' so CType turns its result back into a Matrix4X4 before the product.
-        portMaxtrix *= CType(GetTransformationMatrix(tran_s1, rot_s1), Matrix4X4)
+        portMatrix *= CType(GetTransformationMatrix(tran_s1, rot_s1), Matrix4X4)
 
-        port.Location = portMaxtrix.Origin
+        port.Location = portMatrix.Origin
         ' The normal is the local X axis after the quarter turn about Y, the same turn the hub
         ' cylinder uses.
-        port.NormalVector = portMaxtrix.XAxis
+        port.NormalVector = portMatrix.XAxis
 
     End Sub
 

@@ -52,18 +52,18 @@ Public Class EDSESThruFeedSingleG
     ''' (0, π/2, 0) give entry 2 = -1, entry 5 = 1, entry 8 = 1 and zeros elsewhere in the rotation.
     ''' </summary>
     Private Function GetTransformationMatrix(ByVal translation As Vector, ByVal eulerAngles As Vector)
-        Dim CY As Double = System.Math.Sin(eulerAngles.Y / 2)
-        Dim SY As Double = System.Math.Cos(eulerAngles.Y / 2)
-        Dim CZ As Double = System.Math.Sin(eulerAngles.Z / 2)
-        Dim SZ As Double = System.Math.Cos(eulerAngles.Z / 2)
-        Dim CX As Double = System.Math.Sin(eulerAngles.X / 2)
-        Dim SX As Double = System.Math.Cos(eulerAngles.X / 2)
-        Dim SYSZ As Double = SY * SZ
+        Dim SY As Double = System.Math.Sin(eulerAngles.Y / 2)
+        Dim CY As Double = System.Math.Cos(eulerAngles.Y / 2)
+        Dim SZ As Double = System.Math.Sin(eulerAngles.Z / 2)
+        Dim CZ As Double = System.Math.Cos(eulerAngles.Z / 2)
+        Dim SX As Double = System.Math.Sin(eulerAngles.X / 2)
+        Dim CX As Double = System.Math.Cos(eulerAngles.X / 2)
         Dim CYCZ As Double = CY * CZ
-        Dim Z As Double = CX * SYSZ - SX * CYCZ
-        Dim X As Double = SX * CY * SZ + CX * SY * CZ
-        Dim Y As Double = SX * SY * CZ - CX * CY * SZ
-        Dim W As Double = SX * SYSZ + CX * CYCZ
+        Dim SYSZ As Double = SY * SZ
+        Dim Z As Double = SX * CYCZ - CX * SYSZ
+        Dim X As Double = CX * SY * CZ + SX * CY * SZ
+        Dim Y As Double = CX * CY * SZ - SX * SY * CZ
+        Dim W As Double = CX * CYCZ + SX * SYSZ
         Dim TransformationMatrix As New Matrix4X4()
 
         TransformationMatrix.SetIndexValue(0, W * W + Z * Z - X * X - Y * Y)
@@ -115,7 +115,7 @@ Public Class EDSESThruFeedSingleG
             '1st Transformation Matrix to account for the 90 deg placement
             'to the right and moved right to account for the depth.
             Dim FirstTransformationMatrix As New Matrix4X4
-            Dim myAlias As New Matrix4X4
+            Dim MountTransformationMatrix As New Matrix4X4
             Dim SurfaceTransformationMatrix As New Matrix4X4
 
             Dim swIF As BusinessObject
@@ -185,9 +185,9 @@ Public Class EDSESThruFeedSingleG
 
             translation = New Vector(0, 0, 0)
             eulerAngles = New Vector(0, 0, 0)
-            ' Zero translation and zero angles give the identity, so the myAlias products below
+            ' Zero translation and zero angles give the identity, so the MountTransformationMatrix products below
             ' leave each matrix unchanged.
-            myAlias = GetTransformationMatrix(translation, eulerAngles)
+            MountTransformationMatrix = GetTransformationMatrix(translation, eulerAngles)
 
             If (DimMThk.Value > 0) Then
                 ' Bolt1 and Bolt2 sit diagonally opposite at ±DimBoltH in Y and ±DimBoltV/2 in Z,
@@ -198,7 +198,7 @@ Public Class EDSESThruFeedSingleG
                 FirstTransformationMatrix = GetTransformationMatrix(translation, eulerAngles)
 
                 '3rd Transformation Matrix to combine all other matrices
-                FirstTransformationMatrix = myAlias * FirstTransformationMatrix
+                FirstTransformationMatrix = MountTransformationMatrix * FirstTransformationMatrix
                 oSymGeomHelper.SetActiveMatrix(New Matrix4X4)
                 g3D = oSymGeomHelper.CreateCylinder(OccurrenceConnection, DimBoltDia.Value / 2, DimMThk.Value)
                 g3D.Transform(FirstTransformationMatrix)
@@ -210,7 +210,7 @@ Public Class EDSESThruFeedSingleG
                 eulerAngles = New Vector(0, Math.PI, 0)
                 FirstTransformationMatrix = GetTransformationMatrix(translation, eulerAngles)
                 '3rd Transformation Matrix to combine all other matrices
-                FirstTransformationMatrix = myAlias * FirstTransformationMatrix
+                FirstTransformationMatrix = MountTransformationMatrix * FirstTransformationMatrix
                 oSymGeomHelper.SetActiveMatrix(New Matrix4X4)
                 g3D = oSymGeomHelper.CreateCylinder(OccurrenceConnection, DimBoltDia.Value / 2, DimMThk.Value)
                 g3D.Transform(FirstTransformationMatrix)
@@ -232,7 +232,7 @@ Public Class EDSESThruFeedSingleG
                 eulerAngles = New Vector(0, (Math.PI / 2), 0)
                 FirstTransformationMatrix = GetTransformationMatrix(translation, eulerAngles)
                 '3rd Transformation Matrix to combine all other matrices
-                FirstTransformationMatrix = myAlias * FirstTransformationMatrix
+                FirstTransformationMatrix = MountTransformationMatrix * FirstTransformationMatrix
                 oSymGeomHelper.SetActiveMatrix(New Matrix4X4)
                 p1 = New Collection(Of Position)()
                 ' The half-width is (DimSW/2 + 1.25·DimHubD/2)/2 = 0.02619375 by default, and the
@@ -254,7 +254,7 @@ Public Class EDSESThruFeedSingleG
                 eulerAngles = New Vector(0, (-Math.PI / 2), 0)
                 FirstTransformationMatrix = GetTransformationMatrix(translation, eulerAngles)
                 '3rd Transformation Matrix to combine all other matrices
-                FirstTransformationMatrix = myAlias * FirstTransformationMatrix
+                FirstTransformationMatrix = MountTransformationMatrix * FirstTransformationMatrix
                 oSymGeomHelper.SetActiveMatrix(New Matrix4X4)
                 p1 = New Collection(Of Position)()
                 p1.Add(New Position(0, -(((DimSW.Value / 2) + ((DimHubD.Value * 1.25) / 2)) / 2), (-DimMThk.Value / 2), False))
@@ -385,38 +385,38 @@ Public Class EDSESThruFeedSingleG
 
             translation = New Vector(0, 0, 0)
             eulerAngles = New Vector(0, 0, 0)
-            myAlias = GetTransformationMatrix(translation, eulerAngles)
+            MountTransformationMatrix = GetTransformationMatrix(translation, eulerAngles)
 
             translation = New Vector(0, 0, 0)
             eulerAngles = New Vector(0, 0, 0)
             SurfaceTransformationMatrix = GetTransformationMatrix(translation, eulerAngles)
             translation = New Vector(0, 0, 0)
             eulerAngles = New Vector(0, 0, 0)
-            myAlias = GetTransformationMatrix(translation, eulerAngles)
+            MountTransformationMatrix = GetTransformationMatrix(translation, eulerAngles)
             translation = New Vector(0, 0, 0)
             eulerAngles = New Vector(0, 0, 0)
             SurfaceTransformationMatrix = GetTransformationMatrix(translation, eulerAngles)
             translation = New Vector(0, 0, 0)
             eulerAngles = New Vector(0, 0, 0)
-            myAlias = GetTransformationMatrix(translation, eulerAngles)
+            MountTransformationMatrix = GetTransformationMatrix(translation, eulerAngles)
             translation = New Vector(0, 0, 0)
             eulerAngles = New Vector(0, 0, 0)
             SurfaceTransformationMatrix = GetTransformationMatrix(translation, eulerAngles)
             translation = New Vector(0, 0, 0)
             eulerAngles = New Vector(0, 0, 0)
-            myAlias = GetTransformationMatrix(translation, eulerAngles)
+            MountTransformationMatrix = GetTransformationMatrix(translation, eulerAngles)
             translation = New Vector(0, 0, 0)
             eulerAngles = New Vector(0, 0, 0)
             SurfaceTransformationMatrix = GetTransformationMatrix(translation, eulerAngles)
             translation = New Vector(0, 0, 0)
             eulerAngles = New Vector(0, 0, 0)
-            myAlias = GetTransformationMatrix(translation, eulerAngles)
+            MountTransformationMatrix = GetTransformationMatrix(translation, eulerAngles)
             translation = New Vector(0, 0, 0)
             eulerAngles = New Vector(0, 0, 0)
             SurfaceTransformationMatrix = GetTransformationMatrix(translation, eulerAngles)
             translation = New Vector(0, 0, 0)
             eulerAngles = New Vector(0, 0, 0)
-            myAlias = GetTransformationMatrix(translation, eulerAngles)
+            MountTransformationMatrix = GetTransformationMatrix(translation, eulerAngles)
             translation = New Vector(0, 0, 0)
             eulerAngles = New Vector(0, 0, 0)
             SurfaceTransformationMatrix = GetTransformationMatrix(translation, eulerAngles)

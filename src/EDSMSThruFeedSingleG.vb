@@ -217,10 +217,10 @@ Public Class EDSMSThruFeedSingleG
 
                 symbolGeomHelper.SetActiveMatrix(New Matrix4X4())
 
-                Dim Body As Geometry3d = symbolGeomHelper.CreateCylinder(OccurrenceConnection, (DimHubD.Value * 1.25) / 2, (DimLen.Value) + (2 * DimHubH.Value))
-                Body.Transform(bodyMatrix)
+                Dim Hub As Geometry3d = symbolGeomHelper.CreateCylinder(OccurrenceConnection, (DimHubD.Value * 1.25) / 2, (DimLen.Value) + (2 * DimHubH.Value))
+                Hub.Transform(bodyMatrix)
 
-                SimplePhysical.Outputs("HubCylinder1") = Body
+                SimplePhysical.Outputs("HubCylinder1") = Hub
             End If
 
             'Parent frame of reference for mount bottom and surface cover
@@ -263,10 +263,10 @@ Public Class EDSMSThruFeedSingleG
 
                 symbolGeomHelper.SetActiveMatrix(New Matrix4X4())
 
-                Dim Bolt1 As Geometry3d = symbolGeomHelper.CreateCylinder(OccurrenceConnection, DimBoltDia.Value / 2, DimMThk.Value)
-                Bolt1.Transform(currentMatrix)
+                Dim Bolt2 As Geometry3d = symbolGeomHelper.CreateCylinder(OccurrenceConnection, DimBoltDia.Value / 2, DimMThk.Value)
+                Bolt2.Transform(currentMatrix)
 
-                SimplePhysical.Outputs("Bolt2") = Bolt1
+                SimplePhysical.Outputs("Bolt2") = Bolt2
             End If
 
             'Mount Box
@@ -307,10 +307,10 @@ Public Class EDSMSThruFeedSingleG
                 positions.Add(pos1)
 
                 lineString = New LineString3d(positions)
-                Dim Body As Geometry3d = New Projection3d(lineString, New Vector(1, 0, 0), DimHubH.Value * 1.5, True)
-                Body.Transform(currentMatrix)
+                Dim MountBox As Geometry3d = New Projection3d(lineString, New Vector(1, 0, 0), DimHubH.Value * 1.5, True)
+                MountBox.Transform(currentMatrix)
 
-                SimplePhysical.Outputs("MountBox1") = Body
+                SimplePhysical.Outputs("MountBox1") = MountBox
             End If
             If DimHubH.Value * 1.5 > 0 Then
                 ' Mirror of MountBox1: the Y offset, the Z offset and the rotation angle are
@@ -345,10 +345,10 @@ Public Class EDSMSThruFeedSingleG
                 positions.Add(pos1)
 
                 lineString = New LineString3d(positions)
-                Dim Body As Geometry3d = New Projection3d(lineString, New Vector(1, 0, 0), DimHubH.Value * 1.5, True)
-                Body.Transform(currentMatrix)
+                Dim MountBox As Geometry3d = New Projection3d(lineString, New Vector(1, 0, 0), DimHubH.Value * 1.5, True)
+                MountBox.Transform(currentMatrix)
 
-                SimplePhysical.Outputs("MountBox2") = Body
+                SimplePhysical.Outputs("MountBox2") = MountBox
             End If
 
             'Parent frame of reference for surface covers
@@ -393,10 +393,10 @@ Public Class EDSMSThruFeedSingleG
                 positions.Add(pos1)
 
                 lineString = New LineString3d(positions)
-                Dim Body As Geometry3d = New Projection3d(lineString, New Vector(1, 0, 0), DimSThk.Value * 0.25, True)
-                Body.Transform(currentMatrix)
+                Dim CoverBox As Geometry3d = New Projection3d(lineString, New Vector(1, 0, 0), DimSThk.Value * 0.25, True)
+                CoverBox.Transform(currentMatrix)
 
-                SimplePhysical.Outputs("SurfaceCoverBox1") = Body
+                SimplePhysical.Outputs("SurfaceCoverBox1") = CoverBox
             End If
             If DimSThk.Value * 0.1 > 0 Then
                 ' 0.9 * DimSThk is the share of box 1 plus the prism (0.25 + 0.65). This box
@@ -433,10 +433,10 @@ Public Class EDSMSThruFeedSingleG
                 positions.Add(pos1)
 
                 lineString = New LineString3d(positions)
-                Dim Body As Geometry3d = New Projection3d(lineString, New Vector(1, 0, 0), DimSThk.Value * 0.1, True)
-                Body.Transform(currentMatrix)
+                Dim CoverBox As Geometry3d = New Projection3d(lineString, New Vector(1, 0, 0), DimSThk.Value * 0.1, True)
+                CoverBox.Transform(currentMatrix)
 
-                SimplePhysical.Outputs("SurfaceCoverBox2") = Body
+                SimplePhysical.Outputs("SurfaceCoverBox2") = CoverBox
             End If
 
             'Surface Cover Prism 
@@ -452,12 +452,12 @@ Public Class EDSMSThruFeedSingleG
 
             symbolGeomHelper.SetActiveMatrix(New Matrix4X4())
 
-            Dim Body1 As Geometry3d = symbolGeomHelper.CreateTrapezoid(OccurrenceConnection, DimSW.Value * 0.7, DimLen.Value * 0.7, DimSW.Value * 0.7, DimLen.Value * 0.4, DimSThk.Value * 0.65, useSymmetricalTrapz)
+            Dim Prism As Geometry3d = symbolGeomHelper.CreateTrapezoid(OccurrenceConnection, DimSW.Value * 0.7, DimLen.Value * 0.7, DimSW.Value * 0.7, DimLen.Value * 0.4, DimSThk.Value * 0.65, useSymmetricalTrapz)
             ' The constant matrix cycles the trapezoid's local axes and adds no translation.
             ' It is combined with the cover placement, and since matrix products do not
             ' commute the two factors must keep this order.
-            Body1.Transform(currentMatrix * New Matrix4X4(New Double() {0, 1, 0, 0, 0, 0, 1, 0, 1, 0, 0, 0, 0, 0, 0, 1}, True))
-            SimplePhysical.Outputs("SurfaceCoverPrism1") = Body1
+            Prism.Transform(currentMatrix * New Matrix4X4(New Double() {0, 1, 0, 0, 0, 0, 1, 0, 1, 0, 0, 0, 0, 0, 0, 1}, True))
+            SimplePhysical.Outputs("SurfaceCoverPrism1") = Prism
 
         Catch ex As Exception
 
@@ -651,11 +651,11 @@ Public Class EDSMSThruFeedSingleG
     Private Function CreateDatumPoint1() As BusinessObject
 
         Dim datumPoint As BusinessObject
-        Dim shape As Position = New Position(0.0R, 0.0R, 0.0R)
+        Dim position As Position = New Position(0.0R, 0.0R, 0.0R)
 
         ' The datum shape is made at the origin. EvaluateDatumPoint1 then places it relative
         ' to the parent.
-        Dim datumPoint1 As GenericShape = CreateDatumShape("DatumPoint1", CType(256, AspectID), CType(0, AxisDirection), shape, False)
+        Dim datumPoint1 As GenericShape = CreateDatumShape("DatumPoint1", CType(256, AspectID), CType(0, AxisDirection), position, False)
 
         datumPoint = datumPoint1
 

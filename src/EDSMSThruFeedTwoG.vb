@@ -250,7 +250,7 @@ Public Class EDSMSThruFeedTwoG
             Dim coverMatrix1 As Matrix4X4 = New Matrix4X4()
             Dim coverMatrix2 As Matrix4X4 = New Matrix4X4()
 
-            Dim body As Geometry3d
+            Dim geometry As Geometry3d
             Dim lineString As System.Collections.ObjectModel.Collection(Of Position)
 
             ' A zero or negative inside depth skips BodyBox1 instead of projecting a flat
@@ -278,11 +278,11 @@ Public Class EDSMSThruFeedTwoG
                 ' spans X from -(DimDep - DimInDep) to -DimDep. With the defaults that is
                 ' -0.009525 to -0.0777875, so the back face lands exactly where the surface
                 ' covers start.
-                body = New Projection3d(New LineString3d(lineString), New Vector(1, 0, 0), DimInDep.Value, True)
+                geometry = New Projection3d(New LineString3d(lineString), New Vector(1, 0, 0), DimInDep.Value, True)
 
-                body.Transform(rotMatrix2)
+                geometry.Transform(rotMatrix2)
                 'AssemblyOutputByMember
-                SimplePhysical.Outputs("BodyBox1") = body
+                SimplePhysical.Outputs("BodyBox1") = geometry
             End If
             If (DimLen.Value + 2 * DimHubH.Value > 0) Then
                 'PartInputByMember
@@ -301,11 +301,11 @@ Public Class EDSMSThruFeedTwoG
                 ' The hub radius is 1.25 × DimHubD / 2; with the defaults 0.01905 × 0.625 =
                 ' 0.01190625. The length with the defaults is 0.12938125 + 2 × 0.0206375 =
                 ' 0.17065625.
-                body = oSymbolGeometryHelper.CreateCylinder(OccurrenceConnection, DimHubD.Value * 1.25 / 2, DimLen.Value + 2 * DimHubH.Value)
+                geometry = oSymbolGeometryHelper.CreateCylinder(OccurrenceConnection, DimHubD.Value * 1.25 / 2, DimLen.Value + 2 * DimHubH.Value)
 
-                body.Transform(rotMatrix2)
+                geometry.Transform(rotMatrix2)
                 'AssemblyOutputByMember
-                SimplePhysical.Outputs("HubCylinder1") = body
+                SimplePhysical.Outputs("HubCylinder1") = geometry
             End If
             'LocalPartSection_Holes1
             'VectorByMember
@@ -332,11 +332,11 @@ Public Class EDSMSThruFeedTwoG
                 rotMatrix2 = rotMatrix * rotMatrix2
                 'SymbolGeometryHelperByMember
                 oSymbolGeometryHelper.SetActiveMatrix(New Matrix4X4())
-                body = oSymbolGeometryHelper.CreateCylinder(OccurrenceConnection, DimBoltDia.Value / 2, DimMThk.Value)
+                geometry = oSymbolGeometryHelper.CreateCylinder(OccurrenceConnection, DimBoltDia.Value / 2, DimMThk.Value)
 
-                body.Transform(rotMatrix2)
+                geometry.Transform(rotMatrix2)
                 'AssemblyOutputByMember
-                SimplePhysical.Outputs("Bolt1") = body
+                SimplePhysical.Outputs("Bolt1") = geometry
             End If
             If (DimMThk.Value > 0) Then
                 'PartInputByMember
@@ -350,11 +350,11 @@ Public Class EDSMSThruFeedTwoG
                 rotMatrix2 = rotMatrix * rotMatrix2
                 'SymbolGeometryHelperByMember
                 oSymbolGeometryHelper.SetActiveMatrix(New Matrix4X4())
-                body = oSymbolGeometryHelper.CreateCylinder(OccurrenceConnection, DimBoltDia.Value / 2, DimMThk.Value)
+                geometry = oSymbolGeometryHelper.CreateCylinder(OccurrenceConnection, DimBoltDia.Value / 2, DimMThk.Value)
 
-                body.Transform(rotMatrix2)
+                geometry.Transform(rotMatrix2)
                 'AssemblyOutputByMember
-                SimplePhysical.Outputs("Bolt2") = body
+                SimplePhysical.Outputs("Bolt2") = geometry
             End If
             ' DimHubH × 1.5 > 0 holds exactly when DimHubH > 0, so a zero hub height drops
             ' both mount plates.
@@ -385,11 +385,11 @@ Public Class EDSMSThruFeedTwoG
                 ' The profile is DimMThk thick and centred on Z. After the quarter turn about
                 ' Y that thickness lies along X, and the -DimMThk/2 offset places it between X
                 ' = 0 and X = -DimMThk. The 1.5 × DimHubH projection then runs along Z.
-                body = New Projection3d(New LineString3d(lineString), New Vector(1, 0, 0), DimHubH.Value * 1.5, True)
+                geometry = New Projection3d(New LineString3d(lineString), New Vector(1, 0, 0), DimHubH.Value * 1.5, True)
 
-                body.Transform(rotMatrix2)
+                geometry.Transform(rotMatrix2)
                 'AssemblyOutputByMember
-                SimplePhysical.Outputs("MountBox1") = body
+                SimplePhysical.Outputs("MountBox1") = geometry
             End If
             If (DimHubH.Value * 1.5 > 0) Then
                 'PartInputByMember
@@ -413,11 +413,11 @@ Public Class EDSMSThruFeedTwoG
                 lineString.Add(New Position(0, (DimSW.Value + DimHubD.Value * 1.5) / 2 / 2, DimMThk.Value / 2, False))
                 lineString.Add(New Position(0, -(DimSW.Value + DimHubD.Value * 1.5) / 2 / 2, DimMThk.Value / 2, False))
                 lineString.Add(New Position(0, -(DimSW.Value + DimHubD.Value * 1.5) / 2 / 2, -DimMThk.Value / 2, False))
-                body = New Projection3d(New LineString3d(lineString), New Vector(1, 0, 0), DimHubH.Value * 1.5, True)
+                geometry = New Projection3d(New LineString3d(lineString), New Vector(1, 0, 0), DimHubH.Value * 1.5, True)
 
-                body.Transform(rotMatrix2)
+                geometry.Transform(rotMatrix2)
                 'AssemblyOutputByMember
-                SimplePhysical.Outputs("MountBox2") = body
+                SimplePhysical.Outputs("MountBox2") = geometry
             End If
             'RtMatByMember
             localPosition = New Vector(0, -DimSW.Value / 2 + DimWid.Value / 2, 0)
@@ -453,11 +453,11 @@ Public Class EDSMSThruFeedTwoG
                 ' SurfaceCoverBox2 is offset 0.9 × DimSThk with depth 0.1 × DimSThk. The
                 ' fractions add up to 1, so change them together. With the defaults this box
                 ' is 0.0127 deep and ends at -0.0904875.
-                body = New Projection3d(New LineString3d(lineString), New Vector(1, 0, 0), DimSThk.Value * 0.25, True)
+                geometry = New Projection3d(New LineString3d(lineString), New Vector(1, 0, 0), DimSThk.Value * 0.25, True)
 
-                body.Transform(rotMatrix2)
+                geometry.Transform(rotMatrix2)
                 'AssemblyOutputByMember
-                SimplePhysical.Outputs("SurfaceCoverBox1") = body
+                SimplePhysical.Outputs("SurfaceCoverBox1") = geometry
             End If
             If (DimSThk.Value * 0.1 > 0) Then
                 'PartInputByMember
@@ -481,11 +481,11 @@ Public Class EDSMSThruFeedTwoG
                 ' Box2 is offset by DimDep + 0.9 × DimSThk and is 0.1 × DimSThk deep, so its
                 ' outer face sits at -(DimDep + DimSThk). With the defaults that is
                 ' -0.1285875.
-                body = New Projection3d(New LineString3d(lineString), New Vector(1, 0, 0), DimSThk.Value * 0.1, True)
+                geometry = New Projection3d(New LineString3d(lineString), New Vector(1, 0, 0), DimSThk.Value * 0.1, True)
 
-                body.Transform(rotMatrix2)
+                geometry.Transform(rotMatrix2)
                 'AssemblyOutputByMember
-                SimplePhysical.Outputs("SurfaceCoverBox2") = body
+                SimplePhysical.Outputs("SurfaceCoverBox2") = geometry
             End If
             'LocalPartSection_SurfaceCoverPrism1
             'VectorByMember
@@ -498,13 +498,13 @@ Public Class EDSMSThruFeedTwoG
             oSymbolGeometryHelper.SetActiveMatrix(New Matrix4X4())
             ' Unlike the boxes, the prism has no guard, so it is output even when DimSThk is
             ' zero.
-            body = oSymbolGeometryHelper.CreateTrapezoid(OccurrenceConnection, DimSW.Value * 0.7, DimLen.Value * 0.7, DimSW.Value * 0.7, DimLen.Value * 0.4, DimSThk.Value * 0.65, True)
+            geometry = oSymbolGeometryHelper.CreateTrapezoid(OccurrenceConnection, DimSW.Value * 0.7, DimLen.Value * 0.7, DimSW.Value * 0.7, DimLen.Value * 0.4, DimSThk.Value * 0.65, True)
             ' The constant matrix has one 1 in each row and no translation, so it only
             ' permutes axes and adds no offset. SurfaceCover2Prism1 uses the same matrix, and
             ' the two covers match only while both stay identical.
-            body.Transform(rotMatrix2 * New Matrix4X4(New Double() {0, 1, 0, 0, 0, 0, 1, 0, 1, 0, 0, 0, 0, 0, 0, 1}, True))
+            geometry.Transform(rotMatrix2 * New Matrix4X4(New Double() {0, 1, 0, 0, 0, 0, 1, 0, 1, 0, 0, 0, 0, 0, 0, 1}, True))
             'AssemblyOutputByMember
-            SimplePhysical.Outputs("SurfaceCoverPrism1") = body
+            SimplePhysical.Outputs("SurfaceCoverPrism1") = geometry
             'RtMatByMember
             localPosition = New Vector(0, DimSW.Value / 2 - DimWid.Value / 2, 0)
             rotation = New Vector(0, 0, 0)
@@ -532,11 +532,11 @@ Public Class EDSMSThruFeedTwoG
                 lineString.Add(New Position(0, DimSW.Value / 2, DimLen.Value / 2, False))
                 lineString.Add(New Position(0, -DimSW.Value / 2, DimLen.Value / 2, False))
                 lineString.Add(New Position(0, -DimSW.Value / 2, -DimLen.Value / 2, False))
-                body = New Projection3d(New LineString3d(lineString), New Vector(1, 0, 0), DimSThk.Value * 0.25, True)
+                geometry = New Projection3d(New LineString3d(lineString), New Vector(1, 0, 0), DimSThk.Value * 0.25, True)
 
-                body.Transform(rotMatrix2)
+                geometry.Transform(rotMatrix2)
                 'AssemblyOutputByMember
-                SimplePhysical.Outputs("SurfaceCover2Box1") = body
+                SimplePhysical.Outputs("SurfaceCover2Box1") = geometry
             End If
             If (DimSThk.Value * 0.1 > 0) Then
                 'PartInputByMember
@@ -557,11 +557,11 @@ Public Class EDSMSThruFeedTwoG
                 lineString.Add(New Position(0, DimSW.Value * 0.6 / 2, DimLen.Value * 0.1 / 2, False))
                 lineString.Add(New Position(0, -DimSW.Value * 0.6 / 2, DimLen.Value * 0.1 / 2, False))
                 lineString.Add(New Position(0, -DimSW.Value * 0.6 / 2, -DimLen.Value * 0.1 / 2, False))
-                body = New Projection3d(New LineString3d(lineString), New Vector(1, 0, 0), DimSThk.Value * 0.1, True)
+                geometry = New Projection3d(New LineString3d(lineString), New Vector(1, 0, 0), DimSThk.Value * 0.1, True)
 
-                body.Transform(rotMatrix2)
+                geometry.Transform(rotMatrix2)
                 'AssemblyOutputByMember
-                SimplePhysical.Outputs("SurfaceCover2Box2") = body
+                SimplePhysical.Outputs("SurfaceCover2Box2") = geometry
             End If
             'LocalPartSection_SurfaceCover2Prism1
             'VectorByMember
@@ -572,10 +572,10 @@ Public Class EDSMSThruFeedTwoG
             rotMatrix2 = coverMatrix2 * rotMatrix2
             'SymbolGeometryHelperByMember
             oSymbolGeometryHelper.SetActiveMatrix(New Matrix4X4())
-            body = oSymbolGeometryHelper.CreateTrapezoid(OccurrenceConnection, DimSW.Value * 0.7, DimLen.Value * 0.7, DimSW.Value * 0.7, DimLen.Value * 0.4, DimSThk.Value * 0.65, True)
-            body.Transform(rotMatrix2 * New Matrix4X4(New Double() {0, 1, 0, 0, 0, 0, 1, 0, 1, 0, 0, 0, 0, 0, 0, 1}, True))
+            geometry = oSymbolGeometryHelper.CreateTrapezoid(OccurrenceConnection, DimSW.Value * 0.7, DimLen.Value * 0.7, DimSW.Value * 0.7, DimLen.Value * 0.4, DimSThk.Value * 0.65, True)
+            geometry.Transform(rotMatrix2 * New Matrix4X4(New Double() {0, 1, 0, 0, 0, 0, 1, 0, 1, 0, 0, 0, 0, 0, 0, 1}, True))
             'AssemblyOutputByMember
-            SimplePhysical.Outputs("SurfaceCover2Prism1") = body
+            SimplePhysical.Outputs("SurfaceCover2Prism1") = geometry
             'VectorByMember
             localPosition = New Vector(0, 0, 0)
             rotation = New Vector(0, 0, 0)

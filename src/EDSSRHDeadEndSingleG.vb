@@ -145,40 +145,40 @@ Imports Ingr.SP3D.Equipment.Middle.Services
         Dim q3 As Double = (cosPsi * sinPhi * cosTheta) + (sinPsi * cosPhi * sinTheta)
         Dim q4 As Double = (cosPsi * cosPhi * sinTheta) - (sinPsi * sinPhi * cosTheta)
         Dim q5 As Double = (cosPsi * q0) + (sinPsi * q1)
-        Dim quaternion As New Matrix4X4
+        Dim matrix As New Matrix4X4
 
         ' Indices 0-2, 4-6 and 8-10 hold where the local X, Y and Z axes land, and 12-14 hold
         ' the origin. For example, Y = π gives q3 = 1 and the rest 0, so the diagonal is (-1,
         ' 1, -1): X and Z flip and Y stays.
-        quaternion.SetIndexValue(0, ((q5 * q5) + (q2 * q2) - (q3 * q3) - (q4 * q4)))
-        quaternion.SetIndexValue(1, (2 * q2 * q3) + (2 * q5 * q4))
-        quaternion.SetIndexValue(2, (2 * q2 * q4) - (2 * q5 * q3))
+        matrix.SetIndexValue(0, ((q5 * q5) + (q2 * q2) - (q3 * q3) - (q4 * q4)))
+        matrix.SetIndexValue(1, (2 * q2 * q3) + (2 * q5 * q4))
+        matrix.SetIndexValue(2, (2 * q2 * q4) - (2 * q5 * q3))
         ' With 3, 7 and 11 at zero and 15 at one, the matrix is rigid. Because the quaternion
         ' has unit length, the rotation part stays orthonormal, with no scaling.
-        quaternion.SetIndexValue(3, 0.0)
-        quaternion.SetIndexValue(4, (2 * q2 * q3) - (2 * q5 * q4))
-        quaternion.SetIndexValue(5, (q5 * q5) - (q2 * q2) + (q3 * q3) - (q4 * q4))
-        quaternion.SetIndexValue(6, (2 * q3 * q4) + (2 * q5 * q2))
-        quaternion.SetIndexValue(7, 0.0)
-        quaternion.SetIndexValue(8, (2 * q2 * q4) + (2 * q5 * q3))
-        quaternion.SetIndexValue(9, (2 * q3 * q4) - (2 * q5 * q2))
-        quaternion.SetIndexValue(10, (q5 * q5) - (q2 * q2) - (q3 * q3) + (q4 * q4))
-        quaternion.SetIndexValue(11, 0.0)
-        quaternion.SetIndexValue(12, translation.X)
-        quaternion.SetIndexValue(13, translation.Y)
-        quaternion.SetIndexValue(14, translation.Z)
-        quaternion.SetIndexValue(15, 1.0)
+        matrix.SetIndexValue(3, 0.0)
+        matrix.SetIndexValue(4, (2 * q2 * q3) - (2 * q5 * q4))
+        matrix.SetIndexValue(5, (q5 * q5) - (q2 * q2) + (q3 * q3) - (q4 * q4))
+        matrix.SetIndexValue(6, (2 * q3 * q4) + (2 * q5 * q2))
+        matrix.SetIndexValue(7, 0.0)
+        matrix.SetIndexValue(8, (2 * q2 * q4) + (2 * q5 * q3))
+        matrix.SetIndexValue(9, (2 * q3 * q4) - (2 * q5 * q2))
+        matrix.SetIndexValue(10, (q5 * q5) - (q2 * q2) - (q3 * q3) + (q4 * q4))
+        matrix.SetIndexValue(11, 0.0)
+        matrix.SetIndexValue(12, translation.X)
+        matrix.SetIndexValue(13, translation.Y)
+        matrix.SetIndexValue(14, translation.Z)
+        matrix.SetIndexValue(15, 1.0)
 
         ' The result is returned as Object although it is always a Matrix4X4, and
         ' EvaluateCablePort1 casts it back explicitly.
-        Return quaternion
+        Return matrix
     End Function
 
     Protected Overrides Sub ConstructOutputs()
         Try
             Dim symbolGeometryHelper As New Ingr.SP3D.Common.Middle.Services.SymbolGeometryHelper
             Dim translation, eulerAngles As Vector
-            Dim quaternion, currentMatrix, zeroMatrix As New Matrix4X4
+            Dim shapeMatrix, currentMatrix, zeroMatrix As New Matrix4X4
 
             ' Not binds looser than =, so this test is just DimDep - (DimDep - DimInDep) > 0,
             ' which reduces to DimInDep > 0. Every guard below reads the same way, as "size >
@@ -191,7 +191,7 @@ Imports Ingr.SP3D.Equipment.Middle.Services
                 ' -0.0777875.
                 translation = New Vector(-(DimDep.Value - DimInDep.Value), 0, 0)
                 eulerAngles = New Vector(0, Math.PI, 0)
-                quaternion = Me.GetTransformationMatrix(translation, eulerAngles)
+                shapeMatrix = Me.GetTransformationMatrix(translation, eulerAngles)
 
                 ' Every shape resets the helper's active matrix before building, so one
                 ' shape's helper matrix never carries into the next. Each shape's position
@@ -208,7 +208,7 @@ Imports Ingr.SP3D.Equipment.Middle.Services
                 Dim BodyBox1 As Geometry3d
 
                 BodyBox1 = New Projection3d(New LineString3d(vertices), New Ingr.SP3D.Common.Middle.Vector(1, 0, 0), DimDep.Value - (DimDep.Value - DimInDep.Value), True)
-                BodyBox1.Transform(quaternion)
+                BodyBox1.Transform(shapeMatrix)
 
                 ' The output name is the key in the Physical aspect. A skipped shape is absent
                 ' from the aspect rather than present and empty.
@@ -219,7 +219,7 @@ Imports Ingr.SP3D.Equipment.Middle.Services
             If Not (DimLen.Value + DimHubH.Value > 0) = False Then
                 translation = New Vector(-DimHubDist.Value, 0, DimLen.Value / 2)
                 eulerAngles = New Vector(0, Math.PI / 2, 0)
-                quaternion = Me.GetTransformationMatrix(translation, eulerAngles)
+                shapeMatrix = Me.GetTransformationMatrix(translation, eulerAngles)
 
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
 
@@ -228,14 +228,14 @@ Imports Ingr.SP3D.Equipment.Middle.Services
                 ' The hub radius is 1.25 times half the hub diameter, which is 0.0079375 with
                 ' defaults. Its length is DimLen + DimHubH = 0.15001875.
                 HubCylinder1 = symbolGeometryHelper.CreateCylinder(MyBase.OccurrenceConnection, 1.25 * DimHubD.Value / 2, DimLen.Value + DimHubH.Value)
-                HubCylinder1.Transform(quaternion)
+                HubCylinder1.Transform(shapeMatrix)
 
                 Me.SimplePhysical.Outputs("HubCylinder1") = HubCylinder1
 
             End If
 
             ' Zero translation and zero angles give q5 = 1 and the rest 0, which is the
-            ' identity. The "currentMatrix * quaternion" products below therefore leave each
+            ' identity. The "currentMatrix * shapeMatrix" products below therefore leave each
             ' placement unchanged.
             translation = New Vector(0, 0, 0)
             eulerAngles = New Vector(0, 0, 0)
@@ -247,15 +247,15 @@ Imports Ingr.SP3D.Equipment.Middle.Services
                 ' negation. The guard tests only DimMThk, the bolt length, and not DimBoltDia.
                 translation = New Vector(0, DimBoltH.Value, DimBoltV.Value / 2)
                 eulerAngles = New Vector(0, Math.PI, 0)
-                quaternion = Me.GetTransformationMatrix(translation, eulerAngles)
+                shapeMatrix = Me.GetTransformationMatrix(translation, eulerAngles)
 
-                quaternion = currentMatrix * quaternion
+                shapeMatrix = currentMatrix * shapeMatrix
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
 
                 Dim Bolt1 As Geometry3d
 
                 Bolt1 = symbolGeometryHelper.CreateCylinder(MyBase.OccurrenceConnection, DimBoltDia.Value / 2, DimMThk.Value)
-                Bolt1.Transform(quaternion)
+                Bolt1.Transform(shapeMatrix)
 
                 Me.SimplePhysical.Outputs("Bolt1") = Bolt1
 
@@ -264,15 +264,15 @@ Imports Ingr.SP3D.Equipment.Middle.Services
             If Not (DimMThk.Value > 0) = False Then
                 translation = New Vector(0, -DimBoltH.Value, -DimBoltV.Value / 2)
                 eulerAngles = New Vector(0, Math.PI, 0)
-                quaternion = Me.GetTransformationMatrix(translation, eulerAngles)
+                shapeMatrix = Me.GetTransformationMatrix(translation, eulerAngles)
 
-                quaternion = currentMatrix * quaternion
+                shapeMatrix = currentMatrix * shapeMatrix
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
 
                 Dim Bolt2 As Geometry3d
 
                 Bolt2 = symbolGeometryHelper.CreateCylinder(MyBase.OccurrenceConnection, DimBoltDia.Value / 2, DimMThk.Value)
-                Bolt2.Transform(quaternion)
+                Bolt2.Transform(shapeMatrix)
 
                 Me.SimplePhysical.Outputs("Bolt2") = Bolt2
 
@@ -289,9 +289,9 @@ Imports Ingr.SP3D.Equipment.Middle.Services
                 ' spans x from -DimMThk to 0. The same turn sends the extrusion along -Z, back
                 ' toward the body, by 1.25·DimHubH.
                 eulerAngles = New Vector(0, Math.PI / 2, 0)
-                quaternion = Me.GetTransformationMatrix(translation, eulerAngles)
+                shapeMatrix = Me.GetTransformationMatrix(translation, eulerAngles)
 
-                quaternion = currentMatrix * quaternion
+                shapeMatrix = currentMatrix * shapeMatrix
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
 
                 Dim vertices As New System.Collections.ObjectModel.Collection(Of Position)
@@ -304,7 +304,7 @@ Imports Ingr.SP3D.Equipment.Middle.Services
                 Dim MountBox1 As Geometry3d
 
                 MountBox1 = New Projection3d(New LineString3d(vertices), New Ingr.SP3D.Common.Middle.Vector(1, 0, 0), 1.25 * DimHubH.Value, True)
-                MountBox1.Transform(quaternion)
+                MountBox1.Transform(shapeMatrix)
 
                 Me.SimplePhysical.Outputs("MountBox1") = MountBox1
 
@@ -317,9 +317,9 @@ Imports Ingr.SP3D.Equipment.Middle.Services
                 ' The -π/2 turn mirrors MountBox1. The extrusion runs toward +Z from z =
                 ' -(DimLen/2 + DimHubH), and the plate again spans x from -DimMThk to 0.
                 eulerAngles = New Vector(0, -Math.PI / 2, 0)
-                quaternion = Me.GetTransformationMatrix(translation, eulerAngles)
+                shapeMatrix = Me.GetTransformationMatrix(translation, eulerAngles)
 
-                quaternion = currentMatrix * quaternion
+                shapeMatrix = currentMatrix * shapeMatrix
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
 
                 Dim vertices As New System.Collections.ObjectModel.Collection(Of Position)
@@ -332,7 +332,7 @@ Imports Ingr.SP3D.Equipment.Middle.Services
                 Dim MountBox2 As Geometry3d
 
                 MountBox2 = New Projection3d(New LineString3d(vertices), New Ingr.SP3D.Common.Middle.Vector(1, 0, 0), 1.25 * DimHubH.Value, True)
-                MountBox2.Transform(quaternion)
+                MountBox2.Transform(shapeMatrix)
 
                 Me.SimplePhysical.Outputs("MountBox2") = MountBox2
 
@@ -350,9 +350,9 @@ Imports Ingr.SP3D.Equipment.Middle.Services
                 ' to 0, and its apex reaches x = -DimDep - DimSThk (-0.13335 with defaults).
                 translation = New Vector(-DimDep.Value - 0.8 * DimSThk.Value, -DimSW.Value * 0.5, -DimLen.Value * 0.7 / 2)
                 eulerAngles = New Vector(0, 0, Math.PI / 2)
-                quaternion = Me.GetTransformationMatrix(translation, eulerAngles)
+                shapeMatrix = Me.GetTransformationMatrix(translation, eulerAngles)
 
-                quaternion = zeroMatrix * quaternion
+                shapeMatrix = zeroMatrix * shapeMatrix
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
 
                 Dim vertices As New System.Collections.ObjectModel.Collection(Of Position)
@@ -368,7 +368,7 @@ Imports Ingr.SP3D.Equipment.Middle.Services
                 Dim ExtrudedSolid1 As Geometry3d
 
                 ExtrudedSolid1 = New Projection3d(New LineString3d(vertices), New Ingr.SP3D.Common.Middle.Vector(1, 0, 0), 0.2 * DimSW.Value, True)
-                ExtrudedSolid1.Transform(quaternion)
+                ExtrudedSolid1.Transform(shapeMatrix)
 
                 Me.SimplePhysical.Outputs("ExtrudedSolid1") = ExtrudedSolid1
 
@@ -380,9 +380,9 @@ Imports Ingr.SP3D.Equipment.Middle.Services
                 ' the full DimSW × DimLen footprint.
                 translation = New Vector(-DimDep.Value, 0, 0)
                 eulerAngles = New Vector(0, Math.PI, 0)
-                quaternion = Me.GetTransformationMatrix(translation, eulerAngles)
+                shapeMatrix = Me.GetTransformationMatrix(translation, eulerAngles)
 
-                quaternion = zeroMatrix * quaternion
+                shapeMatrix = zeroMatrix * shapeMatrix
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
 
                 Dim vertices As New System.Collections.ObjectModel.Collection(Of Position)
@@ -395,7 +395,7 @@ Imports Ingr.SP3D.Equipment.Middle.Services
                 Dim SurfaceCoverBox1 As Geometry3d
 
                 SurfaceCoverBox1 = New Projection3d(New LineString3d(vertices), New Ingr.SP3D.Common.Middle.Vector(1, 0, 0), 0.25 * DimSThk.Value, True)
-                SurfaceCoverBox1.Transform(quaternion)
+                SurfaceCoverBox1.Transform(shapeMatrix)
 
                 Me.SimplePhysical.Outputs("SurfaceCoverBox1") = SurfaceCoverBox1
 
@@ -409,9 +409,9 @@ Imports Ingr.SP3D.Equipment.Middle.Services
                 ' ExtrudedSolid1.
                 translation = New Vector(-DimDep.Value - 0.25 * DimSThk.Value, 0.2 * DimSW.Value / 2 - DimSW.Value * 0.5, 0)
                 eulerAngles = New Vector(0, Math.PI, 0)
-                quaternion = Me.GetTransformationMatrix(translation, eulerAngles)
+                shapeMatrix = Me.GetTransformationMatrix(translation, eulerAngles)
 
-                quaternion = zeroMatrix * quaternion
+                shapeMatrix = zeroMatrix * shapeMatrix
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
 
                 Dim vertices As New System.Collections.ObjectModel.Collection(Of Position)
@@ -424,7 +424,7 @@ Imports Ingr.SP3D.Equipment.Middle.Services
                 Dim SurfaceCoverBox2 As Geometry3d
 
                 SurfaceCoverBox2 = New Projection3d(New LineString3d(vertices), New Ingr.SP3D.Common.Middle.Vector(1, 0, 0), 0.55 * DimSThk.Value, True)
-                SurfaceCoverBox2.Transform(quaternion)
+                SurfaceCoverBox2.Transform(shapeMatrix)
 
                 Me.SimplePhysical.Outputs("SurfaceCoverBox2") = SurfaceCoverBox2
 
@@ -437,16 +437,16 @@ Imports Ingr.SP3D.Equipment.Middle.Services
 
             translation = New Vector(-DimDep.Value - 0.25 * DimSThk.Value, 0, 0)
             eulerAngles = New Vector(0, Math.PI, 0)
-            quaternion = Me.GetTransformationMatrix(translation, eulerAngles)
+            shapeMatrix = Me.GetTransformationMatrix(translation, eulerAngles)
 
-            quaternion = zeroMatrix * quaternion
+            shapeMatrix = zeroMatrix * shapeMatrix
             symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
 
             SurfaceCoverPrism1 = symbolGeometryHelper.CreateTrapezoid(MyBase.OccurrenceConnection, 0.6 * DimSW.Value, 0.75 * DimLen.Value, 0.5 * DimSW.Value, 0.7 * DimLen.Value, 0.55 * DimSThk.Value, True)
             ' Each row of the literal holds a single 1, so it only permutes axes, with no
             ' scale or translation. Matrix products do not commute, so swapping the operands
             ' can place the prism differently.
-            SurfaceCoverPrism1.Transform(quaternion * New Matrix4X4(New Double() {0, 1, 0, 0, 0, 0, 1, 0, 1, 0, 0, 0, 0, 0, 0, 1}, True))
+            SurfaceCoverPrism1.Transform(shapeMatrix * New Matrix4X4(New Double() {0, 1, 0, 0, 0, 0, 1, 0, 1, 0, 0, 0, 0, 0, 0, 1}, True))
             Me.SimplePhysical.Outputs("SurfaceCoverPrism1") = SurfaceCoverPrism1
 
 

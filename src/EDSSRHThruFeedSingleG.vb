@@ -94,7 +94,7 @@ Public Class EDSSRHThruFeedSingleG
 #Region "Construct Outputs"
     Protected Overrides Sub ConstructOutputs()
         Try
-            Dim m_SymbolGeometryHelper3 As SymbolGeometryHelper = New SymbolGeometryHelper()
+            Dim symbolGeometryHelper As SymbolGeometryHelper = New SymbolGeometryHelper()
             Dim translation As Vector
             Dim angles As Vector
             Dim geom As Geometry3d
@@ -113,7 +113,7 @@ Public Class EDSSRHThruFeedSingleG
 
                 ' The active matrix is reset before every shape so that no matrix set for an
                 ' earlier shape carries over.
-                m_SymbolGeometryHelper3.SetActiveMatrix(New Matrix4X4())
+                symbolGeometryHelper.SetActiveMatrix(New Matrix4X4())
 
                 myCollection = New Collection(Of Position)
                 ' The first corner is repeated as the fifth point so the outline is closed.
@@ -138,8 +138,8 @@ Public Class EDSSRHThruFeedSingleG
                 angles = New Vector(0.0, System.Math.PI / 2, 0.0)
                 transformationMatrix = GetTransformationMatrix(translation, angles)
 
-                m_SymbolGeometryHelper3.SetActiveMatrix(New Matrix4X4())
-                geom = m_SymbolGeometryHelper3.CreateCylinder(OccurrenceConnection, DimHubD.Value * 1.25 / 2, DimLen.Value + 2 * DimHubH.Value)
+                symbolGeometryHelper.SetActiveMatrix(New Matrix4X4())
+                geom = symbolGeometryHelper.CreateCylinder(OccurrenceConnection, DimHubD.Value * 1.25 / 2, DimLen.Value + 2 * DimHubH.Value)
                 geom.Transform(transformationMatrix)
                 SimplePhysical.Outputs("HubCylinder1") = geom
             End If
@@ -160,8 +160,8 @@ Public Class EDSSRHThruFeedSingleG
                 transformationMatrix = GetTransformationMatrix(translation, angles)
                 transformationMatrix = matPRot * transformationMatrix
 
-                m_SymbolGeometryHelper3.SetActiveMatrix(New Matrix4X4())
-                geom = m_SymbolGeometryHelper3.CreateCylinder(OccurrenceConnection, DimBoltDia.Value / 2, DimMThk.Value)
+                symbolGeometryHelper.SetActiveMatrix(New Matrix4X4())
+                geom = symbolGeometryHelper.CreateCylinder(OccurrenceConnection, DimBoltDia.Value / 2, DimMThk.Value)
                 geom.Transform(transformationMatrix)
                 SimplePhysical.Outputs("Bolt1") = geom
             End If
@@ -173,8 +173,8 @@ Public Class EDSSRHThruFeedSingleG
                 transformationMatrix = GetTransformationMatrix(translation, angles)
                 transformationMatrix = matPRot * transformationMatrix
 
-                m_SymbolGeometryHelper3.SetActiveMatrix(New Matrix4X4())
-                geom = m_SymbolGeometryHelper3.CreateCylinder(OccurrenceConnection, DimBoltDia.Value / 2, DimMThk.Value)
+                symbolGeometryHelper.SetActiveMatrix(New Matrix4X4())
+                geom = symbolGeometryHelper.CreateCylinder(OccurrenceConnection, DimBoltDia.Value / 2, DimMThk.Value)
                 geom.Transform(transformationMatrix)
                 SimplePhysical.Outputs("Bolt2") = geom
             End If
@@ -191,7 +191,7 @@ Public Class EDSSRHThruFeedSingleG
                 transformationMatrix = GetTransformationMatrix(translation, angles)
                 transformationMatrix = matPRot * transformationMatrix
 
-                m_SymbolGeometryHelper3.SetActiveMatrix(New Matrix4X4())
+                symbolGeometryHelper.SetActiveMatrix(New Matrix4X4())
 
                 myCollection = New System.Collections.ObjectModel.Collection(Of Position)()
                 myCollection.Add(New Position(0, -(DimSW.Value / 2 + DimHubD.Value * 1.25 / 2) / 2, -DimMThk.Value / 2, False))
@@ -218,7 +218,7 @@ Public Class EDSSRHThruFeedSingleG
                 transformationMatrix = GetTransformationMatrix(translation, angles)
                 transformationMatrix = matPRot * transformationMatrix
 
-                m_SymbolGeometryHelper3.SetActiveMatrix(New Matrix4X4())
+                symbolGeometryHelper.SetActiveMatrix(New Matrix4X4())
 
                 myCollection = New System.Collections.ObjectModel.Collection(Of Position)()
                 myCollection.Add(New Position(0, -(DimSW.Value / 2 + DimHubD.Value * 1.25 / 2) / 2, -DimMThk.Value / 2, False))
@@ -250,7 +250,7 @@ Public Class EDSSRHThruFeedSingleG
                 transformationMatrix = GetTransformationMatrix(translation, angles)
                 transformationMatrix = matPRot2 * transformationMatrix
 
-                m_SymbolGeometryHelper3.SetActiveMatrix(New Matrix4X4())
+                symbolGeometryHelper.SetActiveMatrix(New Matrix4X4())
 
                 myCollection = New System.Collections.ObjectModel.Collection(Of Position)()
                 ' The profile is a closed triangle, with the first point repeated as the last.
@@ -277,7 +277,7 @@ Public Class EDSSRHThruFeedSingleG
                 transformationMatrix = GetTransformationMatrix(translation, angles)
                 transformationMatrix = matPRot2 * transformationMatrix
 
-                m_SymbolGeometryHelper3.SetActiveMatrix(New Matrix4X4())
+                symbolGeometryHelper.SetActiveMatrix(New Matrix4X4())
 
                 myCollection = New System.Collections.ObjectModel.Collection(Of Position)()
                 myCollection.Add(New Position(0, -DimSW.Value / 2, -DimLen.Value / 2, False))
@@ -304,7 +304,7 @@ Public Class EDSSRHThruFeedSingleG
                 transformationMatrix = GetTransformationMatrix(translation, angles)
                 transformationMatrix = matPRot2 * transformationMatrix
 
-                m_SymbolGeometryHelper3.SetActiveMatrix(New Matrix4X4())
+                symbolGeometryHelper.SetActiveMatrix(New Matrix4X4())
 
                 myCollection = New System.Collections.ObjectModel.Collection(Of Position)()
                 myCollection.Add(New Position(0, -(DimSW.Value * 0.2) / 2, -(DimLen.Value * 0.7) / 2, False))
@@ -328,9 +328,9 @@ Public Class EDSSRHThruFeedSingleG
             transformationMatrix = GetTransformationMatrix(translation, angles)
             transformationMatrix = matPRot2 * transformationMatrix
 
-            m_SymbolGeometryHelper3.SetActiveMatrix(New Matrix4X4())
+            symbolGeometryHelper.SetActiveMatrix(New Matrix4X4())
 
-            geom = m_SymbolGeometryHelper3.CreateTrapezoid(OccurrenceConnection, DimSW.Value * 0.6, DimLen.Value * 0.75, DimSW.Value * 0.5, DimLen.Value * 0.7, DimSThk.Value * 0.55, flagBottom)
+            geom = symbolGeometryHelper.CreateTrapezoid(OccurrenceConnection, DimSW.Value * 0.6, DimLen.Value * 0.75, DimSW.Value * 0.5, DimLen.Value * 0.7, DimSThk.Value * 0.55, flagBottom)
             ' The extra matrix has no translation and only permutes the axes. Matrix products do
             ' not commute, so swapping the two factors changes where the prism ends up.
             geom.Transform(transformationMatrix * New Matrix4X4(New Double() {0, 1, 0, 0, 0, 0, 1, 0, 1, 0, 0, 0, 0, 0, 0, 1}, True))
@@ -535,9 +535,9 @@ Public Class EDSSRHThruFeedSingleG
     ''' Every evaluation puts the datum back at (0, 0, 0) relative to its parent.
     ''' </summary>
     Private Sub EvaluateDatumPoint1(ByVal businessObject As BusinessObject)
-        Dim part As GenericShape = businessObject
+        Dim shape As GenericShape = businessObject
         Dim childPosition As Position = New Position(0, 0, 0)
-        SetChildPositonRelativeToParent(part, childPosition)
+        SetChildPositonRelativeToParent(shape, childPosition)
     End Sub
 
 

@@ -161,19 +161,19 @@ Public Class EDSSSDeadEndSingleG
     Private Function GetTransformationMatrix(ByVal translation As Vector,
                                             ByVal eulerAngles As Vector)
 
-        Dim q3_pitch_sinHalfTheata As Double = System.Math.Sin(eulerAngles.Y / 2.0)
-        Dim q3_alpha_cosHalfTheata As Double = System.Math.Cos(eulerAngles.Y / 2.0)
-        Dim q2_yaw_sinHalfTheata As Double = System.Math.Sin(eulerAngles.Z / 2.0)
-        Dim q2_aplha_cosHalfTheata As Double = System.Math.Cos(eulerAngles.Z / 2.0)
-        Dim q1_roll_sinHalfTheata As Double = System.Math.Sin(eulerAngles.X / 2.0)
-        Dim q1_alpha_cosHalfTheata As Double = System.Math.Cos(eulerAngles.X / 2.0)
+        Dim sinHalfPitch As Double = System.Math.Sin(eulerAngles.Y / 2.0)
+        Dim cosHalfPitch As Double = System.Math.Cos(eulerAngles.Y / 2.0)
+        Dim sinHalfYaw As Double = System.Math.Sin(eulerAngles.Z / 2.0)
+        Dim cosHalfYaw As Double = System.Math.Cos(eulerAngles.Z / 2.0)
+        Dim sinHalfRoll As Double = System.Math.Sin(eulerAngles.X / 2.0)
+        Dim cosHalfRoll As Double = System.Math.Cos(eulerAngles.X / 2.0)
 
-        Dim cosPitchCosYaw As Double = q3_alpha_cosHalfTheata * q2_aplha_cosHalfTheata
-        Dim sinPitchSinYaw As Double = q3_pitch_sinHalfTheata * q2_yaw_sinHalfTheata
-        Dim q1 As Double = q1_roll_sinHalfTheata * cosPitchCosYaw - q1_alpha_cosHalfTheata * sinPitchSinYaw
-        Dim q2 As Double = q1_alpha_cosHalfTheata * q3_pitch_sinHalfTheata * q2_aplha_cosHalfTheata + q1_roll_sinHalfTheata * q3_alpha_cosHalfTheata * q2_yaw_sinHalfTheata
-        Dim q3 As Double = q1_alpha_cosHalfTheata * q3_alpha_cosHalfTheata * q2_yaw_sinHalfTheata - q1_roll_sinHalfTheata * q3_pitch_sinHalfTheata * q2_aplha_cosHalfTheata
-        Dim q0 As Double = q1_alpha_cosHalfTheata * cosPitchCosYaw + q1_roll_sinHalfTheata * sinPitchSinYaw
+        Dim cosPitchCosYaw As Double = cosHalfPitch * cosHalfYaw
+        Dim sinPitchSinYaw As Double = sinHalfPitch * sinHalfYaw
+        Dim q1 As Double = sinHalfRoll * cosPitchCosYaw - cosHalfRoll * sinPitchSinYaw
+        Dim q2 As Double = cosHalfRoll * sinHalfPitch * cosHalfYaw + sinHalfRoll * cosHalfPitch * sinHalfYaw
+        Dim q3 As Double = cosHalfRoll * cosHalfPitch * sinHalfYaw - sinHalfRoll * sinHalfPitch * cosHalfYaw
+        Dim q0 As Double = cosHalfRoll * cosPitchCosYaw + sinHalfRoll * sinPitchSinYaw
 
         Dim q0q0 As Double = q0 * q0
         Dim q1q1 As Double = q1 * q1

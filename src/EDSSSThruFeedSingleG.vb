@@ -217,8 +217,8 @@ Public Class EDSSSThruFeedSingleG
             symbolGeometryHelper = New SymbolGeometryHelper()              ' construct symbolGeometryHelper
 
             'transformation matrices
-            Dim translationMatrix As Vector
-            Dim rotationMatrix As Vector
+            Dim translation As Vector
+            Dim rotation As Vector
             Dim matU As Matrix4X4 = New Matrix4X4()                        ' initialize matrix for part occurence placements
             Dim mountMatrix As Matrix4X4 = New Matrix4X4()                 ' initialize matrix for mount placements
             Dim surfaceMatrix As Matrix4X4 = New Matrix4X4()
@@ -226,14 +226,14 @@ Public Class EDSSSThruFeedSingleG
             ' physical aspect
             If DimDep.Value - (DimDep.Value - DimInDep.Value) > 0 Then
                 ' Place Box 1
-                translationMatrix = New Vector(((-((DimDep.Value) - (DimInDep.Value)))), 0, 0)
+                translation = New Vector(((-((DimDep.Value) - (DimInDep.Value)))), 0, 0)
                 ' The guard reduces to DimInDep > 0, and DimInDep is also the projection length.
                 ' Turning by π about Y sends the +X projection to -X, so the body fills x from
                 ' -(DimDep - DimInDep) to -DimDep. With the defaults that is -0.009525 to
                 ' -0.0777875. The outline is symmetric in Y and Z, so the turn changes nothing
                 ' else.
-                rotationMatrix = New Vector(0, Math.PI, 0)
-                matU = GetTransformationMatrix(translationMatrix, rotationMatrix)
+                rotation = New Vector(0, Math.PI, 0)
+                matU = GetTransformationMatrix(translation, rotation)
 
                 ' Set active matrix to identity matrix (no placement)
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4())
@@ -259,13 +259,13 @@ Public Class EDSSSThruFeedSingleG
             If DimLen.Value + 2 * DimHubH.Value > 0 Then
                 ' Place Hub Cylinder1
 
-                translationMatrix = New Vector((-DimHubDist.Value), 0, (((DimLen.Value) + 2 * (DimHubH.Value)) / 2))
+                translation = New Vector((-DimHubDist.Value), 0, (((DimLen.Value) + 2 * (DimHubH.Value)) / 2))
                 ' The length DimLen + 2·DimHubH equals the distance between the two cable port
                 ' locations, 0.17145 for the defaults. The radius 1.25·DimHubD/2 (0.01190625)
                 ' draws the hub a quarter wider than DimHubD. This translation and rotation are
                 ' repeated in EvaluateCablePort1 and must change together.
-                rotationMatrix = New Vector(0, Math.PI / 2, 0)
-                matU = GetTransformationMatrix(translationMatrix, rotationMatrix)
+                rotation = New Vector(0, Math.PI / 2, 0)
+                matU = GetTransformationMatrix(translation, rotation)
 
                 ' Set active matrix to identity matrix (no placement)
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4())
@@ -286,22 +286,22 @@ Public Class EDSSSThruFeedSingleG
             ''''''''''''Speicifc to part occurence(Mount)
             'bolt placement
             ' Mount Place Bolts
-            translationMatrix = New Vector(0, 0, 0)
-            rotationMatrix = New Vector(0, 0, 0)
+            translation = New Vector(0, 0, 0)
+            rotation = New Vector(0, 0, 0)
             ' Zero translation and zero angles give w = 1 and x = y = z = 0, so mountMatrix is the
             ' identity and multiplying by it leaves matU unchanged.
-            mountMatrix = GetTransformationMatrix(translationMatrix, rotationMatrix)
+            mountMatrix = GetTransformationMatrix(translation, rotation)
             ' Bolts are drawn only when the mount has thickness, and each bolt is exactly DimMThk
             ' long.
             If DimMThk.Value > 0 Then
                 ' Place Bolt
-                translationMatrix = New Vector(0, DimBoltH.Value, (DimBoltV.Value) / 2)
+                translation = New Vector(0, DimBoltH.Value, (DimBoltV.Value) / 2)
                 ' The two bolts sit at diagonally opposite corners, (DimBoltH, DimBoltV/2) and
                 ' (-DimBoltH, -DimBoltV/2) in Y and Z. With the defaults these are ±0.0333375 and
                 ' ±0.0746125. The π turn sends the cylinder's X direction to -X, the same side as
                 ' the mount plates.
-                rotationMatrix = New Vector(0, Math.PI, 0)
-                matU = GetTransformationMatrix(translationMatrix, rotationMatrix)
+                rotation = New Vector(0, Math.PI, 0)
+                matU = GetTransformationMatrix(translation, rotation)
                 matU = mountMatrix * matU
 
                 ' Set active matrix to identity matrix (no placement)
@@ -318,9 +318,9 @@ Public Class EDSSSThruFeedSingleG
             End If
             If DimMThk.Value > 0 Then
                 ' Place Bolt
-                translationMatrix = New Vector(0, -((DimBoltH.Value)), -((DimBoltV.Value) / 2))
-                rotationMatrix = New Vector(0, Math.PI, 0)
-                matU = GetTransformationMatrix(translationMatrix, rotationMatrix)
+                translation = New Vector(0, -((DimBoltH.Value)), -((DimBoltV.Value) / 2))
+                rotation = New Vector(0, Math.PI, 0)
+                matU = GetTransformationMatrix(translation, rotation)
                 matU = mountMatrix * matU
 
                 ' Set active matrix to identity matrix (no placement)
@@ -339,12 +339,12 @@ Public Class EDSSSThruFeedSingleG
             If DimHubH.Value * 1.25 > 0 Then
                 'face placement
                 'MountBox1
-                translationMatrix = New Vector((-DimMThk.Value / 2), ((DimSW.Value) / 4 - (DimHubD.Value * 1.25) / 4), ((DimLen.Value) / 2 + (DimHubH.Value)))
+                translation = New Vector((-DimMThk.Value / 2), ((DimSW.Value) / 4 - (DimHubD.Value * 1.25) / 4), ((DimLen.Value) / 2 + (DimHubH.Value)))
                 ' The guard amounts to DimHubH > 0. Because the rotation acts before the
                 ' translation, the plate spans x from -DimMThk to 0. It runs 1.25·DimHubH inward
                 ' from z = DimLen/2 + DimHubH.
-                rotationMatrix = New Vector(0, Math.PI / 2, 0)
-                matU = GetTransformationMatrix(translationMatrix, rotationMatrix)
+                rotation = New Vector(0, Math.PI / 2, 0)
+                matU = GetTransformationMatrix(translation, rotation)
                 matU = mountMatrix * matU
 
                 ' Set active matrix to identity matrix (no placement)
@@ -374,12 +374,12 @@ Public Class EDSSSThruFeedSingleG
             If DimHubH.Value * 1.25 > 0 Then
                 'face placement
                 'MountBox2
-                translationMatrix = New Vector((-DimMThk.Value / 2), ((-DimSW.Value) / 4 + (DimHubD.Value * 1.25) / 4), ((-DimLen.Value) / 2 - (DimHubH.Value)))
+                translation = New Vector((-DimMThk.Value / 2), ((-DimSW.Value) / 4 + (DimHubD.Value * 1.25) / 4), ((-DimLen.Value) / 2 - (DimHubH.Value)))
                 ' This mirrors MountBox1. The negated centre and the -π/2 turn place it at the
                 ' other end, spanning y from -DimSW/2 to 1.25·DimHubD/2. It grows toward +z from
                 ' -(DimLen/2 + DimHubH).
-                rotationMatrix = New Vector(0, -Math.PI / 2, 0)
-                matU = GetTransformationMatrix(translationMatrix, rotationMatrix)
+                rotation = New Vector(0, -Math.PI / 2, 0)
+                matU = GetTransformationMatrix(translation, rotation)
                 matU = mountMatrix * matU
 
                 ' Set active matrix to identity matrix (no placement)
@@ -405,17 +405,17 @@ Public Class EDSSSThruFeedSingleG
             ''''''''''''speicifc to part occurence(Surface)
             'surface placement
             ' Surface Place Box 1
-            translationMatrix = New Vector(0, 0, 0)
-            rotationMatrix = New Vector(0, 0, 0)
+            translation = New Vector(0, 0, 0)
+            rotation = New Vector(0, 0, 0)
             ' This is the identity for the same reason as mountMatrix.
-            surfaceMatrix = GetTransformationMatrix(translationMatrix, rotationMatrix)
+            surfaceMatrix = GetTransformationMatrix(translation, rotation)
             If DimSThk.Value * 0.25 > 0 Then
                 ' Place Box 1
-                translationMatrix = New Vector(((-DimDep.Value)), 0, 0)
+                translation = New Vector(((-DimDep.Value)), 0, 0)
                 ' Cover box 1 begins where the body ends, at x = -DimDep, and extends 0.25·DimSThk
                 ' further out. The guard amounts to DimSThk > 0.
-                rotationMatrix = New Vector(0, Math.PI, 0)
-                matU = GetTransformationMatrix(translationMatrix, rotationMatrix)
+                rotation = New Vector(0, Math.PI, 0)
+                matU = GetTransformationMatrix(translation, rotation)
                 matU = surfaceMatrix * matU
 
                 ' Set active matrix to identity matrix (no placement)
@@ -441,11 +441,11 @@ Public Class EDSSSThruFeedSingleG
             ' Surface Place Box 2
             If DimSThk.Value * 0.1 > 0 Then
                 ' Place Box 2
-                translationMatrix = New Vector((((-DimDep.Value) - DimSThk.Value * 0.9)), 0, 0)
+                translation = New Vector((((-DimDep.Value) - DimSThk.Value * 0.9)), 0, 0)
                 ' Box 2 starts 0.9·DimSThk beyond the body and is 0.1·DimSThk thick, so its outer
                 ' face is at -DimDep - DimSThk. The defaults give x from -0.1235075 to -0.1285875.
-                rotationMatrix = New Vector(0, Math.PI, 0)
-                matU = GetTransformationMatrix(translationMatrix, rotationMatrix)
+                rotation = New Vector(0, Math.PI, 0)
+                matU = GetTransformationMatrix(translation, rotation)
                 matU = surfaceMatrix * matU
 
                 ' Set active matrix to identity matrix (no placement)
@@ -473,9 +473,9 @@ Public Class EDSSSThruFeedSingleG
             Dim IsMirrored As Boolean = True
             ' The prism starts at the outer face of cover box 1. Its 0.65·DimSThk is exactly the
             ' gap between the end of box 1 and the start of box 2, since 0.25 + 0.65 + 0.1 = 1.
-            translationMatrix = New Vector(((-DimDep.Value) - DimSThk.Value * 0.25), 0, 0)
-            rotationMatrix = New Vector(0, Math.PI, 0)
-            matU = GetTransformationMatrix(translationMatrix, rotationMatrix)
+            translation = New Vector(((-DimDep.Value) - DimSThk.Value * 0.25), 0, 0)
+            rotation = New Vector(0, Math.PI, 0)
+            matU = GetTransformationMatrix(translation, rotation)
             ' The fixed matrix multiplied into matU below reassigns the trapezoid's axes. Read
             ' with the layout GetTransformationMatrix uses, it sends X to Y, Y to Z and Z to X.
             matU = surfaceMatrix * matU
@@ -572,13 +572,13 @@ Public Class EDSSSThruFeedSingleG
         '((DimLen+2 * DimHubH)/2) from the face of Enclosure
 
         ' Construct CablePort1 relative to assembly Matrix
-        Dim translationMatrix As Vector = New Vector((-DimHubDist.Value), 0, (((DimLen.Value) + 2 * (DimHubH.Value)) / 2)) ''Origin of Anchor
-        Dim rotationMatrix As Vector = New Vector(0, Math.PI / 2, 0)
+        Dim translation As Vector = New Vector((-DimHubDist.Value), 0, (((DimLen.Value) + 2 * (DimHubH.Value)) / 2)) ''Origin of Anchor
+        Dim rotation As Vector = New Vector(0, Math.PI / 2, 0)
         ' The equipment matrix is applied after the local one, so Location and NormalVector are in
         ' model coordinates, while the graphics stay in symbol coordinates. The defaults put this
         ' port at local (-0.022225, 0, 0.085725). CType converts the function's untyped result
         ' before multiplying.
-        Dim matrixResults As Matrix4X4 = Me._equipment.Matrix * CType(GetTransformationMatrix(translationMatrix, rotationMatrix), Matrix4X4)
+        Dim matrixResults As Matrix4X4 = Me._equipment.Matrix * CType(GetTransformationMatrix(translation, rotation), Matrix4X4)
         CablePort1.Location = matrixResults.Origin
         CablePort1.NormalVector = matrixResults.XAxis
     End Sub
@@ -611,11 +611,11 @@ Public Class EDSSSThruFeedSingleG
         '((DimLen+2 * DimHubH)/2) from the face of Enclosure
 
         ' Construct CablePort2 relative to assembly Matrix
-        Dim translationMatrix As Vector = New Vector((-DimHubDist.Value), 0, ((-DimLen.Value - 2 * DimHubH.Value) / 2))
+        Dim translation As Vector = New Vector((-DimHubDist.Value), 0, ((-DimLen.Value - 2 * DimHubH.Value) / 2))
         ' This matches CablePort1 with z negated, at the other end of the hub cylinder. The
         ' defaults give local z = -0.085725.
-        Dim rotationMatrix As Vector = New Vector(0, Math.PI / 2, 0)
-        Dim matrixResults As Matrix4X4 = Me._equipment.Matrix * CType(GetTransformationMatrix(translationMatrix, rotationMatrix), Matrix4X4)
+        Dim rotation As Vector = New Vector(0, Math.PI / 2, 0)
+        Dim matrixResults As Matrix4X4 = Me._equipment.Matrix * CType(GetTransformationMatrix(translation, rotation), Matrix4X4)
         CablePort2.Location = matrixResults.Origin
         CablePort2.NormalVector = matrixResults.XAxis
     End Sub

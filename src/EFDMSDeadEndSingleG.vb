@@ -117,7 +117,7 @@ Public Class EFDMSDeadEndSingleG
             Dim eulerAngles As Vector
             Dim translationMatrix As Matrix4X4
             Dim instanceMatrix As Matrix4X4 = New Matrix4X4
-            Dim portmatrix As Matrix4X4 = New Matrix4X4
+            Dim offsetMatrix As Matrix4X4 = New Matrix4X4
             
             ' The body box is omitted when DimInDep is zero or negative.
             sizeCondition = CBool(((Me.DimInDep.Value > 0) AndAlso True))
@@ -155,11 +155,11 @@ Public Class EFDMSDeadEndSingleG
                 Me.SimplePhysical.Outputs("HubCylinder1") = geom3d
             End If
             ' Zero angles give the quaternion (0, 0, 0, 1) and zero translation gives the
-            ' identity, so portmatrix * translationMatrix below equals translationMatrix.
+            ' identity, so offsetMatrix * translationMatrix below equals translationMatrix.
             translation = New Vector(0,0,0)
             eulerAngles = New Vector(0,0,0)
             translationMatrix = CType(GetTransformationMatrix(translation, eulerAngles),Matrix4X4)
-            portmatrix = translationMatrix
+            offsetMatrix = translationMatrix
             ' Both bolts are omitted when DimMThk is zero or negative, since DimMThk is their
             ' length.
             sizeCondition = CBool(((Me.DimMThk.Value > 0) AndAlso True))
@@ -170,7 +170,7 @@ Public Class EFDMSDeadEndSingleG
                 translation = New Vector(0, Me.DimBoltH.Value, (Me.DimBoltV.Value / 2))
                 eulerAngles = New Vector(0, System.Math.PI, 0)
                 translationMatrix = CType(GetTransformationMatrix(translation, eulerAngles),Matrix4X4)
-                instanceMatrix = portmatrix * translationMatrix
+                instanceMatrix = offsetMatrix * translationMatrix
                 objHelper.SetActiveMatrix(New Matrix4X4)
                 geom3d = objHelper.CreateCylinder(Me.OccurrenceConnection,(Me.DimBoltDia.Value / 2),Me.DimMThk.Value)
                 geom3d.Transform(instanceMatrix)
@@ -181,7 +181,7 @@ Public Class EFDMSDeadEndSingleG
                 translation = New Vector(0, (-Me.DimBoltH.Value), (-Me.DimBoltV.Value / 2))
                 eulerAngles = New Vector(0, System.Math.PI, 0)
                 translationMatrix = CType(GetTransformationMatrix(translation, eulerAngles),Matrix4X4)
-                instanceMatrix = portmatrix * translationMatrix
+                instanceMatrix = offsetMatrix * translationMatrix
                 objHelper.SetActiveMatrix(New Matrix4X4)
                 geom3d = objHelper.CreateCylinder(Me.OccurrenceConnection,(Me.DimBoltDia.Value / 2),Me.DimMThk.Value)
                 geom3d.Transform(instanceMatrix)
@@ -197,7 +197,7 @@ Public Class EFDMSDeadEndSingleG
                 translation = New Vector(-(Me.DimMThk.Value / 2), ((Me.DimWid.Value / 2) - (Me.DimSW.Value / 8)), ((Me.DimLen.Value / 2) + Me.DimHubH.Value))
                 eulerAngles = New Vector(0, (System.Math.PI / 2), 0)
                 translationMatrix = CType(GetTransformationMatrix(translation, eulerAngles),Matrix4X4)
-                instanceMatrix = portmatrix * translationMatrix
+                instanceMatrix = offsetMatrix * translationMatrix
                 objHelper.SetActiveMatrix(New Matrix4X4)
                 'Below code creates points for the deepest cross section
                 points = New Collection(Of Position) From {New Position(0,-((Me.DimSW.Value / 4) / 2),-(Me.DimMThk.Value / 2),False),New Position(0,((Me.DimSW.Value / 4) / 2),-(Me.DimMThk.Value / 2),False),New Position(0,((Me.DimSW.Value / 4) / 2),(Me.DimMThk.Value / 2),False),New Position(0,-((Me.DimSW.Value / 4) / 2),(Me.DimMThk.Value / 2),False),New Position(0,-((Me.DimSW.Value / 4) / 2),-(Me.DimMThk.Value / 2),False)}
@@ -216,7 +216,7 @@ Public Class EFDMSDeadEndSingleG
                 translation = New Vector(-(Me.DimMThk.Value / 2), (((Me.DimSW.Value - (Me.DimHubD.Value * 1.5)) / 2) / -2), ((Me.DimLen.Value / -2) - Me.DimHubH.Value))
                 eulerAngles = New Vector(0, -(System.Math.PI / 2), 0)
                 translationMatrix = CType(GetTransformationMatrix(translation, eulerAngles),Matrix4X4)
-                instanceMatrix = portmatrix * translationMatrix
+                instanceMatrix = offsetMatrix * translationMatrix
                 objHelper.SetActiveMatrix(New Matrix4X4)
                 'Below code creates points for the deepest cross section
                 points = New Collection(Of Position) From {New Position(0,-(((Me.DimSW.Value + (Me.DimHubD.Value * 1.5)) / 2) / 2),-(Me.DimMThk.Value / 2),False),New Position(0,(((Me.DimSW.Value + (Me.DimHubD.Value * 1.5)) / 2) / 2),-(Me.DimMThk.Value / 2),False),New Position(0,(((Me.DimSW.Value + (Me.DimHubD.Value * 1.5)) / 2) / 2),(Me.DimMThk.Value / 2),False),New Position(0,-(((Me.DimSW.Value + (Me.DimHubD.Value * 1.5)) / 2) / 2),(Me.DimMThk.Value / 2),False),New Position(0,-(((Me.DimSW.Value + (Me.DimHubD.Value * 1.5)) / 2) / 2),-(Me.DimMThk.Value / 2),False)}
@@ -227,7 +227,7 @@ Public Class EFDMSDeadEndSingleG
             translation = New Vector(0,0,0)
             eulerAngles = New Vector(0,0,0)
             translationMatrix = CType(GetTransformationMatrix(translation, eulerAngles),Matrix4X4)
-            portmatrix = translationMatrix
+            offsetMatrix = translationMatrix
             ' The cover pieces are omitted when DimSThk is zero or negative.
             sizeCondition = CBool(((Me.DimSThk.Value * 0.25 > 0) AndAlso True))
             If (sizeCondition = True) Then
@@ -236,7 +236,7 @@ Public Class EFDMSDeadEndSingleG
                 translation = New Vector(-Me.DimDep.Value, 0, 0)
                 eulerAngles = New Vector(0, System.Math.PI, 0)
                 translationMatrix = CType(GetTransformationMatrix(translation, eulerAngles),Matrix4X4)
-                instanceMatrix = portmatrix * translationMatrix
+                instanceMatrix = offsetMatrix * translationMatrix
                 objHelper.SetActiveMatrix(New Matrix4X4)
                 'Below code creates points for the deepest cross section
                 points = New Collection(Of Position) From {New Position(0,-(Me.DimSW.Value / 2),-(Me.DimLen.Value / 2),False),New Position(0,(Me.DimSW.Value / 2),-(Me.DimLen.Value / 2),False),New Position(0,(Me.DimSW.Value / 2),(Me.DimLen.Value / 2),False),New Position(0,-(Me.DimSW.Value / 2),(Me.DimLen.Value / 2),False),New Position(0,-(Me.DimSW.Value / 2),-(Me.DimLen.Value / 2),False)}
@@ -252,7 +252,7 @@ Public Class EFDMSDeadEndSingleG
                 translation = New Vector(-(Me.DimDep.Value + (Me.DimSThk.Value * 0.9)), 0, 0)
                 eulerAngles = New Vector(0, System.Math.PI, 0)
                 translationMatrix = CType(GetTransformationMatrix(translation, eulerAngles),Matrix4X4)
-                instanceMatrix = portmatrix * translationMatrix
+                instanceMatrix = offsetMatrix * translationMatrix
                 objHelper.SetActiveMatrix(New Matrix4X4)
                 'Below code creates points for the deepest cross section
                 points = New Collection(Of Position) From {New Position(0,-((Me.DimSW.Value * 0.6) / 2),-((Me.DimLen.Value * 0.1) / 2),False),New Position(0,((Me.DimSW.Value * 0.6) / 2),-((Me.DimLen.Value * 0.1) / 2),False),New Position(0,((Me.DimSW.Value * 0.6) / 2),(Me.DimLen.Value * 0.1 / 2),False),New Position(0,-((Me.DimSW.Value * 0.6) / 2),(Me.DimLen.Value * 0.1 / 2),False),New Position(0,-((Me.DimSW.Value * 0.6) / 2),-((Me.DimLen.Value * 0.1) / 2),False)}
@@ -267,7 +267,7 @@ Public Class EFDMSDeadEndSingleG
             translation = New Vector(-(Me.DimDep.Value + (Me.DimSThk.Value * 0.25)), 0, 0)
             eulerAngles = New Vector(0, System.Math.PI, 0)
             translationMatrix = CType(GetTransformationMatrix(translation, eulerAngles),Matrix4X4)
-            instanceMatrix = portmatrix * translationMatrix
+            instanceMatrix = offsetMatrix * translationMatrix
             objHelper.SetActiveMatrix(New Matrix4X4)
             geom3d = objHelper.CreateTrapezoid(Me.OccurrenceConnection,(Me.DimSW.Value * 0.7),(Me.DimLen.Value * 0.7),(Me.DimSW.Value * 0.7),(Me.DimLen.Value * 0.4),(Me.DimSThk.Value * 0.65),True)
             ' The fixed matrix only permutes axes (X to Y, Y to Z, Z to X) without scaling. It is
@@ -278,51 +278,51 @@ Public Class EFDMSDeadEndSingleG
             translation = New Vector(0,0,0)
             eulerAngles = New Vector(0,0,0)
             translationMatrix = CType(GetTransformationMatrix(translation, eulerAngles),Matrix4X4)
-            portmatrix = translationMatrix
+            offsetMatrix = translationMatrix
             translation = New Vector(0,0,0)
             eulerAngles = New Vector(0,0,0)
             translationMatrix = CType(GetTransformationMatrix(translation, eulerAngles),Matrix4X4)
-            portmatrix = translationMatrix
+            offsetMatrix = translationMatrix
             translation = New Vector(0,0,0)
             eulerAngles = New Vector(0,0,0)
             translationMatrix = CType(GetTransformationMatrix(translation, eulerAngles),Matrix4X4)
-            portmatrix = translationMatrix
+            offsetMatrix = translationMatrix
             translation = New Vector(0,0,0)
             eulerAngles = New Vector(0,0,0)
             translationMatrix = CType(GetTransformationMatrix(translation, eulerAngles),Matrix4X4)
-            portmatrix = translationMatrix
+            offsetMatrix = translationMatrix
             translation = New Vector(0,0,0)
             eulerAngles = New Vector(0,0,0)
             translationMatrix = CType(GetTransformationMatrix(translation, eulerAngles),Matrix4X4)
-            portmatrix = translationMatrix
+            offsetMatrix = translationMatrix
             translation = New Vector(0,0,0)
             eulerAngles = New Vector(0,0,0)
             translationMatrix = CType(GetTransformationMatrix(translation, eulerAngles),Matrix4X4)
-            portmatrix = translationMatrix
+            offsetMatrix = translationMatrix
             translation = New Vector(0,0,0)
             eulerAngles = New Vector(0,0,0)
             translationMatrix = CType(GetTransformationMatrix(translation, eulerAngles),Matrix4X4)
-            portmatrix = translationMatrix
+            offsetMatrix = translationMatrix
             translation = New Vector(0,0,0)
             eulerAngles = New Vector(0,0,0)
             translationMatrix = CType(GetTransformationMatrix(translation, eulerAngles),Matrix4X4)
-            portmatrix = translationMatrix
+            offsetMatrix = translationMatrix
             translation = New Vector(0,0,0)
             eulerAngles = New Vector(0,0,0)
             translationMatrix = CType(GetTransformationMatrix(translation, eulerAngles),Matrix4X4)
-            portmatrix = translationMatrix
+            offsetMatrix = translationMatrix
             translation = New Vector(0,0,0)
             eulerAngles = New Vector(0,0,0)
             translationMatrix = CType(GetTransformationMatrix(translation, eulerAngles),Matrix4X4)
-            portmatrix = translationMatrix
+            offsetMatrix = translationMatrix
             translation = New Vector(0,0,0)
             eulerAngles = New Vector(0,0,0)
             translationMatrix = CType(GetTransformationMatrix(translation, eulerAngles),Matrix4X4)
-            portmatrix = translationMatrix
+            offsetMatrix = translationMatrix
             translation = New Vector(0,0,0)
             eulerAngles = New Vector(0,0,0)
             translationMatrix = CType(GetTransformationMatrix(translation, eulerAngles),Matrix4X4)
-            portmatrix = translationMatrix
+            offsetMatrix = translationMatrix
         Catch ex As Exception
             Throw
         End Try

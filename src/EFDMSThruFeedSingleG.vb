@@ -120,7 +120,7 @@ Public Class EFDMSThruFeedSingleG
             ' Declare output
             Dim oGeometry As Geometry3d
             ' declare output collections
-            Dim oGeometries As Collection(Of Position)
+            Dim oPoints As Collection(Of Position)
             Dim oBCUGeometries As Collection(Of Position)
             ' Declare BCU output
             Dim oBCUOutput As BusinessObject
@@ -142,16 +142,16 @@ Public Class EFDMSThruFeedSingleG
                 ' Each piece is positioned only by its own Transform call.
                 symbolHelper.SetActiveMatrix(New Matrix4X4)
 
-                oGeometries = New Collection(Of Position)
+                oPoints = New Collection(Of Position)
                 ' Add positions to collection
-                oGeometries.Add(New Position(0, (-DimWid.Value / 2), (-DimLen.Value / 2), False))
-                oGeometries.Add(New Position(0, (DimWid.Value / 2), (-DimLen.Value / 2), False))
-                oGeometries.Add(New Position(0, (DimWid.Value / 2), (DimLen.Value / 2), False))
-                oGeometries.Add(New Position(0, (-DimWid.Value / 2), (DimLen.Value / 2), False))
-                oGeometries.Add(New Position(0, (-DimWid.Value / 2), (-DimLen.Value / 2), False))
+                oPoints.Add(New Position(0, (-DimWid.Value / 2), (-DimLen.Value / 2), False))
+                oPoints.Add(New Position(0, (DimWid.Value / 2), (-DimLen.Value / 2), False))
+                oPoints.Add(New Position(0, (DimWid.Value / 2), (DimLen.Value / 2), False))
+                oPoints.Add(New Position(0, (-DimWid.Value / 2), (DimLen.Value / 2), False))
+                oPoints.Add(New Position(0, (-DimWid.Value / 2), (-DimLen.Value / 2), False))
 
                 '  Create LineString from positions
-                oGeometry = New Projection3d(New LineString3d(oGeometries), New Vector(1, 0, 0), DimInDep.Value, True)
+                oGeometry = New Projection3d(New LineString3d(oPoints), New Vector(1, 0, 0), DimInDep.Value, True)
                 oGeometry.Transform(tMatrix1)
                 SimplePhysical.Outputs("BodyBox1") = oGeometry
             End If
@@ -219,17 +219,17 @@ Public Class EFDMSThruFeedSingleG
                 tMatrix1 = tMatrix2 * tMatrix1
                 symbolHelper.SetActiveMatrix(New Matrix4X4)
 
-                oGeometries = New Collection(Of Position)
+                oPoints = New Collection(Of Position)
                 ' The profile half-width is (DimSW + 1.5 * DimHubD) / 4. With the defaults, the
                 ' plate is 0.0587375 wide and its centre is offset in Y by (DimSW - 1.5 * DimHubD)
                 ' / 4 = 0.01508125.
-                oGeometries.Add(New Position(0, (-((DimSW.Value + DimHubD.Value * 1.5) / 2) / 2), (-DimMThk.Value / 2), False))
-                oGeometries.Add(New Position(0, ((DimSW.Value + DimHubD.Value * 1.5) / 2 / 2), (-DimMThk.Value / 2), False))
-                oGeometries.Add(New Position(0, ((DimSW.Value + DimHubD.Value * 1.5) / 2 / 2), (DimMThk.Value / 2), False))
-                oGeometries.Add(New Position(0, (-((DimSW.Value + DimHubD.Value * 1.5) / 2) / 2), (DimMThk.Value / 2), False))
-                oGeometries.Add(New Position(0, (-((DimSW.Value + DimHubD.Value * 1.5) / 2) / 2), (-DimMThk.Value / 2), False))
+                oPoints.Add(New Position(0, (-((DimSW.Value + DimHubD.Value * 1.5) / 2) / 2), (-DimMThk.Value / 2), False))
+                oPoints.Add(New Position(0, ((DimSW.Value + DimHubD.Value * 1.5) / 2 / 2), (-DimMThk.Value / 2), False))
+                oPoints.Add(New Position(0, ((DimSW.Value + DimHubD.Value * 1.5) / 2 / 2), (DimMThk.Value / 2), False))
+                oPoints.Add(New Position(0, (-((DimSW.Value + DimHubD.Value * 1.5) / 2) / 2), (DimMThk.Value / 2), False))
+                oPoints.Add(New Position(0, (-((DimSW.Value + DimHubD.Value * 1.5) / 2) / 2), (-DimMThk.Value / 2), False))
 
-                oGeometry = New Projection3d(New LineString3d(oGeometries), New Vector(1, 0, 0), (DimHubH.Value * 1.5), True)
+                oGeometry = New Projection3d(New LineString3d(oPoints), New Vector(1, 0, 0), (DimHubH.Value * 1.5), True)
                 oGeometry.Transform(tMatrix1)
                 SimplePhysical.Outputs("MountBox1") = oGeometry
             End If
@@ -245,15 +245,15 @@ Public Class EFDMSThruFeedSingleG
                 tMatrix1 = tMatrix2 * tMatrix1
                 symbolHelper.SetActiveMatrix(New Matrix4X4)
 
-                oGeometries = New Collection(Of Position)
-                oGeometries.Add(New Position(0, (-((DimSW.Value + DimHubD.Value * 1.5) / 2) / 2), (-DimMThk.Value / 2), False))
-                oGeometries.Add(New Position(0, ((DimSW.Value + DimHubD.Value * 1.5) / 2 / 2), (-DimMThk.Value / 2), False))
-                oGeometries.Add(New Position(0, ((DimSW.Value + DimHubD.Value * 1.5) / 2 / 2), (DimMThk.Value / 2), False))
-                oGeometries.Add(New Position(0, (-((DimSW.Value + DimHubD.Value * 1.5) / 2) / 2), (DimMThk.Value / 2), False))
-                oGeometries.Add(New Position(0, (-((DimSW.Value + DimHubD.Value * 1.5) / 2) / 2), (-DimMThk.Value / 2), False))
+                oPoints = New Collection(Of Position)
+                oPoints.Add(New Position(0, (-((DimSW.Value + DimHubD.Value * 1.5) / 2) / 2), (-DimMThk.Value / 2), False))
+                oPoints.Add(New Position(0, ((DimSW.Value + DimHubD.Value * 1.5) / 2 / 2), (-DimMThk.Value / 2), False))
+                oPoints.Add(New Position(0, ((DimSW.Value + DimHubD.Value * 1.5) / 2 / 2), (DimMThk.Value / 2), False))
+                oPoints.Add(New Position(0, (-((DimSW.Value + DimHubD.Value * 1.5) / 2) / 2), (DimMThk.Value / 2), False))
+                oPoints.Add(New Position(0, (-((DimSW.Value + DimHubD.Value * 1.5) / 2) / 2), (-DimMThk.Value / 2), False))
 
                 ' Create LineString from positions
-                oGeometry = New Projection3d(New LineString3d(oGeometries), New Vector(1, 0, 0), (DimHubH.Value * 1.5), True)
+                oGeometry = New Projection3d(New LineString3d(oPoints), New Vector(1, 0, 0), (DimHubH.Value * 1.5), True)
                 oGeometry.Transform(tMatrix1)
                 SimplePhysical.Outputs("MountBox2") = oGeometry
             End If
@@ -273,14 +273,14 @@ Public Class EFDMSThruFeedSingleG
                 tMatrix1 = tMatrix3 * tMatrix1
                 symbolHelper.SetActiveMatrix(New Matrix4X4)
 
-                oGeometries = New Collection(Of Position)
-                oGeometries.Add(New Position(0, (-DimSW.Value / 2), (-DimLen.Value / 2), False))
-                oGeometries.Add(New Position(0, (DimSW.Value / 2), (-DimLen.Value / 2), False))
-                oGeometries.Add(New Position(0, (DimSW.Value / 2), (DimLen.Value / 2), False))
-                oGeometries.Add(New Position(0, (-DimSW.Value / 2), (DimLen.Value / 2), False))
-                oGeometries.Add(New Position(0, (-DimSW.Value / 2), (-DimLen.Value / 2), False))
+                oPoints = New Collection(Of Position)
+                oPoints.Add(New Position(0, (-DimSW.Value / 2), (-DimLen.Value / 2), False))
+                oPoints.Add(New Position(0, (DimSW.Value / 2), (-DimLen.Value / 2), False))
+                oPoints.Add(New Position(0, (DimSW.Value / 2), (DimLen.Value / 2), False))
+                oPoints.Add(New Position(0, (-DimSW.Value / 2), (DimLen.Value / 2), False))
+                oPoints.Add(New Position(0, (-DimSW.Value / 2), (-DimLen.Value / 2), False))
 
-                oGeometry = New Projection3d(New LineString3d(oGeometries), New Vector(1, 0, 0), (DimSThk.Value * 0.25), True)
+                oGeometry = New Projection3d(New LineString3d(oPoints), New Vector(1, 0, 0), (DimSThk.Value * 0.25), True)
                 oGeometry.Transform(tMatrix1)
                 SimplePhysical.Outputs("SurfaceCoverBox1") = oGeometry
             End If
@@ -296,14 +296,14 @@ Public Class EFDMSThruFeedSingleG
                 tMatrix1 = tMatrix3 * tMatrix1
                 symbolHelper.SetActiveMatrix(New Matrix4X4)
 
-                oGeometries = New Collection(Of Position)
-                oGeometries.Add(New Position(0, -(DimSW.Value * 0.6) / 2, (-(DimLen.Value * 0.1) / 2), False))
-                oGeometries.Add(New Position(0, DimSW.Value * 0.6 / 2, (-(DimLen.Value * 0.1) / 2), False))
-                oGeometries.Add(New Position(0, DimSW.Value * 0.6 / 2, DimLen.Value * 0.1 / 2, False))
-                oGeometries.Add(New Position(0, -(DimSW.Value * 0.6) / 2, DimLen.Value * 0.1 / 2, False))
-                oGeometries.Add(New Position(0, -(DimSW.Value * 0.6) / 2, (-(DimLen.Value * 0.1) / 2), False))
+                oPoints = New Collection(Of Position)
+                oPoints.Add(New Position(0, -(DimSW.Value * 0.6) / 2, (-(DimLen.Value * 0.1) / 2), False))
+                oPoints.Add(New Position(0, DimSW.Value * 0.6 / 2, (-(DimLen.Value * 0.1) / 2), False))
+                oPoints.Add(New Position(0, DimSW.Value * 0.6 / 2, DimLen.Value * 0.1 / 2, False))
+                oPoints.Add(New Position(0, -(DimSW.Value * 0.6) / 2, DimLen.Value * 0.1 / 2, False))
+                oPoints.Add(New Position(0, -(DimSW.Value * 0.6) / 2, (-(DimLen.Value * 0.1) / 2), False))
 
-                oGeometry = New Projection3d(New LineString3d(oGeometries), New Vector(1, 0, 0), (DimSThk.Value * 0.1), True)
+                oGeometry = New Projection3d(New LineString3d(oPoints), New Vector(1, 0, 0), (DimSThk.Value * 0.1), True)
                 oGeometry.Transform(tMatrix1)
                 SimplePhysical.Outputs("SurfaceCoverBox2") = oGeometry
             End If
@@ -477,9 +477,9 @@ Public Class EFDMSThruFeedSingleG
         ' This is an Euler-angle vector passed to GetTransformationMatrix, not a direction. A
         ' rotation of PI/2 about Y maps local X onto -Z, so the port normal read from XAxis is the
         ' equipment's -Z axis.
-        Dim oDistributionPortEndNormal As Vector = New Vector(0, Math.PI / 2, 0)
+        Dim oOrientation As Vector = New Vector(0, Math.PI / 2, 0)
         ' Transform the vectors based on the equipment matrix
-        Dim globalPortMatrix As Matrix4X4 = _equipment.Matrix * CType(GetTransformationMatrix(originalLocation, oDistributionPortEndNormal), Matrix4X4)
+        Dim globalPortMatrix As Matrix4X4 = _equipment.Matrix * CType(GetTransformationMatrix(originalLocation, oOrientation), Matrix4X4)
         ' Set the location and normal of the port using the PortPlacementType established above
         oDistributionPort.Location = globalPortMatrix.Origin
         oDistributionPort.NormalVector = globalPortMatrix.XAxis
@@ -507,9 +507,9 @@ Public Class EFDMSThruFeedSingleG
         oDistributionPort.PortConstraint.PortPlacementType = PortPlacementType.Cartesian
         ' Declare the local orientation vectors for the port location
         Dim originalLocation As Vector = New Vector((-DimHubDist.Value), 0, ((-DimLen.Value) - 2 * DimHubH.Value) / 2)
-        Dim oDistributionPortEndNormal As Vector = New Vector(0, Math.PI / 2, 0)
+        Dim oOrientation As Vector = New Vector(0, Math.PI / 2, 0)
         ' Transform the vectors based on the equipment matrix
-        Dim globalPortMatrix As Matrix4X4 = _equipment.Matrix * CType(GetTransformationMatrix(originalLocation, oDistributionPortEndNormal), Matrix4X4)
+        Dim globalPortMatrix As Matrix4X4 = _equipment.Matrix * CType(GetTransformationMatrix(originalLocation, oOrientation), Matrix4X4)
         ' Set the location and normal of the port using the PortPlacementType established above
         oDistributionPort.Location = globalPortMatrix.Origin
         oDistributionPort.NormalVector = globalPortMatrix.XAxis
