@@ -448,14 +448,14 @@ Imports Ingr.SP3D.Equipment.Middle.Services
                     ' Evaluate is reached only for outputs the user does not control, so user
                     ' edits to the datum are not overwritten.
                     DatumPoint1.Output = CreateDatumPoint1()
-                ElseIf Not IsBehaviorControlledByUser(CType(DatumPoint1.Output, BusinessObject)) Then
+                ElseIf Not IsBehaviorControlledByUser(DatumPoint1.Output) Then
                     ' Take ownership
-                    EvaluateDatumPoint1(CType(DatumPoint1.Output, BusinessObject))
+                    EvaluateDatumPoint1(DatumPoint1.Output)
                 End If
 
                 ' The output may be deleted on its own only while the user controls it. This is
                 ' recomputed on each evaluation.
-                DatumPoint1.CanDeleteIndependently = IsBehaviorControlledByUser(CType(DatumPoint1.Output, BusinessObject))
+                DatumPoint1.CanDeleteIndependently = IsBehaviorControlledByUser(DatumPoint1.Output)
             End If
 #End Region
 
@@ -467,12 +467,12 @@ Imports Ingr.SP3D.Equipment.Middle.Services
                 ' Output is new, hasn't been created yet
                 If CablePort1.Output Is Nothing Then
                     CablePort1.Output = CreateCablePort1()
-                ElseIf Not IsBehaviorControlledByUser(CType(CablePort1.Output, BusinessObject)) Then
+                ElseIf Not IsBehaviorControlledByUser(CablePort1.Output) Then
                     ' Take ownership
-                    EvaluateCablePort1(CType(CablePort1.Output, BusinessObject))
+                    EvaluateCablePort1(CablePort1.Output)
                 End If
 
-                CablePort1.CanDeleteIndependently = IsBehaviorControlledByUser(CType(CablePort1.Output, BusinessObject))
+                CablePort1.CanDeleteIndependently = IsBehaviorControlledByUser(CablePort1.Output)
             End If
 #End Region
 
@@ -489,7 +489,7 @@ Imports Ingr.SP3D.Equipment.Middle.Services
     Private Function CreateCablePort1() As BusinessObject
         ' Port number 1 on the equipment, tagged with the part number.
         Dim port As CablePort = New CablePort(_equipment.Part.PartNumber, 1, CType(_equipment, ISystem), False)
-        port.PortConstraint.ReferenceGeometry = CType(CablePort1.Output, BusinessObject)
+        port.PortConstraint.ReferenceGeometry = CablePort1.Output
         Dim portObject As BusinessObject = CType(port, BusinessObject)
         EvaluateCablePort1(portObject)
         Return portObject
@@ -508,7 +508,7 @@ Imports Ingr.SP3D.Equipment.Middle.Services
 
         ' The local placement is composed with the equipment matrix, so the location and normal
         ' are in global coordinates and follow the equipment when it moves.
-        Dim globalMatrix As Matrix4X4 = (_equipment.Matrix) * DirectCast(localTransformation, Matrix4X4)
+        Dim globalMatrix As Matrix4X4 = (_equipment.Matrix) * localTransformation
 
         port.Location = globalMatrix.Origin
         ' The rotated local X axis becomes the port direction, so the quarter turn about Y in the

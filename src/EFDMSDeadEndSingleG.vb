@@ -120,7 +120,7 @@ Public Class EFDMSDeadEndSingleG
             Dim offsetMatrix As Matrix4X4 = New Matrix4X4
             
             ' The body box is omitted when DimInDep is zero or negative.
-            sizeCondition = CBool(((Me.DimInDep.Value > 0) AndAlso True))
+            sizeCondition = ((Me.DimInDep.Value > 0) AndAlso True)
             If (sizeCondition = True) Then
                 ' After the half turn, the DimInDep extrusion runs along -X. Starting at -(DimDep
                 ' - DimInDep), it ends at -DimDep. With the defaults, the box spans x from
@@ -139,7 +139,7 @@ Public Class EFDMSDeadEndSingleG
                 Me.SimplePhysical.Outputs("BodyBox1") = geom3d
             End If
             ' The condition tests the cylinder length used below.
-            sizeCondition = CBool(((Me.DimLen.Value + Me.DimHubH.Value > 0) AndAlso True))
+            sizeCondition = ((Me.DimLen.Value + Me.DimHubH.Value > 0) AndAlso True)
             If (sizeCondition = True) Then
                 ' The hub radius is 1.25 * DimHubD / 2 (0.01190625 by default). It starts at x =
                 ' -DimHubDist, z = +DimLen/2, with length DimLen + DimHubH. The cable port uses
@@ -162,7 +162,7 @@ Public Class EFDMSDeadEndSingleG
             offsetMatrix = translationMatrix
             ' Both bolts are omitted when DimMThk is zero or negative, since DimMThk is their
             ' length.
-            sizeCondition = CBool(((Me.DimMThk.Value > 0) AndAlso True))
+            sizeCondition = ((Me.DimMThk.Value > 0) AndAlso True)
             If (sizeCondition = True) Then
                 ' The two bolts sit at diagonally opposite corners, (+DimBoltH, +DimBoltV/2) and
                 ' (-DimBoltH, -DimBoltV/2). With the defaults that is y = ±0.0333375, z =
@@ -176,7 +176,7 @@ Public Class EFDMSDeadEndSingleG
                 geom3d.Transform(instanceMatrix)
                 Me.SimplePhysical.Outputs("Bolt1") = geom3d
             End If
-            sizeCondition = CBool(((Me.DimMThk.Value > 0) AndAlso True))
+            sizeCondition = ((Me.DimMThk.Value > 0) AndAlso True)
             If (sizeCondition = True) Then
                 translation = New Vector(0, (-Me.DimBoltH.Value), (-Me.DimBoltV.Value / 2))
                 eulerAngles = New Vector(0, System.Math.PI, 0)
@@ -188,7 +188,7 @@ Public Class EFDMSDeadEndSingleG
                 Me.SimplePhysical.Outputs("Bolt2") = geom3d
             End If
             ' The tab extrusion length is 1.5 * DimHubH, so the tabs exist only for DimHubH > 0.
-            sizeCondition = CBool(((Me.DimHubH.Value * 1.5 > 0) AndAlso True))
+            sizeCondition = ((Me.DimHubH.Value * 1.5 > 0) AndAlso True)
             If (sizeCondition = True) Then
                 ' The tab is DimSW/4 wide and centred at y = DimWid/2 - DimSW/8, so its outer edge
                 ' lies at y = DimWid/2. With the defaults it spans y from 0.022225 to 0.04445. The
@@ -207,7 +207,7 @@ Public Class EFDMSDeadEndSingleG
                 geom3d.Transform(instanceMatrix)
                 Me.SimplePhysical.Outputs("MountBox1") = geom3d
             End If
-            sizeCondition = CBool(((Me.DimHubH.Value * 1.5 > 0) AndAlso True))
+            sizeCondition = ((Me.DimHubH.Value * 1.5 > 0) AndAlso True)
             If (sizeCondition = True) Then
                 ' The tab width is (DimSW + 1.5*DimHubD)/2 and its centre is -(DimSW -
                 ' 1.5*DimHubD)/4, so it spans y from -DimSW/2 to 0.75*DimHubD. With the defaults
@@ -229,7 +229,7 @@ Public Class EFDMSDeadEndSingleG
             translationMatrix = CType(GetTransformationMatrix(translation, eulerAngles),Matrix4X4)
             offsetMatrix = translationMatrix
             ' The cover pieces are omitted when DimSThk is zero or negative.
-            sizeCondition = CBool(((Me.DimSThk.Value * 0.25 > 0) AndAlso True))
+            sizeCondition = ((Me.DimSThk.Value * 0.25 > 0) AndAlso True)
             If (sizeCondition = True) Then
                 ' The cover plate is DimSW by DimLen. It extrudes 0.25 * DimSThk along -X from the
                 ' body face at x = -DimDep (0.011509375 thick by default).
@@ -244,7 +244,7 @@ Public Class EFDMSDeadEndSingleG
                 geom3d.Transform(instanceMatrix)
                 Me.SimplePhysical.Outputs("SurfaceCoverBox1") = geom3d
             End If
-            sizeCondition = CBool(((Me.DimSThk.Value * 0.1 > 0) AndAlso True))
+            sizeCondition = ((Me.DimSThk.Value * 0.1 > 0) AndAlso True)
             If (sizeCondition = True) Then
                 ' This box starts at 0.9 * DimSThk past the body face and is 0.1 * DimSThk thick,
                 ' so the cover's outer face is at x = -(DimDep + DimSThk). Its footprint is 0.6 *
