@@ -589,9 +589,8 @@ Public Class EDSMSThruFeedSingleG
         ' axis.
         portMatrix = _equipment.Matrix * CablePortMatrix
 
-        Dim HubNozzleMatrix As Matrix4X4 = portMatrix
-        portLocation = HubNozzleMatrix.Origin
-        portDirection = HubNozzleMatrix.XAxis
+        portLocation = portMatrix.Origin
+        portDirection = portMatrix.XAxis
 
         CType(cablePort, DistributionPort).Location = portLocation
         CType(cablePort, DistributionPort).NormalVector = portDirection
@@ -639,9 +638,8 @@ Public Class EDSMSThruFeedSingleG
 
         portMatrix = _equipment.Matrix * CablePortMatrix
 
-        Dim DischargeNozzleMatrix As Matrix4X4 = portMatrix
-        portLocation = DischargeNozzleMatrix.Origin
-        portDirection = DischargeNozzleMatrix.XAxis
+        portLocation = portMatrix.Origin
+        portDirection = portMatrix.XAxis
 
         CType(cablePort, DistributionPort).Location = portLocation
         CType(cablePort, DistributionPort).NormalVector = portDirection
