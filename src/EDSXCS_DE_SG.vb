@@ -541,10 +541,10 @@ Public Class EDSXCS_DE_SG
     ''' <returns>BusinessObject which is actually a CablePort</returns>
     ''' <remarks></remarks>
     Private Function CreateCablePort1() As BusinessObject
-        Dim eRport As New CablePort(_equipment.Part.PartNumber, 1, CType(_equipment, ISystem), False)
-        eRport.PortConstraint.ReferenceGeometry = CablePort1.Output
+        Dim cablePort As New CablePort(_equipment.Part.PartNumber, 1, CType(_equipment, ISystem), False)
+        cablePort.PortConstraint.ReferenceGeometry = CablePort1.Output
 
-        Dim portObject As BusinessObject = eRport
+        Dim portObject As BusinessObject = cablePort
         ' The port is evaluated at once, so it is returned already carrying its location and
         ' normal.
         EvaluateCablePort1(portObject)
@@ -558,10 +558,10 @@ Public Class EDSXCS_DE_SG
     ''' <param name="businessObject">Cable port to be evaluated</param>
     ''' <remarks></remarks>
     Private Sub EvaluateCablePort1(ByVal businessObject As BusinessObject)
-        Dim eRport As CablePort = CType(businessObject, CablePort)
+        Dim cablePort As CablePort = CType(businessObject, CablePort)
 
         'Port is specified by its origin and rotation
-        eRport.PortConstraint.PortPlacementType = PortPlacementType.PortPlacementDistribution
+        cablePort.PortConstraint.PortPlacementType = PortPlacementType.PortPlacementDistribution
 
 
         ' This is the same point as the hub origin, so the port sits on the hub. A turn of
@@ -571,8 +571,8 @@ Public Class EDSXCS_DE_SG
         Dim origin As New Vector(-DimF.Value, 0, DimB.Value / 2 + DimE.Value)
         Dim rotation As New Vector(0, -Math.PI / 2, 0)
         Dim m As Matrix4X4 = _equipment.Matrix * CType(GetTransformationMatrix(origin, rotation), Matrix4X4)
-        eRport.Location = m.Origin
-        eRport.NormalVector = m.XAxis
+        cablePort.Location = m.Origin
+        cablePort.NormalVector = m.XAxis
 
     End Sub
 #End Region

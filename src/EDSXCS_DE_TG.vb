@@ -721,9 +721,9 @@ Public Class EDSXCS_DE_TG
         location1 = New Position(0.0, 0.0, 0.0)
         shape1 = CreateDatumShape("DatumPoint1", CType(256, Ingr.SP3D.Common.Middle.AspectID), CType(0, Ingr.SP3D.Equipment.Middle.Services.AxisDirection), location1, False)
 
-        Dim testbusObj As BusinessObject = shape1
-        EvaluateDatumPoint1(testbusObj)
-        Return testbusObj
+        Dim datumObject As BusinessObject = shape1
+        EvaluateDatumPoint1(datumObject)
+        Return datumObject
     End Function
 
     Private Sub EvaluateDatumPoint1(ByVal businessObject As BusinessObject)

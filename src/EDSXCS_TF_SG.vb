@@ -119,7 +119,7 @@ Public Class EDSXCS_TF_SG
     Protected Overrides Sub ConstructOutputs()
         Try
             ' Initialize the geometry creation class.
-            Dim m_outputColl As New SymbolGeometryHelper()
+            Dim geometryHelper As New SymbolGeometryHelper()
             Dim matrix As New Matrix4X4()
             Dim objGeom3d As Geometry3d
 
@@ -133,11 +133,11 @@ Public Class EDSXCS_TF_SG
 
             Dim translation As New Vector(0, 0, 0)
             Dim eulerAngles As New Vector(0, 0, 0)
-            Dim originalAngle As New Matrix4X4
+            Dim compositeMatrix As New Matrix4X4
             ' Zero translation and zero angles give w = 1 and x = y = z = 0, which is the
-            ' identity. Each originalAngle * matrix below therefore leaves the part placement
+            ' identity. Each compositeMatrix * matrix below therefore leaves the part placement
             ' unchanged, and a non-zero value here would move or turn every body at once.
-            originalAngle = GetTransformationMatrix(translation, eulerAngles)
+            compositeMatrix = GetTransformationMatrix(translation, eulerAngles)
 
 
             ' Bolt holes go on opposite corners, (+Gap1/2, +Gap2/2) here and (-Gap1/2,
@@ -157,14 +157,14 @@ Public Class EDSXCS_TF_SG
                 matrix =
                     GetTransformationMatrix(translation, eulerAngles)
 
-                matrix = originalAngle * matrix
+                matrix = compositeMatrix * matrix
 
                 ' The helper's active matrix is set to a new matrix before each cylinder, so
                 ' the placement comes from objGeom3d.Transform(matrix) alone.
-                m_outputColl.SetActiveMatrix(New Matrix4X4)
+                geometryHelper.SetActiveMatrix(New Matrix4X4)
 
                 ' Build the symbol
-                objGeom3d = m_outputColl.CreateCylinder(OccurrenceConnection, DimBHDia.Value / 2, DimH.Value)
+                objGeom3d = geometryHelper.CreateCylinder(OccurrenceConnection, DimBHDia.Value / 2, DimH.Value)
 
                 objGeom3d.Transform(matrix)
                 SimplePhysical.Outputs("BoltHole1") = objGeom3d
@@ -185,12 +185,12 @@ Public Class EDSXCS_TF_SG
                 matrix =
                     GetTransformationMatrix(translation, eulerAngles)
 
-                matrix = originalAngle * matrix
+                matrix = compositeMatrix * matrix
 
-                m_outputColl.SetActiveMatrix(New Matrix4X4)
+                geometryHelper.SetActiveMatrix(New Matrix4X4)
 
                 ' Build the symbol
-                objGeom3d = m_outputColl.CreateCylinder(OccurrenceConnection, DimBHDia.Value / 2, DimH.Value)
+                objGeom3d = geometryHelper.CreateCylinder(OccurrenceConnection, DimBHDia.Value / 2, DimH.Value)
 
                 objGeom3d.Transform(matrix)
                 SimplePhysical.Outputs("BoltHole2") = objGeom3d
@@ -213,9 +213,9 @@ Public Class EDSXCS_TF_SG
                 matrix =
                     GetTransformationMatrix(translation, eulerAngles)
 
-                matrix = originalAngle * matrix
+                matrix = compositeMatrix * matrix
 
-                m_outputColl.SetActiveMatrix(New Matrix4X4)
+                geometryHelper.SetActiveMatrix(New Matrix4X4)
 
                 ' Build the symbol
                 ' Assign Profile Points
@@ -264,9 +264,9 @@ Public Class EDSXCS_TF_SG
                 matrix =
                     GetTransformationMatrix(translation, eulerAngles)
 
-                matrix = originalAngle * matrix
+                matrix = compositeMatrix * matrix
 
-                m_outputColl.SetActiveMatrix(New Matrix4X4)
+                geometryHelper.SetActiveMatrix(New Matrix4X4)
 
                 ' Build the symbol
                 ' Assign Profile Points
@@ -311,9 +311,9 @@ Public Class EDSXCS_TF_SG
                 matrix =
                     GetTransformationMatrix(translation, eulerAngles)
 
-                matrix = originalAngle * matrix
+                matrix = compositeMatrix * matrix
 
-                m_outputColl.SetActiveMatrix(New Matrix4X4)
+                geometryHelper.SetActiveMatrix(New Matrix4X4)
 
                 ' Build the symbol
                 ' Assign Profile Points
@@ -358,12 +358,12 @@ Public Class EDSXCS_TF_SG
                 matrix =
                     GetTransformationMatrix(translation, eulerAngles)
 
-                matrix = originalAngle * matrix
+                matrix = compositeMatrix * matrix
 
-                m_outputColl.SetActiveMatrix(New Matrix4X4)
+                geometryHelper.SetActiveMatrix(New Matrix4X4)
 
                 ' Build the symbol
-                objGeom3d = m_outputColl.CreateCylinder(OccurrenceConnection, DimF.Value * 2 / 2, DimE.Value)
+                objGeom3d = geometryHelper.CreateCylinder(OccurrenceConnection, DimF.Value * 2 / 2, DimE.Value)
 
                 objGeom3d.Transform(matrix)
                 SimplePhysical.Outputs("Hub1") = objGeom3d
@@ -388,12 +388,12 @@ Public Class EDSXCS_TF_SG
                 matrix =
                     GetTransformationMatrix(translation, eulerAngles)
 
-                matrix = originalAngle * matrix
+                matrix = compositeMatrix * matrix
 
-                m_outputColl.SetActiveMatrix(New Matrix4X4)
+                geometryHelper.SetActiveMatrix(New Matrix4X4)
 
                 ' Build the symbol
-                objGeom3d = m_outputColl.CreateCylinder(OccurrenceConnection, DimF.Value * 2 / 2, DimThruFeed.Value - (DimB.Value + DimE.Value))
+                objGeom3d = geometryHelper.CreateCylinder(OccurrenceConnection, DimF.Value * 2 / 2, DimThruFeed.Value - (DimB.Value + DimE.Value))
 
                 objGeom3d.Transform(matrix)
                 SimplePhysical.Outputs("Hub2") = objGeom3d
@@ -418,12 +418,12 @@ Public Class EDSXCS_TF_SG
                 matrix =
                     GetTransformationMatrix(translation, eulerAngles)
 
-                matrix = originalAngle * matrix
+                matrix = compositeMatrix * matrix
 
-                m_outputColl.SetActiveMatrix(New Matrix4X4)
+                geometryHelper.SetActiveMatrix(New Matrix4X4)
 
                 ' Build the symbol
-                objGeom3d = m_outputColl.CreateCylinder(OccurrenceConnection, 0.0125, DimD.Value - (DimG.Value + 0.03))
+                objGeom3d = geometryHelper.CreateCylinder(OccurrenceConnection, 0.0125, DimD.Value - (DimG.Value + 0.03))
 
                 objGeom3d.Transform(matrix)
                 SimplePhysical.Outputs("LED1") = objGeom3d
@@ -448,12 +448,12 @@ Public Class EDSXCS_TF_SG
                 matrix =
                     GetTransformationMatrix(translation, eulerAngles)
 
-                matrix = originalAngle * matrix
+                matrix = compositeMatrix * matrix
 
-                m_outputColl.SetActiveMatrix(New Matrix4X4)
+                geometryHelper.SetActiveMatrix(New Matrix4X4)
 
                 ' Build the symbol
-                objGeom3d = m_outputColl.CreateCylinder(OccurrenceConnection, 0.0125, (DimD.Value - (DimG.Value + 0.03)) / 2)
+                objGeom3d = geometryHelper.CreateCylinder(OccurrenceConnection, 0.0125, (DimD.Value - (DimG.Value + 0.03)) / 2)
 
                 objGeom3d.Transform(matrix)
                 SimplePhysical.Outputs("LED2") = objGeom3d
@@ -476,9 +476,9 @@ Public Class EDSXCS_TF_SG
                 matrix =
                     GetTransformationMatrix(translation, eulerAngles)
 
-                matrix = originalAngle * matrix
+                matrix = compositeMatrix * matrix
 
-                m_outputColl.SetActiveMatrix(New Matrix4X4)
+                geometryHelper.SetActiveMatrix(New Matrix4X4)
 
                 ' Build the symbol
                 ' Assign Profile Points
@@ -521,9 +521,9 @@ Public Class EDSXCS_TF_SG
                 matrix =
                     GetTransformationMatrix(translation, eulerAngles)
 
-                matrix = originalAngle * matrix
+                matrix = compositeMatrix * matrix
 
-                m_outputColl.SetActiveMatrix(New Matrix4X4)
+                geometryHelper.SetActiveMatrix(New Matrix4X4)
 
                 ' Build the symbol
                 ' Assign Profile Points
@@ -566,9 +566,9 @@ Public Class EDSXCS_TF_SG
                 matrix =
                     GetTransformationMatrix(translation, eulerAngles)
 
-                matrix = originalAngle * matrix
+                matrix = compositeMatrix * matrix
 
-                m_outputColl.SetActiveMatrix(New Matrix4X4)
+                geometryHelper.SetActiveMatrix(New Matrix4X4)
 
                 ' Build the symbol
                 ' Assign Profile Points
@@ -612,9 +612,9 @@ Public Class EDSXCS_TF_SG
                 matrix =
                     GetTransformationMatrix(translation, eulerAngles)
 
-                matrix = originalAngle * matrix
+                matrix = compositeMatrix * matrix
 
-                m_outputColl.SetActiveMatrix(New Matrix4X4)
+                geometryHelper.SetActiveMatrix(New Matrix4X4)
 
                 ' Build the symbol
                 ' Assign Profile Points
@@ -656,9 +656,9 @@ Public Class EDSXCS_TF_SG
                 matrix =
                     GetTransformationMatrix(translation, eulerAngles)
 
-                matrix = originalAngle * matrix
+                matrix = compositeMatrix * matrix
 
-                m_outputColl.SetActiveMatrix(New Matrix4X4)
+                geometryHelper.SetActiveMatrix(New Matrix4X4)
 
                 ' Build the symbol
                 ' Assign Profile Points
@@ -700,9 +700,9 @@ Public Class EDSXCS_TF_SG
                 matrix =
                     GetTransformationMatrix(translation, eulerAngles)
 
-                matrix = originalAngle * matrix
+                matrix = compositeMatrix * matrix
 
-                m_outputColl.SetActiveMatrix(New Matrix4X4)
+                geometryHelper.SetActiveMatrix(New Matrix4X4)
 
                 ' Build the symbol
                 ' Assign Profile Points
@@ -739,7 +739,7 @@ Public Class EDSXCS_TF_SG
             rotZ = 0
             eulerAngles = New Vector(rotX, rotY, rotZ)
 
-            originalAngle =
+            compositeMatrix =
                 GetTransformationMatrix(translation, eulerAngles)
 
             vectorX = 0
@@ -752,7 +752,7 @@ Public Class EDSXCS_TF_SG
             rotZ = 0
             eulerAngles = New Vector(rotX, rotY, rotZ)
 
-            originalAngle =
+            compositeMatrix =
                 GetTransformationMatrix(translation, eulerAngles)
 
             vectorX = 0
@@ -765,7 +765,7 @@ Public Class EDSXCS_TF_SG
             rotZ = 0
             eulerAngles = New Vector(rotX, rotY, rotZ)
 
-            originalAngle =
+            compositeMatrix =
                 GetTransformationMatrix(translation, eulerAngles)
 
             vectorX = 0
@@ -778,7 +778,7 @@ Public Class EDSXCS_TF_SG
             rotZ = 0
             eulerAngles = New Vector(rotX, rotY, rotZ)
 
-            originalAngle =
+            compositeMatrix =
                 GetTransformationMatrix(translation, eulerAngles)
 
             vectorX = 0
@@ -791,7 +791,7 @@ Public Class EDSXCS_TF_SG
             rotZ = 0
             eulerAngles = New Vector(rotX, rotY, rotZ)
 
-            originalAngle =
+            compositeMatrix =
                 GetTransformationMatrix(translation, eulerAngles)
 
             vectorX = 0
@@ -804,7 +804,7 @@ Public Class EDSXCS_TF_SG
             rotZ = 0
             eulerAngles = New Vector(rotX, rotY, rotZ)
 
-            originalAngle =
+            compositeMatrix =
                 GetTransformationMatrix(translation, eulerAngles)
 
         Catch ex As System.Exception

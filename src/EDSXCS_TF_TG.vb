@@ -70,24 +70,24 @@ Public Class EDSXCS_TF_TG
     ''' <summary>
     ''' Builds a placement matrix from a translation and three rotation angles by way of a unit
     ''' quaternion, with Q1, Q2 and Q3 as the vector part and Q4 as the scalar part. X is read
-    ''' as the angle behind Eb, Y behind Eh, and Z behind Ea. Half-angle sines and cosines keep
+    ''' as the angle behind Sb, Y behind Sh, and Z behind Sa. Half-angle sines and cosines keep
     ''' the quaternion at unit length, so nothing needs normalising. Entries 0 to 11 hold the
     ''' rotation and entries 12 to 14 the translation, so the shape is turned first and then
     ''' shifted in the parent's axes.
     ''' </summary>
     Private Function GetTransformationMatrix(ByVal translation As Vector, ByVal eulerAngles As Vector)
-        Dim Eh As Double = System.Math.Sin(eulerAngles.Y / 2)
+        Dim Sh As Double = System.Math.Sin(eulerAngles.Y / 2)
         Dim Ch As Double = System.Math.Cos(eulerAngles.Y / 2)
-        Dim Ea As Double = System.Math.Sin(eulerAngles.Z / 2)
+        Dim Sa As Double = System.Math.Sin(eulerAngles.Z / 2)
         Dim Ca As Double = System.Math.Cos(eulerAngles.Z / 2)
-        Dim Eb As Double = System.Math.Sin(eulerAngles.X / 2)
+        Dim Sb As Double = System.Math.Sin(eulerAngles.X / 2)
         Dim Cb As Double = System.Math.Cos(eulerAngles.X / 2)
         Dim ChCa As Double = Ch * Ca
-        Dim ShSa As Double = Eh * Ea
-        Dim Q1 As Double = (Eb * ChCa - Cb * ShSa)
-        Dim Q2 As Double = (Cb * Eh * Ca + Eb * Ch * Ea)
-        Dim Q3 As Double = (Cb * Ch * Ea - Eb * Eh * Ca)
-        Dim Q4 As Double = (Cb * ChCa + Eb * ShSa)
+        Dim ShSa As Double = Sh * Sa
+        Dim Q1 As Double = (Sb * ChCa - Cb * ShSa)
+        Dim Q2 As Double = (Cb * Sh * Ca + Sb * Ch * Sa)
+        Dim Q3 As Double = (Cb * Ch * Sa - Sb * Sh * Ca)
+        Dim Q4 As Double = (Cb * ChCa + Sb * ShSa)
 
         Dim oM As New Matrix4X4()
         With oM
@@ -297,10 +297,10 @@ Public Class EDSXCS_TF_TG
                 oFullMatrix = oSymMatrix * oFullMatrix
 
                 oSymbolGeomHelper.SetActiveMatrix(New Matrix4X4())
-                Dim oHub1 As Geometry3d
-                oHub1 = oSymbolGeomHelper.CreateCylinder(OccurrenceConnection, DimF.Value * 2 / 2, DimThruFeed.Value - (DimB.Value + DimE.Value))
-                oHub1.Transform(oFullMatrix)
-                SimplePhysical.Outputs("Hub2") = oHub1
+                Dim oHub2 As Geometry3d
+                oHub2 = oSymbolGeomHelper.CreateCylinder(OccurrenceConnection, DimF.Value * 2 / 2, DimThruFeed.Value - (DimB.Value + DimE.Value))
+                oHub2.Transform(oFullMatrix)
+                SimplePhysical.Outputs("Hub2") = oHub2
             End If
             ' LED1
             If DimD.Value - (DimG.Value + 0.03) > 0 Then

@@ -115,9 +115,9 @@ Public Class EDSXSS_TF_SG
             Dim translation As New Vector(0.0, 0.0, 0.0) ' Translation vector for sub-part
             Dim rotations As New Vector(0.0, 0.0, 0.0) ' Rotation vector for sub-part
             Dim oLinearPositionCollection As Collection(Of Position)
-            Dim BoxPath As ICurve
+            Dim profilePath As ICurve
             Dim vec1 As Vector
-            Dim boxBody As Geometry3d
+            Dim projection As Geometry3d
             ' With zero translation and zero angles this is the identity. The occTransformation *
             ' transformation products below therefore leave each part's matrix unchanged. A
             ' non-identity value here would move every physical output together, but not the
@@ -172,14 +172,14 @@ Public Class EDSXSS_TF_SG
                 oLinearPositionCollection.Add(New Position(0.0, (-DimC.Value / 2), (-DimB.Value / 2), False))
 
                 ' Create the path connecting the given curves list
-                BoxPath = New LineString3d(oLinearPositionCollection)
+                profilePath = New LineString3d(oLinearPositionCollection)
                 ' Define Vector along which to project the path
                 vec1 = New Vector(1, 0, 0)
 
-                boxBody = New Projection3d(BoxPath, vec1, DimG.Value, True)
+                projection = New Projection3d(profilePath, vec1, DimG.Value, True)
 
-                boxBody.Transform(transformation)
-                SimplePhysical.Outputs("Enclosure1") = boxBody
+                projection.Transform(transformation)
+                SimplePhysical.Outputs("Enclosure1") = projection
             End If
 
             'ProjectedVolume 2
@@ -195,14 +195,14 @@ Public Class EDSXSS_TF_SG
             oLinearPositionCollection.Add(New Position(0.0, (-DimC.Value / 2), (DimB.Value / 2), False))
             oLinearPositionCollection.Add(New Position(0.0, (-DimC.Value / 2), (-DimB.Value / 2), False))
             ' Create the path connecting the given curves list
-            BoxPath = New LineString3d(oLinearPositionCollection)
+            profilePath = New LineString3d(oLinearPositionCollection)
             ' Define Vector along which to project the path
             vec1 = New Vector(1, 0, 0)
 
-            boxBody = New Projection3d(BoxPath, vec1, 0.01, True)
+            projection = New Projection3d(profilePath, vec1, 0.01, True)
 
-            boxBody.Transform(transformation)
-            SimplePhysical.Outputs("EnclosureCover1") = boxBody
+            projection.Transform(transformation)
+            SimplePhysical.Outputs("EnclosureCover1") = projection
 
             'ProjectedVolume 3
             translation = New Vector(-DimD.Value, -DimC.Value * 0.4, 0)
@@ -221,14 +221,14 @@ Public Class EDSXSS_TF_SG
             oLinearPositionCollection.Add(New Position(0.0, 0.0, (DimB.Value * 0.1)))
             oLinearPositionCollection.Add(New Position(0.0, 0.0, (-DimB.Value * 0.1)))
             ' Create the path connecting the given curves list
-            BoxPath = New LineString3d(oLinearPositionCollection)
+            profilePath = New LineString3d(oLinearPositionCollection)
             ' Define Vector along which to project the path
             vec1 = New Vector(1, 0, 0)
 
-            boxBody = New Projection3d(BoxPath, vec1, 0.005, True)
+            projection = New Projection3d(profilePath, vec1, 0.005, True)
 
-            boxBody.Transform(transformation)
-            SimplePhysical.Outputs("ExtrudedSolid1") = boxBody
+            projection.Transform(transformation)
+            SimplePhysical.Outputs("ExtrudedSolid1") = projection
 
 
             'ProjectedVolume 4
@@ -248,13 +248,13 @@ Public Class EDSXSS_TF_SG
                 oLinearPositionCollection.Add(New Position(0.0, 0.0, (DimB.Value * 0.35)))
                 oLinearPositionCollection.Add(New Position(0.0, 0.0, (-DimB.Value * 0.35)))
                 ' Create the path connecting the given curves list
-                BoxPath = New LineString3d(oLinearPositionCollection)
+                profilePath = New LineString3d(oLinearPositionCollection)
                 ' Define Vector along which to project the path
                 vec1 = New Vector(1, 0, 0)
 
-                boxBody = New Projection3d(BoxPath, vec1, DimC.Value * 0.8, True)
-                boxBody.Transform(transformation)
-                SimplePhysical.Outputs("ExtrudedSolid2") = boxBody
+                projection = New Projection3d(profilePath, vec1, DimC.Value * 0.8, True)
+                projection.Transform(transformation)
+                SimplePhysical.Outputs("ExtrudedSolid2") = projection
             End If
 
             'cylinder for hole
@@ -263,11 +263,11 @@ Public Class EDSXSS_TF_SG
             transformation = GetTransformationMatrix(translation, rotations)
             transformation = occTransformation * transformation
             _SymbolGeometryHelper.SetActiveMatrix(New Matrix4X4) ' reset active matrix (set trasformation above is lost after first setting)
-            Dim cyQrt As Geometry3d = _SymbolGeometryHelper.CreateCylinder(OccurrenceConnection, 0.004, 0.005)
+            Dim holeCylinder As Geometry3d = _SymbolGeometryHelper.CreateCylinder(OccurrenceConnection, 0.004, 0.005)
 
-            cyQrt.Transform(transformation)
+            holeCylinder.Transform(transformation)
 
-            SimplePhysical.Outputs("Hole1") = cyQrt
+            SimplePhysical.Outputs("Hole1") = holeCylinder
 
             'Cylinder Hub1
             If (DimE.Value > 0) Then
@@ -317,14 +317,14 @@ Public Class EDSXSS_TF_SG
                 oLinearPositionCollection.Add(New Position(0.0, (-(DimC.Value / 2) / 2), (-DimE.Value / 2), False))
 
                 ' Create the path connecting the given curves list
-                BoxPath = New LineString3d(oLinearPositionCollection)
+                profilePath = New LineString3d(oLinearPositionCollection)
                 ' Define Vector along which to project the path
                 vec1 = New Vector(1, 0, 0)
 
-                boxBody = New Projection3d(BoxPath, vec1, DimH.Value, True)
+                projection = New Projection3d(profilePath, vec1, DimH.Value, True)
 
-                boxBody.Transform(transformation)
-                SimplePhysical.Outputs("MountPlate1") = boxBody
+                projection.Transform(transformation)
+                SimplePhysical.Outputs("MountPlate1") = projection
             End If
 
 
@@ -346,14 +346,14 @@ Public Class EDSXSS_TF_SG
                 oLinearPositionCollection.Add(New Position(0.0, (-(DimC.Value / 2) / 2), (-(DimThruFeed.Value - (DimB.Value + DimE.Value)) / 2), False))
 
                 ' Create the path connecting the given curves list
-                BoxPath = New LineString3d(oLinearPositionCollection)
+                profilePath = New LineString3d(oLinearPositionCollection)
                 ' Define Vector along which to project the path
                 vec1 = New Vector(1, 0, 0)
 
-                boxBody = New Projection3d(BoxPath, vec1, DimH.Value, True)
+                projection = New Projection3d(profilePath, vec1, DimH.Value, True)
 
-                boxBody.Transform(transformation)
-                SimplePhysical.Outputs("MountPlate2") = boxBody
+                projection.Transform(transformation)
+                SimplePhysical.Outputs("MountPlate2") = projection
             End If
 
 
@@ -376,14 +376,14 @@ Public Class EDSXSS_TF_SG
             oLinearPositionCollection.Add(New Position(0.0, (Math.Sin(Math.PI / 3) * 0.006), (-0.003)))
             oLinearPositionCollection.Add(New Position(0.0, 0.0, (-0.006)))
             ' Create the path connecting the given curves list
-            BoxPath = New LineString3d(oLinearPositionCollection)
+            profilePath = New LineString3d(oLinearPositionCollection)
             ' Define Vector along which to project the path
             vec1 = New Vector(1, 0, 0)
-            boxBody = New Projection3d(BoxPath, vec1, (0.01 / 2), True)
+            projection = New Projection3d(profilePath, vec1, (0.01 / 2), True)
 
-            boxBody.Transform(transformation)
+            projection.Transform(transformation)
 
-            SimplePhysical.Outputs("Nut1") = boxBody
+            SimplePhysical.Outputs("Nut1") = projection
 
             'hexagon for Nut2
             translation = New Vector(-(DimG.Value + 0.01), (-DimC.Value * 0.4), (DimB.Value * 0.42))
@@ -400,14 +400,14 @@ Public Class EDSXSS_TF_SG
             oLinearPositionCollection.Add(New Position(0.0, (Math.Sin(Math.PI / 3) * 0.006), (-0.003)))
             oLinearPositionCollection.Add(New Position(0.0, 0.0, (-0.006)))
             ' Create the path connecting the given curves list
-            BoxPath = New LineString3d(oLinearPositionCollection)
+            profilePath = New LineString3d(oLinearPositionCollection)
             ' Define Vector along which to project the path
             vec1 = New Vector(1, 0, 0)
-            boxBody = New Projection3d(BoxPath, vec1, (0.01 / 2), True)
+            projection = New Projection3d(profilePath, vec1, (0.01 / 2), True)
 
-            boxBody.Transform(transformation)
+            projection.Transform(transformation)
 
-            SimplePhysical.Outputs("Nut2") = boxBody
+            SimplePhysical.Outputs("Nut2") = projection
 
 
             'hexagon for Nut3
@@ -425,16 +425,16 @@ Public Class EDSXSS_TF_SG
             oLinearPositionCollection.Add(New Position(0.0, (Math.Sin(Math.PI / 3) * 0.006), (-0.003)))
             oLinearPositionCollection.Add(New Position(0.0, 0.0, (-0.006)))
             ' Create the path connecting the given curves list
-            BoxPath = New LineString3d(oLinearPositionCollection)
+            profilePath = New LineString3d(oLinearPositionCollection)
             ' Define Vector along which to project the path
             vec1 = New Vector(1, 0, 0)
 
             ' Create the projection
-            boxBody = New Projection3d(BoxPath, vec1, (0.01 / 2), True)
+            projection = New Projection3d(profilePath, vec1, (0.01 / 2), True)
 
-            boxBody.Transform(transformation)
+            projection.Transform(transformation)
 
-            SimplePhysical.Outputs("Nut3") = boxBody
+            SimplePhysical.Outputs("Nut3") = projection
 
 
             'hexagon for Nut4
@@ -452,16 +452,16 @@ Public Class EDSXSS_TF_SG
             oLinearPositionCollection.Add(New Position(0.0, (Math.Sin(Math.PI / 3) * 0.006), (-0.003)))
             oLinearPositionCollection.Add(New Position(0.0, 0.0, (-0.006)))
             ' Create the path connecting the given curves list
-            BoxPath = New LineString3d(oLinearPositionCollection)
+            profilePath = New LineString3d(oLinearPositionCollection)
             ' Define Vector along which to project the path
             vec1 = New Vector(1, 0, 0)
 
             ' Create the projection
-            boxBody = New Projection3d(BoxPath, vec1, (0.01 / 2), True)
+            projection = New Projection3d(profilePath, vec1, (0.01 / 2), True)
 
-            boxBody.Transform(transformation)
+            projection.Transform(transformation)
 
-            SimplePhysical.Outputs("Nut4") = boxBody
+            SimplePhysical.Outputs("Nut4") = projection
 
             'ProjectedVolume switch
             If (DimD.Value - (DimG.Value + 0.03)) > 0 Then
@@ -482,14 +482,14 @@ Public Class EDSXSS_TF_SG
                 oLinearPositionCollection.Add(New Position(0.0, 0.0, 0.0))
 
                 ' Create the path connecting the given curves list
-                BoxPath = New LineString3d(oLinearPositionCollection)
+                profilePath = New LineString3d(oLinearPositionCollection)
                 ' Define Vector along which to project the path
                 vec1 = New Vector(1, 0, 0)
 
                 ' Create the projection
-                boxBody = New Projection3d(BoxPath, vec1, (DimD.Value - (DimG.Value + 0.03)), True)
-                boxBody.Transform(transformation)
-                SimplePhysical.Outputs("Switch1") = boxBody
+                projection = New Projection3d(profilePath, vec1, (DimD.Value - (DimG.Value + 0.03)), True)
+                projection.Transform(transformation)
+                SimplePhysical.Outputs("Switch1") = projection
             End If
 
 
@@ -583,10 +583,10 @@ Public Class EDSXSS_TF_SG
         ' 0, 0.085217) with the defaults. The -π/2 angle about Y maps local X to +Z (index 2 = 1),
         ' so NormalVector points outward along +Z.
         Dim translation = New Vector(-DimF.Value, 0, DimB.Value / 2 + DimE.Value)
-        Dim direction = New Vector(0, -Math.PI / 2, 0)
+        Dim rotations = New Vector(0, -Math.PI / 2, 0)
         ' Combines the equipment's placement with the local port placement, so the port moves with
         ' the equipment. The cast is needed because GetTransformationMatrix returns Object.
-        Dim matrix As Matrix4X4 = _equipment.Matrix * CType(GetTransformationMatrix(translation, direction), Matrix4X4)
+        Dim matrix As Matrix4X4 = _equipment.Matrix * CType(GetTransformationMatrix(translation, rotations), Matrix4X4)
         CType(CablePt, DistributionPort).Location = matrix.Origin
         CType(CablePt, DistributionPort).NormalVector = matrix.XAxis
     End Sub
@@ -606,8 +606,8 @@ Public Class EDSXSS_TF_SG
         ' defaults. The +π/2 angle maps local X to -Z, so this normal points opposite to port 1's.
         ' Port 2 is placed whether or not Hub2 is built.
         Dim translation = New Vector(-DimF.Value, 0, DimB.Value / 2 + DimE.Value - DimThruFeed.Value)
-        Dim direction = New Vector(0, Math.PI / 2, 0)
-        Dim matrix As Matrix4X4 = _equipment.Matrix * CType(GetTransformationMatrix(translation, direction), Matrix4X4)
+        Dim rotations = New Vector(0, Math.PI / 2, 0)
+        Dim matrix As Matrix4X4 = _equipment.Matrix * CType(GetTransformationMatrix(translation, rotations), Matrix4X4)
         CType(CablePt, DistributionPort).Location = matrix.Origin
         CType(CablePt, DistributionPort).NormalVector = matrix.XAxis
     End Sub

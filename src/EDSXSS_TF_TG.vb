@@ -90,27 +90,27 @@ Public Class EDSXSS_TF_TG : Inherits EquipmentAssemblyDefinition : Implements IC
     ''' This is useful for computing a Matrix to transform both primitive geometry or ports/nozzles
     ''' </remarks>
     Private Function GetTransformationMatrix(ByVal translation As Vector, ByVal eulerAngles As Vector)
-        ' The six values are the sine (vCos_h, vCos_b, vCos_e) and cosine (vCos_a, vCos_c, vCos_d)
+        ' The six values are the sine (vSin_h, vSin_b, vSin_e) and cosine (vCos_a, vCos_c, vCos_d)
         ' of half of the Y, Z and X angles. The quaternion terms below are built from these half
         ' angles.
-        Dim vCos_h As Double = Math.Sin(eulerAngles.Y / 2)
+        Dim vSin_h As Double = Math.Sin(eulerAngles.Y / 2)
         Dim vCos_a As Double = Math.Cos(eulerAngles.Y / 2)
-        Dim vCos_b As Double = Math.Sin(eulerAngles.Z / 2)
+        Dim vSin_b As Double = Math.Sin(eulerAngles.Z / 2)
         Dim vCos_c As Double = Math.Cos(eulerAngles.Z / 2)
-        Dim vCos_e As Double = Math.Sin(eulerAngles.X / 2)
+        Dim vSin_e As Double = Math.Sin(eulerAngles.X / 2)
         Dim vCos_d As Double = Math.Cos(eulerAngles.X / 2)
 
         'defining product items
         Dim vCos_a_c As Double = vCos_a * vCos_c
-        Dim vCos_h_b As Double = vCos_h * vCos_b
+        Dim vSin_h_b As Double = vSin_h * vSin_b
 
         ' A, B, C and q form a unit quaternion made from the three half-angle rotations. For
         ' rotation (0, 0, π) they come out as A = 0, B = 0, C = 1, q = 0.
         Dim A, B, C, q As Double
-        A = vCos_e * vCos_a_c - vCos_d * vCos_h_b
-        B = vCos_d * vCos_h * vCos_c + vCos_e * vCos_a * vCos_b
-        C = vCos_d * vCos_a * vCos_b - vCos_e * vCos_h * vCos_c
-        q = vCos_d * vCos_a_c + vCos_e * vCos_h_b
+        A = vSin_e * vCos_a_c - vCos_d * vSin_h_b
+        B = vCos_d * vSin_h * vCos_c + vSin_e * vCos_a * vSin_b
+        C = vCos_d * vCos_a * vSin_b - vSin_e * vSin_h * vCos_c
+        q = vCos_d * vCos_a_c + vSin_e * vSin_h_b
 
         Dim at As New Matrix4X4
 
@@ -824,10 +824,10 @@ Public Class EDSXSS_TF_TG : Inherits EquipmentAssemblyDefinition : Implements IC
     Private Function CreateCablePort1() As BusinessObject
         ' The port index is 1 here and 2 for CablePort2, which keeps the two ports distinct on the
         ' same equipment.
-        Dim CableDefName As New CablePort(_equipment.Part.PartNumber, 1, _equipment, False)
-        CableDefName.PortConstraint.ReferenceGeometry = CablePort1.Output
+        Dim cablePort As New CablePort(_equipment.Part.PartNumber, 1, _equipment, False)
+        cablePort.PortConstraint.ReferenceGeometry = CablePort1.Output
 
-        Dim businessObject As BusinessObject = CableDefName
+        Dim businessObject As BusinessObject = cablePort
 
         EvaluateCablePort1(businessObject)
 
@@ -839,11 +839,11 @@ Public Class EDSXSS_TF_TG : Inherits EquipmentAssemblyDefinition : Implements IC
     ''' </summary>
     ''' <param name="businessObject"></param>
     Private Sub EvaluateCablePort1(businessObject As BusinessObject)
-        Dim CableDefName As CablePort = DirectCast(businessObject, CablePort)
+        Dim cablePort As CablePort = DirectCast(businessObject, CablePort)
 
         'The assembly can choose to override the default behavior of symbol, which is used by the equipment
         'to appropriately do the port placement for this nozzle
-        CableDefName.PortConstraint.PortPlacementType = PortPlacementType.PartManaged
+        cablePort.PortConstraint.PortPlacementType = PortPlacementType.PartManaged
 
         ' This is the same point as Hub1's base, z = DimB/2 + DimE at x = -DimF. The -π/2 turn
         ' about Y is opposite to Hub1's and carries local X to +Z, so the port normal points away
@@ -853,22 +853,22 @@ Public Class EDSXSS_TF_TG : Inherits EquipmentAssemblyDefinition : Implements IC
 
         ' Multiplying by the equipment matrix makes the port follow the equipment's position and
         ' orientation.
-        Dim location As Matrix4X4 = _equipment.Matrix * GetTransformationMatrix(translation, rotation)
+        Dim portMatrix As Matrix4X4 = _equipment.Matrix * GetTransformationMatrix(translation, rotation)
 
-        CableDefName.Location = location.Origin
+        cablePort.Location = portMatrix.Origin
         ' The port normal is the X axis of the combined matrix, which is why each rotation is
         ' chosen to carry local X onto the outward direction.
-        CableDefName.NormalVector = location.XAxis
+        cablePort.NormalVector = portMatrix.XAxis
     End Sub
     ''' <summary>
     ''' Creates the cable output
     ''' </summary>
     ''' <returns></returns>
     Private Function CreateCablePort2() As BusinessObject
-        Dim CableDefName As New CablePort(_equipment.Part.PartNumber, 2, _equipment, False)
-        CableDefName.PortConstraint.ReferenceGeometry = CablePort2.Output
+        Dim cablePort As New CablePort(_equipment.Part.PartNumber, 2, _equipment, False)
+        cablePort.PortConstraint.ReferenceGeometry = CablePort2.Output
 
-        Dim businessObject As BusinessObject = CableDefName
+        Dim businessObject As BusinessObject = cablePort
 
         EvaluateCablePort2(businessObject)
 
@@ -880,11 +880,11 @@ Public Class EDSXSS_TF_TG : Inherits EquipmentAssemblyDefinition : Implements IC
     ''' </summary>
     ''' <param name="businessObject"></param>
     Private Sub EvaluateCablePort2(businessObject As BusinessObject)
-        Dim CableDefName As CablePort = DirectCast(businessObject, CablePort)
+        Dim cablePort As CablePort = DirectCast(businessObject, CablePort)
 
         'The assembly can choose to override the default behavior of symbol, which is used by the equipment
         'to appropriately do the port placement for this nozzle
-        CableDefName.PortConstraint.PortPlacementType = PortPlacementType.PartManaged
+        cablePort.PortConstraint.PortPlacementType = PortPlacementType.PartManaged
 
         ' This is the same point as Hub2's base, DimThruFeed below CablePort1, at z = -0.086995
         ' with the defaults. The +π/2 turn about Y carries local X to -Z, so the normal points
@@ -892,10 +892,10 @@ Public Class EDSXSS_TF_TG : Inherits EquipmentAssemblyDefinition : Implements IC
         Dim translation As New Vector(-DimF.Value, 0, DimB.Value / 2 + DimE.Value - DimThruFeed.Value)
         Dim rotation As New Vector(0, +Math.PI / 2, 0)
 
-        Dim location As Matrix4X4 = _equipment.Matrix * GetTransformationMatrix(translation, rotation)
+        Dim portMatrix As Matrix4X4 = _equipment.Matrix * GetTransformationMatrix(translation, rotation)
 
-        CableDefName.Location = location.Origin
-        CableDefName.NormalVector = location.XAxis
+        cablePort.Location = portMatrix.Origin
+        cablePort.NormalVector = portMatrix.XAxis
     End Sub
 
     ''' <summary>

@@ -124,15 +124,15 @@ Public Class EFS1BDeadEndSingleG
     Dim sinRoll As Double = System.Math.Sin(eulerAngles.X / 2.0)
     Dim cosRoll As Double = System.Math.Cos(eulerAngles.X / 2.0)
     
-    Dim cosRollXcosPitch As Double = cosYaw * cosPitch
-    Dim sinRollXsinPitch As Double = sinYaw * sinPitch
+    Dim cosYawXcosPitch As Double = cosYaw * cosPitch
+    Dim sinYawXsinPitch As Double = sinYaw * sinPitch
     ' With all angles zero, q3 = 1 and q0 = q1 = q2 = 0, so the result is the identity plus the
     ' translation. For (0, PI, 0), q1 = 1 and the rest are 0, which gives -1, 1, -1 on indices
     ' 0, 5 and 10, so local X and Z are reversed.
-    Dim q0 As Double = (sinRoll * cosRollXcosPitch) - (cosRoll * sinRollXsinPitch)
+    Dim q0 As Double = (sinRoll * cosYawXcosPitch) - (cosRoll * sinYawXsinPitch)
     Dim q1 As Double = (cosRoll * sinYaw * cosPitch) + (sinRoll * cosYaw * sinPitch)
     Dim q2 As Double = (cosRoll * cosYaw * sinPitch) - (sinRoll * sinYaw * cosPitch)
-    Dim q3 As Double = (cosRoll * cosRollXcosPitch) + (sinRoll * sinRollXsinPitch)
+    Dim q3 As Double = (cosRoll * cosYawXcosPitch) + (sinRoll * sinYawXsinPitch)
     
     Dim transformMatrix As New Matrix4X4()
     ' For (0, PI/2, 0), q1 = q3 = 0.7071 and the diagonal becomes 0, 1, 0 with index 2 = -1 and
@@ -168,7 +168,7 @@ Public Class EFS1BDeadEndSingleG
       Dim operatorTransform As Matrix4X4
       Dim translationVector As Vector
       Dim rotationVector As Vector
-      Dim geomBody As Geometry3d
+      Dim geometry As Geometry3d
       
       Dim geomBoltMountHoles1 As Geometry3d
       Dim transformMatrixMount As New Matrix4X4()
@@ -195,14 +195,14 @@ Public Class EFS1BDeadEndSingleG
         blockProfilePoints.Add(New Position(0, - (DimWid.Value / 2), DimLen.Value / 2, False))
         blockProfilePoints.Add(New Position(0, - (DimWid.Value / 2), - (DimLen.Value / 2), False))
         
-        geomBody = New Projection3d( _
+        geometry = New Projection3d( _
           New LineString3d(blockProfilePoints), _
           New Vector(1, 0, 0), _
           DimDep.Value - (DimDep.Value - DimInDep.Value), _
           True)
         
-        geomBody.Transform(operatorTransform)
-        SimplePhysical.Outputs("BodyBox1") = geomBody
+        geometry.Transform(operatorTransform)
+        SimplePhysical.Outputs("BodyBox1") = geometry
       End If
       
       ' The hub is a cylinder of radius 1.25 * DimHubD / 2 (0.0079375 by default) and length Len
@@ -213,12 +213,12 @@ Public Class EFS1BDeadEndSingleG
         rotationVector = New Vector(0, System.Math.PI / 2, 0)
         operatorTransform = GetTransformationMatrix(translationVector, rotationVector)
         symbolGeometryHelper.SetActiveMatrix(New Matrix4X4())
-        geomBody = symbolGeometryHelper.CreateCylinder( _
+        geometry = symbolGeometryHelper.CreateCylinder( _
           OccurrenceConnection, _
           DimHubD.Value * 1.25 / 2, _
           (DimLen.Value + DimHubH.Value))
-        geomBody.Transform(operatorTransform)
-        SimplePhysical.Outputs("HubCylinder1") = geomBody
+        geometry.Transform(operatorTransform)
+        SimplePhysical.Outputs("HubCylinder1") = geometry
       End If
       
       
@@ -239,12 +239,12 @@ Public Class EFS1BDeadEndSingleG
         ' and plates together.
         transformBoltMatrix = transformMatrixMount * operatorTransform
         symbolGeometryHelper.SetActiveMatrix(New Matrix4X4())
-        geomBody = symbolGeometryHelper.CreateCylinder( _
+        geometry = symbolGeometryHelper.CreateCylinder( _
           OccurrenceConnection, _
           DimBoltDia.Value / 2.0, _
           DimMThk.Value)
-        geomBody.Transform(transformBoltMatrix)
-        SimplePhysical.Outputs("Bolt1") = geomBody
+        geometry.Transform(transformBoltMatrix)
+        SimplePhysical.Outputs("Bolt1") = geometry
       End If
       
       If (DimMThk.Value > 0) Then
@@ -253,12 +253,12 @@ Public Class EFS1BDeadEndSingleG
         operatorTransform = GetTransformationMatrix(translationVector, rotationVector)
         transformBoltMatrix = transformMatrixMount * operatorTransform
         symbolGeometryHelper.SetActiveMatrix(New Matrix4X4())
-        geomBody = symbolGeometryHelper.CreateCylinder( _
+        geometry = symbolGeometryHelper.CreateCylinder( _
           OccurrenceConnection, _
           DimBoltDia.Value / 2.0, _
           DimMThk.Value)
-        geomBody.Transform(transformBoltMatrix)
-        SimplePhysical.Outputs("Bolt2") = geomBody
+        geometry.Transform(transformBoltMatrix)
+        SimplePhysical.Outputs("Bolt2") = geometry
       End If
       
       If ((DimHubH.Value * 1.25) > 0) Then
@@ -279,13 +279,13 @@ Public Class EFS1BDeadEndSingleG
         blockProfilePoints.Add(New Position(0, (DimSW.Value / 4) / 2, DimMThk.Value / 2, False))
         blockProfilePoints.Add(New Position(0, - ((DimSW.Value / 4) / 2), DimMThk.Value / 2, False))
         blockProfilePoints.Add(New Position(0, - ((DimSW.Value / 4) / 2), - DimMThk.Value / 2, False))
-        geomBody = New Projection3d( _
+        geometry = New Projection3d( _
           New LineString3d(blockProfilePoints), _
           New Vector(1, 0, 0), _
           DimHubH.Value * 1.25, _
           True)
-        geomBody.Transform(transformBoltMatrix)
-        SimplePhysical.Outputs("MountBox1") = geomBody
+        geometry.Transform(transformBoltMatrix)
+        SimplePhysical.Outputs("MountBox1") = geometry
       End If
       
       If ((DimHubH.Value * 1.25) > 0) Then
@@ -305,13 +305,13 @@ Public Class EFS1BDeadEndSingleG
         blockProfilePoints.Add(New Position(0, ((DimSW.Value / 2) + (DimHubD.Value * 1.25 / 2)) / 2, DimMThk.Value / 2, False))
         blockProfilePoints.Add(New Position(0, - (((DimSW.Value / 2) + (DimHubD.Value * 1.25 / 2)) / 2), DimMThk.Value / 2, False))
         blockProfilePoints.Add(New Position(0, - (((DimSW.Value / 2) + (DimHubD.Value * 1.25 / 2)) / 2), - DimMThk.Value / 2, False))
-        geomBody = New Projection3d( _
+        geometry = New Projection3d( _
           New LineString3d(blockProfilePoints), _
           New Vector(1, 0, 0), _
           DimHubH.Value * 1.25, _
           True)
-        geomBody.Transform(transformBoltMatrix)
-        SimplePhysical.Outputs("MountBox2") = geomBody
+        geometry.Transform(transformBoltMatrix)
+        SimplePhysical.Outputs("MountBox2") = geometry
       End If
       
       translationVector = New Vector(0, 0, 0)
@@ -338,13 +338,13 @@ Public Class EFS1BDeadEndSingleG
         blockProfilePoints.Add(New Position(0, DimSW.Value / 2, DimLen.Value / 2, False))
         blockProfilePoints.Add(New Position(0, - DimSW.Value / 2, DimLen.Value / 2, False))
         blockProfilePoints.Add(New Position(0, - DimSW.Value / 2, - DimLen.Value / 2, False))
-        geomBody = New Projection3d( _
+        geometry = New Projection3d( _
           New LineString3d(blockProfilePoints), _
           New Vector(1, 0, 0), _
           DimSThk.Value * 0.25, _
           True)
-        geomBody.Transform(operatorTransform)
-        SimplePhysical.Outputs("SurfaceCoverBox1") = geomBody
+        geometry.Transform(operatorTransform)
+        SimplePhysical.Outputs("SurfaceCoverBox1") = geometry
       End If
       
       If ((DimSThk.Value * 0.25) > 0) Then
@@ -360,13 +360,13 @@ Public Class EFS1BDeadEndSingleG
         blockProfilePoints.Add(New Position(0, DimSW.Value * 0.7 / 2, DimLen.Value * 0.7 / 2, False))
         blockProfilePoints.Add(New Position(0, - (DimSW.Value * 0.7) / 2, DimLen.Value * 0.7 / 2, False))
         blockProfilePoints.Add(New Position(0, - (DimSW.Value * 0.7) / 2, - (DimLen.Value * 0.7) / 2, False))
-        geomBody = New Projection3d( _
+        geometry = New Projection3d( _
           New LineString3d(blockProfilePoints), _
           New Vector(1, 0, 0), _
           DimSThk.Value * 0.25, _
           True)
-        geomBody.Transform(operatorTransform)
-        SimplePhysical.Outputs("SurfaceCoverBox2") = geomBody
+        geometry.Transform(operatorTransform)
+        SimplePhysical.Outputs("SurfaceCoverBox2") = geometry
       End If
       
       
@@ -376,12 +376,12 @@ Public Class EFS1BDeadEndSingleG
         operatorTransform = GetTransformationMatrix(translationVector, rotationVector)
         operatorTransform = transformSurfMatrix * operatorTransform
         symbolGeometryHelper.SetActiveMatrix(New Matrix4X4())
-        geomBody = symbolGeometryHelper.CreateCylinder( _
+        geometry = symbolGeometryHelper.CreateCylinder( _
           OccurrenceConnection, _
           DimLen.Value * 0.2 / 2, _
           DimSThk.Value * 0.5)
-        geomBody.Transform(operatorTransform)
-        SimplePhysical.Outputs("SurfaceCylinder1") = geomBody
+        geometry.Transform(operatorTransform)
+        SimplePhysical.Outputs("SurfaceCylinder1") = geometry
       End If
       
       translationVector = New Vector(0, 0, 0)

@@ -98,28 +98,26 @@ Public Class EFS1BThruFeedSingleG : Inherits EquipmentAssemblyDefinition : Imple
 
         Dim c2c3 As Double = c2 * c3
         Dim s2s3 As Double = s2 * s3
-        ' Here w, x and y hold the quaternion's X, Y and Z parts, and z holds its scalar part. The
-        ' names do not match the components.
-        Dim w As Double = s1 * c2c3 - c1 * s2s3
-        Dim x As Double = c1 * s2 * c3 + s1 * c2 * s3
-        Dim y As Double = c1 * c2 * s3 - s1 * s2 * c3
-        Dim z As Double = c1 * c2c3 + s1 * s2s3
+        Dim x As Double = s1 * c2c3 - c1 * s2s3
+        Dim y As Double = c1 * s2 * c3 + s1 * c2 * s3
+        Dim z As Double = c1 * c2 * s3 - s1 * s2 * c3
+        Dim w As Double = c1 * c2c3 + s1 * s2s3
 
         Dim matrix As New Matrix4X4()
         ' Indices 0-2, 4-6 and 8-10 receive the rotated X, Y and Z axes, and 12-14 the
         ' translation. For angles (0, PI, 0), the X axis becomes (-1, 0, 0). For (0, PI/2, 0), it
         ' becomes (0, 0, -1).
-        matrix.SetIndexValue(0, z * z + w * w - x * x - y * y)
-        matrix.SetIndexValue(1, 2.0 * w * x + 2.0 * z * y)
-        matrix.SetIndexValue(2, 2.0 * w * y - 2.0 * z * x)
+        matrix.SetIndexValue(0, w * w + x * x - y * y - z * z)
+        matrix.SetIndexValue(1, 2.0 * x * y + 2.0 * w * z)
+        matrix.SetIndexValue(2, 2.0 * x * z - 2.0 * w * y)
         matrix.SetIndexValue(3, 0.0)
-        matrix.SetIndexValue(4, 2.0 * w * x - 2.0 * z * y)
-        matrix.SetIndexValue(5, z * z - w * w + x * x - y * y)
-        matrix.SetIndexValue(6, 2.0 * x * y + 2.0 * z * w)
+        matrix.SetIndexValue(4, 2.0 * x * y - 2.0 * w * z)
+        matrix.SetIndexValue(5, w * w - x * x + y * y - z * z)
+        matrix.SetIndexValue(6, 2.0 * y * z + 2.0 * w * x)
         matrix.SetIndexValue(7, 0.0)
-        matrix.SetIndexValue(8, 2.0 * w * y + 2.0 * z * x)
-        matrix.SetIndexValue(9, 2.0 * x * y - 2.0 * z * w)
-        matrix.SetIndexValue(10, z * z - w * w - x * x + y * y)
+        matrix.SetIndexValue(8, 2.0 * x * z + 2.0 * w * y)
+        matrix.SetIndexValue(9, 2.0 * y * z - 2.0 * w * x)
+        matrix.SetIndexValue(10, w * w - x * x - y * y + z * z)
         matrix.SetIndexValue(11, 0.0)
         matrix.SetIndexValue(12, translation.X)
         matrix.SetIndexValue(13, translation.Y)

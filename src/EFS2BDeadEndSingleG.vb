@@ -163,21 +163,21 @@ Public Class EFS2BDeadEndSingleG
 
         ' Half angles are required because quaternion components use sin and cos of angle/2.
         ' Passing full angles would double every rotation.
-        Dim royy As Double = Math.Sin(eulerAngles.Y / 2.0)
+        Dim sroy As Double = Math.Sin(eulerAngles.Y / 2.0)
         Dim croy As Double = Math.Cos(eulerAngles.Y / 2.0)
         Dim sroz As Double = Math.Sin(eulerAngles.Z / 2.0)
         Dim croz As Double = Math.Cos(eulerAngles.Z / 2.0)
         Dim srox As Double = Math.Sin(eulerAngles.X / 2.0)
         Dim crox As Double = Math.Cos(eulerAngles.X / 2.0)
 
-        Dim y11 As Double = croy * croz
-        Dim y13 As Double = royy * sroz
+        Dim croyCroz As Double = croy * croz
+        Dim sroySroz As Double = sroy * sroz
 
         ' Calculate quaternion elements
-        Dim fX As Double = srox * y11 - crox * y13
-        Dim fY As Double = crox * royy * croz + srox * croy * sroz
-        Dim fZ As Double = crox * croy * sroz - srox * royy * croz
-        Dim fW As Double = crox * y11 + srox * y13
+        Dim fX As Double = srox * croyCroz - crox * sroySroz
+        Dim fY As Double = crox * sroy * croz + srox * croy * sroz
+        Dim fZ As Double = crox * croy * sroz - srox * sroy * croz
+        Dim fW As Double = crox * croyCroz + srox * sroySroz
 
         ' Create quaternion-derived rotation matrix
         Dim orientation As New Matrix4X4()
@@ -215,7 +215,7 @@ Public Class EFS2BDeadEndSingleG
             Dim helper As New SymbolGeometryHelper()
             Dim workingOrientation, workingVector As Vector
             Dim tempMatrix, baseMatrix, coverMatrix As New Matrix4X4
-            Dim lStr As Projection3d
+            Dim box As Projection3d
 
 
             'Enclosure Body
@@ -239,9 +239,9 @@ Public Class EFS2BDeadEndSingleG
                 points1.Add(New Position(0, (DimWid.Value) / 2.0, (DimLen.Value) / 2.0))
                 points1.Add(New Position(0, -(DimWid.Value) / 2.0, (DimLen.Value) / 2.0))
                 points1.Add(New Position(0, -(DimWid.Value) / 2.0, -(DimLen.Value) / 2.0))
-                lStr = New Projection3d(New LineString3d(points1), New Vector(1.0, 0.0, 0.0), DimDep.Value - (DimDep.Value - DimInDep.Value), True)
-                lStr.Transform(tempMatrix)
-                SimplePhysical.Outputs("BodyBox1") = lStr
+                box = New Projection3d(New LineString3d(points1), New Vector(1.0, 0.0, 0.0), DimDep.Value - (DimDep.Value - DimInDep.Value), True)
+                box.Transform(tempMatrix)
+                SimplePhysical.Outputs("BodyBox1") = box
             End If
 
 
@@ -318,9 +318,9 @@ Public Class EFS2BDeadEndSingleG
                 points2.Add(New Position(0, (DimSW.Value / 4.0) / 2.0, DimMThk.Value / 2.0))
                 points2.Add(New Position(0, -((DimSW.Value / 4.0) / 2.0), DimMThk.Value / 2.0))
                 points2.Add(New Position(0, -((DimSW.Value / 4.0) / 2.0), -(DimMThk.Value / 2.0)))
-                lStr = New Projection3d(New LineString3d(points2), New Vector(1.0, 0.0, 0.0), DimHubH.Value * 1.25, True)
-                lStr.Transform(tempMatrix)
-                SimplePhysical.Outputs("MountBox1") = lStr
+                box = New Projection3d(New LineString3d(points2), New Vector(1.0, 0.0, 0.0), DimHubH.Value * 1.25, True)
+                box.Transform(tempMatrix)
+                SimplePhysical.Outputs("MountBox1") = box
             End If
 
             If DimHubH.Value * 1.25 > 0 Then
@@ -343,9 +343,9 @@ Public Class EFS2BDeadEndSingleG
                 points2.Add(New Position(0, (DimSW.Value / 2.0 + DimHubD.Value * 1.25 / 2.0) / 2.0, DimMThk.Value / 2.0))
                 points2.Add(New Position(0, -((DimSW.Value / 2.0 + DimHubD.Value * 1.25 / 2.0) / 2.0), DimMThk.Value / 2.0))
                 points2.Add(New Position(0, -((DimSW.Value / 2.0 + DimHubD.Value * 1.25 / 2.0) / 2.0), -(DimMThk.Value / 2.0)))
-                lStr = New Projection3d(New LineString3d(points2), New Vector(1.0, 0.0, 0.0), DimHubH.Value * 1.25, True)
-                lStr.Transform(tempMatrix)
-                SimplePhysical.Outputs("MountBox2") = lStr
+                box = New Projection3d(New LineString3d(points2), New Vector(1.0, 0.0, 0.0), DimHubH.Value * 1.25, True)
+                box.Transform(tempMatrix)
+                SimplePhysical.Outputs("MountBox2") = box
             End If
 
 
@@ -372,9 +372,9 @@ Public Class EFS2BDeadEndSingleG
                 points3.Add(New Position(0, (DimSW.Value / 2.0), (DimLen.Value / 2.0)))
                 points3.Add(New Position(0, -((DimSW.Value / 2.0)), (DimLen.Value / 2.0)))
                 points3.Add(New Position(0, -((DimSW.Value / 2.0)), -(DimLen.Value / 2.0)))
-                lStr = New Projection3d(New LineString3d(points3), New Vector(1.0, 0.0, 0.0), DimSThk.Value * 0.25, True)
-                lStr.Transform(tempMatrix)
-                SimplePhysical.Outputs("SurfaceCoverBox1") = lStr
+                box = New Projection3d(New LineString3d(points3), New Vector(1.0, 0.0, 0.0), DimSThk.Value * 0.25, True)
+                box.Transform(tempMatrix)
+                SimplePhysical.Outputs("SurfaceCoverBox1") = box
             End If
 
             If DimSThk.Value * 0.25 > 0 Then
@@ -395,9 +395,9 @@ Public Class EFS2BDeadEndSingleG
                 points3.Add(New Position(0, (DimSW.Value * 0.7) / 2.0, (DimLen.Value * 0.7) / 2.0))
                 points3.Add(New Position(0, -((DimSW.Value * 0.7) / 2.0), (DimLen.Value * 0.7) / 2.0))
                 points3.Add(New Position(0, -((DimSW.Value * 0.7) / 2.0), -((DimLen.Value * 0.7) / 2.0)))
-                lStr = New Projection3d(New LineString3d(points3), New Vector(1.0, 0.0, 0.0), DimSThk.Value * 0.25, True)
-                lStr.Transform(tempMatrix)
-                SimplePhysical.Outputs("SurfaceCoverBox2") = lStr
+                box = New Projection3d(New LineString3d(points3), New Vector(1.0, 0.0, 0.0), DimSThk.Value * 0.25, True)
+                box.Transform(tempMatrix)
+                SimplePhysical.Outputs("SurfaceCoverBox2") = box
             End If
 
             If DimSThk.Value * 0.5 > 0 Then

@@ -169,9 +169,9 @@ Public Class EFS2BThruFeedSingleG : Inherits EquipmentAssemblyDefinition : Imple
                 ' The hub is drawn 25 % wider than DimHubD, giving a radius of 0.0127 × 1.25 /
                 ' 2 = 0.0079375 with the defaults. Its length covers DimLen plus one DimHubH
                 ' beyond each end.
-                Dim box As Geometry3d = symbolGeometryHelper.CreateCylinder(OccurrenceConnection, (DimHubD.Value * 1.25) / 2, DimLen.Value + 2 * DimHubH.Value)
-                box.Transform(rotationMatrix)
-                SimplePhysical.Outputs("HubCylinder1") = box
+                Dim cylinder As Geometry3d = symbolGeometryHelper.CreateCylinder(OccurrenceConnection, (DimHubD.Value * 1.25) / 2, DimLen.Value + 2 * DimHubH.Value)
+                cylinder.Transform(rotationMatrix)
+                SimplePhysical.Outputs("HubCylinder1") = cylinder
             End If
 
 
@@ -193,9 +193,9 @@ Public Class EFS2BThruFeedSingleG : Inherits EquipmentAssemblyDefinition : Imple
                 symbolGeometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4)
 
 
-                Dim box As Geometry3d = symbolGeometryHelper.CreateCylinder(OccurrenceConnection, DimBoltDia.Value / 2, DimMThk.Value)
-                box.Transform(rotationMatrix)
-                SimplePhysical.Outputs("Bolt1") = box
+                Dim cylinder As Geometry3d = symbolGeometryHelper.CreateCylinder(OccurrenceConnection, DimBoltDia.Value / 2, DimMThk.Value)
+                cylinder.Transform(rotationMatrix)
+                SimplePhysical.Outputs("Bolt1") = cylinder
             End If
 
             If DimMThk.Value > 0 Then
@@ -206,10 +206,10 @@ Public Class EFS2BThruFeedSingleG : Inherits EquipmentAssemblyDefinition : Imple
                 symbolGeometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4)
 
 
-                Dim box As Geometry3d = symbolGeometryHelper.CreateCylinder(OccurrenceConnection, DimBoltDia.Value / 2, DimMThk.Value)
-                box.Transform(rotationMatrix)
+                Dim cylinder As Geometry3d = symbolGeometryHelper.CreateCylinder(OccurrenceConnection, DimBoltDia.Value / 2, DimMThk.Value)
+                cylinder.Transform(rotationMatrix)
 
-                SimplePhysical.Outputs("Bolt2") = box
+                SimplePhysical.Outputs("Bolt2") = cylinder
             End If
 
             ' The condition holds exactly when DimHubH > 0. The plate half-width is (DimSW/2 +
@@ -326,9 +326,9 @@ Public Class EFS2BThruFeedSingleG : Inherits EquipmentAssemblyDefinition : Imple
                 symbolGeometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4)
 
 
-                Dim box As Geometry3d = symbolGeometryHelper.CreateCylinder(OccurrenceConnection, (DimLen.Value * 0.2) / 2, DimSThk.Value * 0.5)
-                box.Transform(rotationMatrix)
-                SimplePhysical.Outputs("SurfaceCylinder1") = box
+                Dim cylinder As Geometry3d = symbolGeometryHelper.CreateCylinder(OccurrenceConnection, (DimLen.Value * 0.2) / 2, DimSThk.Value * 0.5)
+                cylinder.Transform(rotationMatrix)
+                SimplePhysical.Outputs("SurfaceCylinder1") = cylinder
             End If
 
             If DimSThk.Value * 0.5 > 0 Then
@@ -339,9 +339,9 @@ Public Class EFS2BThruFeedSingleG : Inherits EquipmentAssemblyDefinition : Imple
                 symbolGeometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4)
 
 
-                Dim box As Geometry3d = symbolGeometryHelper.CreateCylinder(OccurrenceConnection, (DimLen.Value * 0.2) / 2, DimSThk.Value * 0.5)
-                box.Transform(rotationMatrix)
-                SimplePhysical.Outputs("SurfaceCylinder2") = box
+                Dim cylinder As Geometry3d = symbolGeometryHelper.CreateCylinder(OccurrenceConnection, (DimLen.Value * 0.2) / 2, DimSThk.Value * 0.5)
+                cylinder.Transform(rotationMatrix)
+                SimplePhysical.Outputs("SurfaceCylinder2") = cylinder
             End If
 
         Catch ex As System.Exception

@@ -168,40 +168,40 @@ Public Class EFSESDeadEndSingleG : Inherits Ingr.SP3D.Equipment.Middle.Services.
         Dim SinX As Double = Math.Sin(eulerAngles.X / 2)
         Dim CosX As Double = Math.Cos(eulerAngles.X / 2)
 
-        Dim _w = CosY * CosZ
-        Dim _x = SinY * SinZ
-        Dim _y = SinX * _w - CosX * _x
-        Dim _z = CosX * SinY * CosZ + SinX * CosY * SinZ
-        Dim _y2 = CosX * CosY * SinZ - SinX * SinY * CosZ
-        Dim _w2 = CosX * _w + SinX * _x
+        Dim CosYCosZ = CosY * CosZ
+        Dim SinYSinZ = SinY * SinZ
+        Dim x = SinX * CosYCosZ - CosX * SinYSinZ
+        Dim y = CosX * SinY * CosZ + SinX * CosY * SinZ
+        Dim z = CosX * CosY * SinZ - SinX * SinY * CosZ
+        Dim w = CosX * CosYCosZ + SinX * SinYSinZ
 
         ' Indices 0 to 10 hold the rotation, 12 to 14 the translation, and 15 is set to 1. For
-        ' example, angles (0, π, 0) give _z = 1 and every other term 0, so indices 0, 5 and 10
+        ' example, angles (0, π, 0) give y = 1 and every other term 0, so indices 0, 5 and 10
         ' become -1, 1 and -1: a half turn about Y that reverses X and Z. Angles (0, π/2, 0)
         ' give indices 0 to 2 as (0, 0, -1) and 8 to 10 as (1, 0, 0). With -π/2 the signs flip
         ' to (0, 0, 1) and (-1, 0, 0).
-        Dim simplexForm As New Matrix4X4()
-        simplexForm.SetIndexValue(0, _w2 * _w2 + _y * _y - _z * _z - _y2 * _y2)
-        simplexForm.SetIndexValue(1, 2 * _y * _z + 2 * _w2 * _y2)
-        simplexForm.SetIndexValue(2, 2 * _y * _y2 - 2 * _w2 * _z)
-        simplexForm.SetIndexValue(3, 0)
+        Dim matrix As New Matrix4X4()
+        matrix.SetIndexValue(0, w * w + x * x - y * y - z * z)
+        matrix.SetIndexValue(1, 2 * x * y + 2 * w * z)
+        matrix.SetIndexValue(2, 2 * x * z - 2 * w * y)
+        matrix.SetIndexValue(3, 0)
 
-        simplexForm.SetIndexValue(4, 2 * _y * _z - 2 * _w2 * _y2)
-        simplexForm.SetIndexValue(5, _w2 * _w2 - _y * _y + _z * _z - _y2 * _y2)
-        simplexForm.SetIndexValue(6, 2 * _z * _y2 + 2 * _w2 * _y)
-        simplexForm.SetIndexValue(7, 0)
+        matrix.SetIndexValue(4, 2 * x * y - 2 * w * z)
+        matrix.SetIndexValue(5, w * w - x * x + y * y - z * z)
+        matrix.SetIndexValue(6, 2 * y * z + 2 * w * x)
+        matrix.SetIndexValue(7, 0)
 
-        simplexForm.SetIndexValue(8, 2 * _y * _y2 + 2 * _w2 * _z)
-        simplexForm.SetIndexValue(9, 2 * _z * _y2 - 2 * _w2 * _y)
-        simplexForm.SetIndexValue(10, _w2 * _w2 - _y * _y - _z * _z + _y2 * _y2)
-        simplexForm.SetIndexValue(11, 0)
+        matrix.SetIndexValue(8, 2 * x * z + 2 * w * y)
+        matrix.SetIndexValue(9, 2 * y * z - 2 * w * x)
+        matrix.SetIndexValue(10, w * w - x * x - y * y + z * z)
+        matrix.SetIndexValue(11, 0)
 
-        simplexForm.SetIndexValue(12, translation.X)
-        simplexForm.SetIndexValue(13, translation.Y)
-        simplexForm.SetIndexValue(14, translation.Z)
-        simplexForm.SetIndexValue(15, 1)
+        matrix.SetIndexValue(12, translation.X)
+        matrix.SetIndexValue(13, translation.Y)
+        matrix.SetIndexValue(14, translation.Z)
+        matrix.SetIndexValue(15, 1)
 
-        Return simplexForm
+        Return matrix
     End Function
 
     Protected Overrides Sub ConstructOutputs()

@@ -143,7 +143,7 @@ Imports Ingr.SP3D.Common.Middle.Services
     ''' <summary>
     ''' Builds a rotation from Euler angles by way of half-angle quaternion terms, taking Y first,
     ''' then Z, then X, and puts the translation in entries 12 to 14. For (0, PI, 0): sa = 1, ca =
-    ''' 0, sb = sc = 0, cb = cc = 1, giving yw = 1 and ww = xz = zw = 0. Entries 0, 5 and 10 come
+    ''' 0, sb = sc = 0, cb = cc = 1, giving y = 1 and w = x = z = 0. Entries 0, 5 and 10 come
     ''' out as -1, 1 and -1, a half turn about Y that flips X and Z. The result is returned as
     ''' Object, so callers depend on the implicit conversion to Matrix4X4.
     ''' </summary>
@@ -154,26 +154,26 @@ Imports Ingr.SP3D.Common.Middle.Services
         Dim cb As Double = Math.Cos(eulerAngles.Z / 2)
         Dim sc As Double = Math.Sin(eulerAngles.X / 2)
         Dim cc As Double = Math.Cos(eulerAngles.X / 2)
-        Dim xx As Double = ca * cb
-        Dim xy As Double = sa * sb
-        Dim xz As Double = sc * xx - cc * xy
-        Dim yw As Double = cc * sa * cb + sc * ca * sb
-        Dim zw As Double = cc * ca * sb - sc * sa * cb
-        Dim ww As Double = cc * xx + sc * xy
+        Dim cacb As Double = ca * cb
+        Dim sasb As Double = sa * sb
+        Dim x As Double = sc * cacb - cc * sasb
+        Dim y As Double = cc * sa * cb + sc * ca * sb
+        Dim z As Double = cc * ca * sb - sc * sa * cb
+        Dim w As Double = cc * cacb + sc * sasb
         Dim matrix As New Matrix4X4()
         ' Entries 3, 7 and 11 stay zero and entry 15 stays one, so the matrix is always affine
         ' with no perspective part.
-        matrix.SetIndexValue(0, ww * ww + xz * xz - yw * yw - zw * zw)
-        matrix.SetIndexValue(1, 2 * xz * yw + 2 * ww * zw)
-        matrix.SetIndexValue(2, 2 * xz * zw - 2 * ww * yw)
+        matrix.SetIndexValue(0, w * w + x * x - y * y - z * z)
+        matrix.SetIndexValue(1, 2 * x * y + 2 * w * z)
+        matrix.SetIndexValue(2, 2 * x * z - 2 * w * y)
         matrix.SetIndexValue(3, 0)
-        matrix.SetIndexValue(4, 2 * xz * yw - 2 * ww * zw)
-        matrix.SetIndexValue(5, ww * ww - xz * xz + yw * yw - zw * zw)
-        matrix.SetIndexValue(6, 2 * yw * zw + 2 * ww * xz)
+        matrix.SetIndexValue(4, 2 * x * y - 2 * w * z)
+        matrix.SetIndexValue(5, w * w - x * x + y * y - z * z)
+        matrix.SetIndexValue(6, 2 * y * z + 2 * w * x)
         matrix.SetIndexValue(7, 0)
-        matrix.SetIndexValue(8, 2 * xz * zw + 2 * ww * yw)
-        matrix.SetIndexValue(9, 2 * yw * zw - 2 * ww * xz)
-        matrix.SetIndexValue(10, ww * ww - xz * xz - yw * yw + zw * zw)
+        matrix.SetIndexValue(8, 2 * x * z + 2 * w * y)
+        matrix.SetIndexValue(9, 2 * y * z - 2 * w * x)
+        matrix.SetIndexValue(10, w * w - x * x - y * y + z * z)
         matrix.SetIndexValue(11, 0)
         matrix.SetIndexValue(12, translation.X)
         matrix.SetIndexValue(13, translation.Y)
@@ -542,9 +542,9 @@ Imports Ingr.SP3D.Common.Middle.Services
         ' Composing with the equipment matrix turns the symbol-frame placement into model
         ' coordinates, so the port follows the occurrence when it is moved or rotated. The port
         ' faces along the X axis of the result.
-        Dim localMatrix As Matrix4X4 = _equipment.Matrix * GetTransformationMatrix(translation, eulerAngles)
-        cableport.Location = localMatrix.Origin
-        cableport.NormalVector = localMatrix.XAxis
+        Dim portMatrix As Matrix4X4 = _equipment.Matrix * GetTransformationMatrix(translation, eulerAngles)
+        cableport.Location = portMatrix.Origin
+        cableport.NormalVector = portMatrix.XAxis
     End Sub
 #End Region
 
@@ -568,9 +568,9 @@ Imports Ingr.SP3D.Common.Middle.Services
         translation = New Vector(-DimHubDist.Value, 0, (-DimLen.Value - (2 * DimHubH.Value)) / 2)
         eulerAngles = New Vector(0, Math.PI / 2, 0)
 
-        Dim localMatrix As Matrix4X4 = _equipment.Matrix * GetTransformationMatrix(translation, eulerAngles)
-        cableport.Location = localMatrix.Origin
-        cableport.NormalVector = localMatrix.XAxis
+        Dim portMatrix As Matrix4X4 = _equipment.Matrix * GetTransformationMatrix(translation, eulerAngles)
+        cableport.Location = portMatrix.Origin
+        cableport.NormalVector = portMatrix.XAxis
     End Sub
 #End Region
 
