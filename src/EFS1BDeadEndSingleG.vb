@@ -504,7 +504,7 @@ Public Class EFS1BDeadEndSingleG
     Dim Location As Position = New Position(0, 0, 0)
     ' The datum is created at the origin and then placed by EvaluateDatumPoint1, the same
     ' routine used on later evaluations.
-    Dim CreatedGenericShape As GenericShape = CType(CreateDatumShape("DatumPoint1", CType(256, Ingr.SP3D.Common.Middle.AspectID), CType(0, Ingr.SP3D.Equipment.Middle.Services.AxisDirection), Location, False), GenericShape)
+    Dim CreatedGenericShape As GenericShape = CreateDatumShape("DatumPoint1", CType(256, Ingr.SP3D.Common.Middle.AspectID), CType(0, Ingr.SP3D.Equipment.Middle.Services.AxisDirection), Location, False)
     Dim businessObject As BusinessObject = CreatedGenericShape
     EvaluateDatumPoint1(businessObject)
     Return businessObject
