@@ -892,7 +892,7 @@ Public Class EDSXCS_TF_SG
     ''' <param name="BusinessObject">Input BusinessObject (Port Member)</param>
     ''' <remarks>
     ''' During Evaluate Stage this method is called for all non user modified 
-    ''' outputs to update Port information of the Equipment (MAINT ALG-CTL-00279)
+    ''' outputs to update Port information of the Equipment
     ''' </remarks>
     Private Sub EvaluateCablePort1(ByVal businessObject As BusinessObject)
         ' The conversion needs a CablePort; any other business object fails here with an
@@ -956,7 +956,7 @@ Public Class EDSXCS_TF_SG
     ''' <param name="BusinessObject">Input BusinessObject (Port Member)</param>
     ''' <remarks>
     ''' During Evaluate Stage this method is called for all non user modified 
-    ''' outputs to update Port information of the Equipment (MAINT ALG-CTL-00279)
+    ''' outputs to update Port information of the Equipment
     ''' </remarks>
     Private Sub EvaluateCablePort2(ByVal businessObject As BusinessObject)
         Dim cableNozzle As CablePort = businessObject
@@ -1014,7 +1014,7 @@ Public Class EDSXCS_TF_SG
     ''' <param name="BusinessObject">Input BusinessObject (GenericShape)</param>
     ''' <remarks>
     ''' During Evaluate Stage this method is called for all non user modified 
-    ''' outputs to update Datum Point Shape information of the Equipment (MAINT ALG-CTL-00279)
+    ''' outputs to update Datum Point Shape information of the Equipment
     ''' </remarks>
     Private Sub EvaluateDatumPoint1(ByVal businessObject As BusinessObject)
         Dim genericShap As GenericShape = businessObject
