@@ -62,25 +62,25 @@ Public Class ENRDeadEndSingleG
         Dim qtemp As Double = (X * w * p + Y * z * q)
         Dim ptemp As Double = (X * z * q - Y * w * p)
         Dim rtemp As Double = (X * part1 + Y * part2)
-        Dim tp4_x_matrix = New Matrix4X4()
-        tp4_x_matrix.SetIndexValue(15, 1)
-        tp4_x_matrix.SetIndexValue(14, translation.Z)
-        tp4_x_matrix.SetIndexValue(13, translation.Y)
-        tp4_x_matrix.SetIndexValue(12, translation.X)
-        tp4_x_matrix.SetIndexValue(11, 0)
-        tp4_x_matrix.SetIndexValue(10, (rtemp * rtemp - stemp * stemp - qtemp * qtemp + ptemp * ptemp))
-        tp4_x_matrix.SetIndexValue(9, (2 * qtemp * ptemp - 2 * rtemp * stemp))
-        tp4_x_matrix.SetIndexValue(8, (2 * stemp * ptemp + 2 * rtemp * qtemp))
-        tp4_x_matrix.SetIndexValue(7, 0)
-        tp4_x_matrix.SetIndexValue(6, (2 * qtemp * ptemp + 2 * rtemp * stemp))
-        tp4_x_matrix.SetIndexValue(5, (rtemp * rtemp - stemp * stemp + qtemp * qtemp - ptemp * ptemp))
-        tp4_x_matrix.SetIndexValue(4, (2 * stemp * qtemp - 2 * rtemp * ptemp))
-        tp4_x_matrix.SetIndexValue(3, 0)
-        tp4_x_matrix.SetIndexValue(2, (2 * stemp * ptemp - 2 * rtemp * qtemp))
-        tp4_x_matrix.SetIndexValue(1, (2 * stemp * qtemp + 2 * rtemp * ptemp))
-        tp4_x_matrix.SetIndexValue(0, (rtemp * rtemp + stemp * stemp - qtemp * qtemp - ptemp * ptemp))
+        Dim transformationMatrix = New Matrix4X4()
+        transformationMatrix.SetIndexValue(15, 1)
+        transformationMatrix.SetIndexValue(14, translation.Z)
+        transformationMatrix.SetIndexValue(13, translation.Y)
+        transformationMatrix.SetIndexValue(12, translation.X)
+        transformationMatrix.SetIndexValue(11, 0)
+        transformationMatrix.SetIndexValue(10, (rtemp * rtemp - stemp * stemp - qtemp * qtemp + ptemp * ptemp))
+        transformationMatrix.SetIndexValue(9, (2 * qtemp * ptemp - 2 * rtemp * stemp))
+        transformationMatrix.SetIndexValue(8, (2 * stemp * ptemp + 2 * rtemp * qtemp))
+        transformationMatrix.SetIndexValue(7, 0)
+        transformationMatrix.SetIndexValue(6, (2 * qtemp * ptemp + 2 * rtemp * stemp))
+        transformationMatrix.SetIndexValue(5, (rtemp * rtemp - stemp * stemp + qtemp * qtemp - ptemp * ptemp))
+        transformationMatrix.SetIndexValue(4, (2 * stemp * qtemp - 2 * rtemp * ptemp))
+        transformationMatrix.SetIndexValue(3, 0)
+        transformationMatrix.SetIndexValue(2, (2 * stemp * ptemp - 2 * rtemp * qtemp))
+        transformationMatrix.SetIndexValue(1, (2 * stemp * qtemp + 2 * rtemp * ptemp))
+        transformationMatrix.SetIndexValue(0, (rtemp * rtemp + stemp * stemp - qtemp * qtemp - ptemp * ptemp))
 
-        Return tp4_x_matrix
+        Return transformationMatrix
     End Function
 #Region "Output_Construction"
     Protected Overrides Sub ConstructOutputs()
@@ -537,9 +537,9 @@ Public Class ENRDeadEndSingleG
     Private Sub EvaluateCablePort1(ByVal outputObject As BusinessObject)
 
         'The port should be intialized.
-        Dim cblpoint As CablePort = CType(outputObject, CablePort)
+        Dim cblport As CablePort = CType(outputObject, CablePort)
 
-        cblpoint.PortConstraint.PortPlacementType = CType(9, PortPlacementType)
+        cblport.PortConstraint.PortPlacementType = CType(9, PortPlacementType)
         Dim LocalOrigin As Vector
         ' This must match the hub ("Filter") placement: the same Y offset and the same π/2 turn
         ' about Y, but pushed a further (TH-H)/2. The z value reduces to -TH/2, for example
@@ -556,10 +556,10 @@ Public Class ENRDeadEndSingleG
         ' moves or rotates.
         RepositionMatrix = _equipment.Matrix * RepositionMatrix
 
-        cblpoint.Location = RepositionMatrix.Origin
+        cblport.Location = RepositionMatrix.Origin
         ' The normal is taken from the composed matrix, so it also turns with the equipment. For
         ' the π/2 Y rotation, indices 0 to 2 of the local matrix are (0, 0, -1).
-        cblpoint.NormalVector = RepositionMatrix.XAxis
+        cblport.NormalVector = RepositionMatrix.XAxis
 
     End Sub
 

@@ -702,13 +702,13 @@ Imports Ingr.SP3D.Equipment.Middle.Services
     ''' </summary>
     Private Function CreateDatumPoint1() As BusinessObject
         Dim position As New Position(0, 0, 0)
-        Dim geneircShape As GenericShape = CreateDatumShape("DatumPoint1",
+        Dim genericShape As GenericShape = CreateDatumShape("DatumPoint1",
                                                             CType(256, AspectID),
                                                             CType(0, AxisDirection),
                                                             position,
                                                             False)
-        EvaluateDatumPoint1(geneircShape)
-        Return geneircShape
+        EvaluateDatumPoint1(genericShape)
+        Return genericShape
     End Function
 
     ''' <summary>

@@ -716,9 +716,9 @@ Public Class ENRVDeadEndTwoG : Inherits EquipmentAssemblyDefinition
     End Function
 
     Private Sub EvaluateCablePort1(ByVal businessObject As BusinessObject)
-        Dim oCabelPort1 As CablePort = DirectCast(businessObject, CablePort)
+        Dim oCablePort1 As CablePort = DirectCast(businessObject, CablePort)
         'Transform the relative location to the position in the catalog coordinate system
-        oCabelPort1.PortConstraint.PortPlacementType = PortPlacementType.CSTypeRefCornerAtCSCorner
+        oCablePort1.PortConstraint.PortPlacementType = PortPlacementType.CSTypeRefCornerAtCSCorner
         ' This offset and the rotation below repeat the Hub cylinder's placement, with z moved
         ' a further (HB - H)·1.04, the hub length. The port therefore lands one hub length
         ' past the hub's start point. With defaults z = -0.06469 - 0.02064 ≈ -0.08533. Keep it
@@ -731,10 +731,10 @@ Public Class ENRVDeadEndTwoG : Inherits EquipmentAssemblyDefinition
         ' from the equipment's matrix combined with the local transform. Its location is
         ' therefore recomputed each time this routine runs.
         Dim portTransform As Matrix4X4 = _equipment.Matrix * CType(GetTransformationMatrix(initialOffset, initialOrientation), Matrix4X4)
-        oCabelPort1.Location = portTransform.Origin
+        oCablePort1.Location = portTransform.Origin
         ' The normal is taken from the transform's X axis, so changing the rotation above
         ' turns the port direction.
-        oCabelPort1.NormalVector = portTransform.XAxis
+        oCablePort1.NormalVector = portTransform.XAxis
     End Sub
 
     ' INSERT your code for output 4(Datum Point 1)
