@@ -902,15 +902,15 @@ Public Class EIDF_AB
         Return obusinessobject
     End Function
     Private Sub EvaluateCablePort2(businessObject As BusinessObject)
-        Dim piOCablePort1 As CablePort = CType(businessObject, CablePort)
-        DirectCast(piOCablePort1, GenericPort).PortConstraint.PortPlacementType = PortPlacementType.Detailed_Offset
+        Dim piOCablePort2 As CablePort = CType(businessObject, CablePort)
+        DirectCast(piOCablePort2, GenericPort).PortConstraint.PortPlacementType = PortPlacementType.Detailed_Offset
         ' CablePort2 sits at z = −E/2, the other end of the conduit length computed in
         ' ConstructOutputs. With the default E this is −0.186309.
-        Dim oTranslationFO1 As Vector = New Vector(-DimF.Value, 0, -DimE.Value / 2)
-        Dim oRotationFO1 As Vector = New Vector(0.0, Math.PI / 2, 0.0)
-        Dim oCPBodyMatrix As Matrix4X4 = _equipment.Matrix * GetTransformationMatrix(oTranslationFO1, oRotationFO1)
-        DirectCast(piOCablePort1, DistributionPort).Location = oCPBodyMatrix.Origin
-        DirectCast(piOCablePort1, DistributionPort).NormalVector = oCPBodyMatrix.XAxis
+        Dim oTranslationFO2 As Vector = New Vector(-DimF.Value, 0, -DimE.Value / 2)
+        Dim oRotationFO2 As Vector = New Vector(0.0, Math.PI / 2, 0.0)
+        Dim oCPBodyMatrix As Matrix4X4 = _equipment.Matrix * GetTransformationMatrix(oTranslationFO2, oRotationFO2)
+        DirectCast(piOCablePort2, DistributionPort).Location = oCPBodyMatrix.Origin
+        DirectCast(piOCablePort2, DistributionPort).NormalVector = oCPBodyMatrix.XAxis
     End Sub
     'Creating a DatumPoint1 Shape. The transformation matrix for the created shape is also defined here.
     Private Function CreateDatumPoint1() As BusinessObject

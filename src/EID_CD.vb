@@ -1113,10 +1113,10 @@ Public Class EID_CD
         connectionRotation2(1) = PI / 2
         connectionRotation2(2) = 0.0
 
-        Dim translate1 As New Vector(connectionTranslation2(0), connectionTranslation2(1), connectionTranslation2(2))
-        Dim rotation1 As New Vector(connectionRotation2(0), connectionRotation2(1), connectionRotation2(2))
+        Dim translate2 As New Vector(connectionTranslation2(0), connectionTranslation2(1), connectionTranslation2(2))
+        Dim rotation2 As New Vector(connectionRotation2(0), connectionRotation2(1), connectionRotation2(2))
         Dim connectionMatrix As Matrix4X4
-        connectionMatrix = _equipment.Matrix * DirectCast(GetTransformationMatrix(translate1, rotation1), Matrix4X4)
+        connectionMatrix = _equipment.Matrix * DirectCast(GetTransformationMatrix(translate2, rotation2), Matrix4X4)
         DirectCast(port, DistributionPort).Location = connectionMatrix.Origin
         DirectCast(port, DistributionPort).NormalVector = connectionMatrix.XAxis
 

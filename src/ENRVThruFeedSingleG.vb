@@ -662,14 +662,14 @@ Public Class ENRVThruFeedSingleG
 
         ' Port 2 uses the same offsets with Z negated, at the top end of the hub. The rotation
         ' is identical, so both normals share one direction.
-        Dim Port1TranslationVector As New Vector(0, -DimENR_HU.Value / 2, DimENR_H.Value / 2 + ((DimENR_HB.Value - DimENR_H.Value) * 1.04))
-        Dim Port1RotationVector As New Vector(0, 1.5707963267948966, 0)
-        Dim Port1Matrix As Matrix4X4
-        Port1Matrix = _equipment.Matrix * CType(GetTransformationMatrix(Port1TranslationVector, Port1RotationVector), Matrix4X4)
+        Dim Port2TranslationVector As New Vector(0, -DimENR_HU.Value / 2, DimENR_H.Value / 2 + ((DimENR_HB.Value - DimENR_H.Value) * 1.04))
+        Dim Port2RotationVector As New Vector(0, 1.5707963267948966, 0)
+        Dim Port2Matrix As Matrix4X4
+        Port2Matrix = _equipment.Matrix * CType(GetTransformationMatrix(Port2TranslationVector, Port2RotationVector), Matrix4X4)
 
 
-        CablePort.Location = Port1Matrix.Origin
-        CablePort.NormalVector = Port1Matrix.XAxis
+        CablePort.Location = Port2Matrix.Origin
+        CablePort.NormalVector = Port2Matrix.XAxis
 
     End Sub
     Private Function CreateDatumPoint1() As BusinessObject
