@@ -252,7 +252,7 @@ Public Class EIDF_AB
                 ' The placement comes only from the explicit Transform call below. The helper's
                 ' active matrix is reset rather than set to that placement.
                 oSymbolHelper.SetActiveMatrix(New Matrix4X4)
-                Dim axis As ICurve
+                Dim profile As ICurve
                 Dim vectors As Collection(Of Position)
 
                 vectors = New Collection(Of Position)
@@ -266,11 +266,11 @@ Public Class EIDF_AB
                 ' The fifth point repeats the first to close the rectangle.
                 vectors.Add(New Position(0, (DimC.Value * 0.8) / -2, (DimE.Value * 0.85) / -2, False))
 
-                axis = New LineString3d(vectors)
-                Dim depth As Vector = New Vector(1.0, 0.0, 0.0)
+                profile = New LineString3d(vectors)
+                Dim direction As Vector = New Vector(1.0, 0.0, 0.0)
                 ' Depth 0.45A, the π turn and the −0.15A offset place this box from −0.15A to
                 ' −0.6A.
-                oGeometry = New Projection3d(axis, depth, 0.45 * DimA.Value, True)
+                oGeometry = New Projection3d(profile, direction, 0.45 * DimA.Value, True)
                 oGeometry.Transform(oTransformationMatrix1)
 
                 SimplePhysical.Outputs("BodyBox1") = oGeometry
@@ -284,7 +284,7 @@ Public Class EIDF_AB
                 oTransformationMatrix1 = GetTransformationMatrix(oTranslation, oRotation)
                 oTransformationMatrix1 = oParentMatrix * oTransformationMatrix1
                 oSymbolHelper.SetActiveMatrix(New Matrix4X4)
-                Dim axis As ICurve
+                Dim profile As ICurve
                 Dim vectors As Collection(Of Position)
 
                 vectors = New Collection(Of Position)
@@ -296,9 +296,9 @@ Public Class EIDF_AB
                 vectors.Add(New Position(0, (DimC.Value) / -2, (DimE.Value) / 2, False))
                 vectors.Add(New Position(0, (DimC.Value) / -2, (DimE.Value) / -2, False))
 
-                axis = New LineString3d(vectors)
-                Dim depth As Vector = New Vector(1.0, 0.0, 0.0)
-                oGeometry = New Projection3d(axis, depth, 0.15 * DimA.Value, True)
+                profile = New LineString3d(vectors)
+                Dim direction As Vector = New Vector(1.0, 0.0, 0.0)
+                oGeometry = New Projection3d(profile, direction, 0.15 * DimA.Value, True)
                 oGeometry.Transform(oTransformationMatrix1)
 
                 SimplePhysical.Outputs("BodyBox2") = oGeometry
@@ -312,7 +312,7 @@ Public Class EIDF_AB
                 oTransformationMatrix1 = GetTransformationMatrix(oTranslation, oRotation)
                 oTransformationMatrix1 = oParentMatrix * oTransformationMatrix1
                 oSymbolHelper.SetActiveMatrix(New Matrix4X4)
-                Dim axis As ICurve
+                Dim profile As ICurve
                 Dim vectors As Collection(Of Position)
 
                 vectors = New Collection(Of Position)
@@ -322,9 +322,9 @@ Public Class EIDF_AB
                 vectors.Add(New Position(0, (DimC.Value * 0.1) / -2, (DimE.Value * 0.2) / 2, False))
                 vectors.Add(New Position(0, (DimC.Value * 0.1) / -2, (DimE.Value * 0.2) / -2, False))
 
-                axis = New LineString3d(vectors)
-                Dim depth As Vector = New Vector(1.0, 0.0, 0.0)
-                oGeometry = New Projection3d(axis, depth, 0.2 * DimA.Value, True)
+                profile = New LineString3d(vectors)
+                Dim direction As Vector = New Vector(1.0, 0.0, 0.0)
+                oGeometry = New Projection3d(profile, direction, 0.2 * DimA.Value, True)
                 oGeometry.Transform(oTransformationMatrix1)
 
                 SimplePhysical.Outputs("BodyBox3") = oGeometry
@@ -338,7 +338,7 @@ Public Class EIDF_AB
                 oTransformationMatrix1 = GetTransformationMatrix(oTranslation, oRotation)
                 oTransformationMatrix1 = oParentMatrix * oTransformationMatrix1
                 oSymbolHelper.SetActiveMatrix(New Matrix4X4)
-                Dim axis As ICurve
+                Dim profile As ICurve
                 Dim vectors As Collection(Of Position)
 
                 vectors = New Collection(Of Position)
@@ -348,9 +348,9 @@ Public Class EIDF_AB
                 vectors.Add(New Position(0, (DimC.Value * 0.1) / -2, (DimE.Value * 0.2) / 2, False))
                 vectors.Add(New Position(0, (DimC.Value * 0.1) / -2, (DimE.Value * 0.2) / -2, False))
 
-                axis = New LineString3d(vectors)
-                Dim depth As Vector = New Vector(1.0, 0.0, 0.0)
-                oGeometry = New Projection3d(axis, depth, 0.2 * DimA.Value, True)
+                profile = New LineString3d(vectors)
+                Dim direction As Vector = New Vector(1.0, 0.0, 0.0)
+                oGeometry = New Projection3d(profile, direction, 0.2 * DimA.Value, True)
                 oGeometry.Transform(oTransformationMatrix1)
 
                 SimplePhysical.Outputs("BodyBox4") = oGeometry
@@ -447,7 +447,7 @@ Public Class EIDF_AB
                 oTransformationMatrix1 = Bolt_Bot_Left * oTransformationMatrix1
 
                 oSymbolHelper.SetActiveMatrix(New Matrix4X4)
-                Dim axis As ICurve
+                Dim profile As ICurve
                 Dim vectors As Collection(Of Position)
 
                 vectors = New Collection(Of Position)
@@ -459,9 +459,9 @@ Public Class EIDF_AB
                 vectors.Add(New Position(0, ((DimE.Value / 2 - DimD.Value / 2) * 2) / -2, (DimA.Value * 0.05) / 2, False))
                 vectors.Add(New Position(0, ((DimE.Value / 2 - DimD.Value / 2) * 2) / -2, (DimA.Value * 0.05) / -2, False))
 
-                axis = New LineString3d(vectors)
-                Dim depth As Vector = New Vector(1.0, 0.0, 0.0)
-                oGeometry = New Projection3d(axis, depth, DimD.Value * 0.2, True)
+                profile = New LineString3d(vectors)
+                Dim direction As Vector = New Vector(1.0, 0.0, 0.0)
+                oGeometry = New Projection3d(profile, direction, DimD.Value * 0.2, True)
                 oGeometry.Transform(oTransformationMatrix1)
 
                 SimplePhysical.Outputs("MountBox1") = oGeometry
@@ -509,7 +509,7 @@ Public Class EIDF_AB
                 oTransformationMatrix1 = Trap_Right * oTransformationMatrix1
 
                 oSymbolHelper.SetActiveMatrix(New Matrix4X4)
-                Dim axis As ICurve
+                Dim profile As ICurve
                 Dim vectors As Collection(Of Position)
 
                 vectors = New Collection(Of Position)
@@ -519,9 +519,9 @@ Public Class EIDF_AB
                 vectors.Add(New Position(0, ((DimE.Value / 2 - DimD.Value / 2) * 2) / -2, (DimA.Value * 0.05) / 2, False))
                 vectors.Add(New Position(0, ((DimE.Value / 2 - DimD.Value / 2) * 2) / -2, (DimA.Value * 0.05) / -2, False))
 
-                axis = New LineString3d(vectors)
-                Dim depth As Vector = New Vector(1.0, 0.0, 0.0)
-                oGeometry = New Projection3d(axis, depth, DimD.Value * 0.2, True)
+                profile = New LineString3d(vectors)
+                Dim direction As Vector = New Vector(1.0, 0.0, 0.0)
+                oGeometry = New Projection3d(profile, direction, DimD.Value * 0.2, True)
                 oGeometry.Transform(oTransformationMatrix1)
 
                 SimplePhysical.Outputs("MountBox2") = oGeometry
@@ -568,7 +568,7 @@ Public Class EIDF_AB
                 oTransformationMatrix1 = Bolt_Top_Right * oTransformationMatrix1
 
                 oSymbolHelper.SetActiveMatrix(New Matrix4X4)
-                Dim axis As ICurve
+                Dim profile As ICurve
                 Dim vectors As Collection(Of Position)
 
                 vectors = New Collection(Of Position)
@@ -578,9 +578,9 @@ Public Class EIDF_AB
                 vectors.Add(New Position(0, ((DimE.Value / 2 - DimD.Value / 2) * 2) / -2, (DimA.Value * 0.05) / 2, False))
                 vectors.Add(New Position(0, ((DimE.Value / 2 - DimD.Value / 2) * 2) / -2, (DimA.Value * 0.05) / -2, False))
 
-                axis = New LineString3d(vectors)
-                Dim depth As Vector = New Vector(1.0, 0.0, 0.0)
-                oGeometry = New Projection3d(axis, depth, DimD.Value * 0.2, True)
+                profile = New LineString3d(vectors)
+                Dim direction As Vector = New Vector(1.0, 0.0, 0.0)
+                oGeometry = New Projection3d(profile, direction, DimD.Value * 0.2, True)
                 oGeometry.Transform(oTransformationMatrix1)
 
                 SimplePhysical.Outputs("MountBox3") = oGeometry
@@ -626,7 +626,7 @@ Public Class EIDF_AB
                 oTransformationMatrix1 = Bolt_Bot_Right * oTransformationMatrix1
 
                 oSymbolHelper.SetActiveMatrix(New Matrix4X4)
-                Dim axis As ICurve
+                Dim profile As ICurve
                 Dim vectors As Collection(Of Position)
 
                 vectors = New Collection(Of Position)
@@ -636,9 +636,9 @@ Public Class EIDF_AB
                 vectors.Add(New Position(0, ((DimE.Value / 2 - DimD.Value / 2) * 2) / -2, (DimA.Value * 0.05) / 2, False))
                 vectors.Add(New Position(0, ((DimE.Value / 2 - DimD.Value / 2) * 2) / -2, (DimA.Value * 0.05) / -2, False))
 
-                axis = New LineString3d(vectors)
-                Dim depth As Vector = New Vector(1.0, 0.0, 0.0)
-                oGeometry = New Projection3d(axis, depth, DimD.Value * 0.2, True)
+                profile = New LineString3d(vectors)
+                Dim direction As Vector = New Vector(1.0, 0.0, 0.0)
+                oGeometry = New Projection3d(profile, direction, DimD.Value * 0.2, True)
                 oGeometry.Transform(oTransformationMatrix1)
 
                 SimplePhysical.Outputs("MountBox4") = oGeometry
@@ -673,7 +673,7 @@ Public Class EIDF_AB
                 oTransformationMatrix1 = Bolt_Switch * oTransformationMatrix1
 
                 oSymbolHelper.SetActiveMatrix(New Matrix4X4)
-                Dim axis As ICurve
+                Dim profile As ICurve
                 Dim vectors As Collection(Of Position)
 
                 vectors = New Collection(Of Position)
@@ -685,9 +685,9 @@ Public Class EIDF_AB
                 vectors.Add(New Position(0, (0.1 * DimA.Value) / -2, (DimConDia.Value / 2) / 2, False))
                 vectors.Add(New Position(0, (0.1 * DimA.Value) / -2, (DimConDia.Value / 2) / -2, False))
 
-                axis = New LineString3d(vectors)
-                Dim depth As Vector = New Vector(1.0, 0.0, 0.0)
-                oGeometry = New Projection3d(axis, depth, DimC.Value * 0.45, True)
+                profile = New LineString3d(vectors)
+                Dim direction As Vector = New Vector(1.0, 0.0, 0.0)
+                oGeometry = New Projection3d(profile, direction, DimC.Value * 0.45, True)
                 oGeometry.Transform(oTransformationMatrix1)
 
                 SimplePhysical.Outputs("SwitchBox1") = oGeometry

@@ -301,22 +301,22 @@ Public Class EJB_C
             Dim matPlatBox1BefMir As New Ingr.SP3D.Common.Middle.Matrix4X4
             Dim matPlatBox1AftMir As Ingr.SP3D.Common.Middle.Matrix4X4
 
-            Dim transVecLid, rotVecLid As Ingr.SP3D.Common.Middle.Vector
+            Dim transVec, rotVec As Ingr.SP3D.Common.Middle.Vector
             Dim m_oGeom3d As Ingr.SP3D.Common.Middle.Geometry3d
 
             'Initialize
-            transVecLid = New Ingr.SP3D.Common.Middle.Vector(-DimThk.Value, 0, 0)
-            rotVecLid = New Ingr.SP3D.Common.Middle.Vector(0, 0, 0)
+            transVec = New Ingr.SP3D.Common.Middle.Vector(-DimThk.Value, 0, 0)
+            rotVec = New Ingr.SP3D.Common.Middle.Vector(0, 0, 0)
             ' Zero angles give the identity rotation, so this matrix is a pure -Thk shift along X
             ' shared by every enclosure piece.
-            matEncBoxBefMirScWe = GetTransformationMatrix(transVecLid, rotVecLid)
+            matEncBoxBefMirScWe = GetTransformationMatrix(transVec, rotVec)
 
             'Enclosure Box Flag
             If (DimXX.Value * 0.1) > 0 Then
-                transVecLid = New Ingr.SP3D.Common.Middle.Vector(-DimXX.Value * 0.8, 0, 0)
-                rotVecLid = New Ingr.SP3D.Common.Middle.Vector(0, Math.PI, 0)
+                transVec = New Ingr.SP3D.Common.Middle.Vector(-DimXX.Value * 0.8, 0, 0)
+                rotVec = New Ingr.SP3D.Common.Middle.Vector(0, Math.PI, 0)
 
-                matEncBoxBefMir = GetTransformationMatrix(transVecLid, rotVecLid)
+                matEncBoxBefMir = GetTransformationMatrix(transVec, rotVec)
                 ' ScWe holds only a -Thk shift along X, and the operand order matters. The other
                 ' factor's half turn about Y negates X, so swapping the operands moves the box by
                 ' +Thk instead of -Thk.
@@ -341,10 +341,10 @@ Public Class EJB_C
 
             'Enclosure Box Flag
             If (DimXX.Value * 0.65) > 0 Then
-                transVecLid = New Ingr.SP3D.Common.Middle.Vector(-DimXX.Value * 0.05, 0, 0)
-                rotVecLid = New Ingr.SP3D.Common.Middle.Vector(0, Math.PI, 0)
+                transVec = New Ingr.SP3D.Common.Middle.Vector(-DimXX.Value * 0.05, 0, 0)
+                rotVec = New Ingr.SP3D.Common.Middle.Vector(0, Math.PI, 0)
 
-                matEncBoxAftMir = GetTransformationMatrix(transVecLid, rotVecLid)
+                matEncBoxAftMir = GetTransformationMatrix(transVec, rotVec)
                 matEncBoxAftMir = matEncBoxBefMirScWe * matEncBoxAftMir
 
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
@@ -365,10 +365,10 @@ Public Class EJB_C
 
             'Enclosure Box Flag
             If (DimXX.Value * 0.1) > 0 Then
-                transVecLid = New Ingr.SP3D.Common.Middle.Vector(-DimXX.Value * 0.7, 0, 0)
-                rotVecLid = New Ingr.SP3D.Common.Middle.Vector(0, Math.PI, 0)
+                transVec = New Ingr.SP3D.Common.Middle.Vector(-DimXX.Value * 0.7, 0, 0)
+                rotVec = New Ingr.SP3D.Common.Middle.Vector(0, Math.PI, 0)
 
-                matEncBoxAftMir = GetTransformationMatrix(transVecLid, rotVecLid)
+                matEncBoxAftMir = GetTransformationMatrix(transVec, rotVec)
                 matEncBoxAftMir = matEncBoxBefMirScWe * matEncBoxAftMir
 
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
@@ -392,10 +392,10 @@ Public Class EJB_C
             ' pieces then chain end to end. Box 2 runs from -0.05·XX over 0.65·XX to -0.7·XX, box
             ' 3 over 0.1·XX to -0.8·XX, and box 1 over 0.1·XX to -0.9·XX. The prism, 0.1·XX high,
             ' fills the last step to -XX. Changing one factor means adjusting its neighbours.
-            transVecLid = New Ingr.SP3D.Common.Middle.Vector(DimXX.Value * 0.1 - DimXX.Value, 0, 0)
-            rotVecLid = New Ingr.SP3D.Common.Middle.Vector(0, Math.PI, 0)
+            transVec = New Ingr.SP3D.Common.Middle.Vector(DimXX.Value * 0.1 - DimXX.Value, 0, 0)
+            rotVec = New Ingr.SP3D.Common.Middle.Vector(0, Math.PI, 0)
 
-            matEncBoxBefMir = GetTransformationMatrix(transVecLid, rotVecLid)
+            matEncBoxBefMir = GetTransformationMatrix(transVec, rotVec)
             matEncBoxBefMir = matEncBoxBefMirScWe * matEncBoxBefMir
 
             ' Resetting the active matrix before CreateTrapezoid keeps an earlier setting from
@@ -413,10 +413,10 @@ Public Class EJB_C
             SimplePhysical.Outputs("EnclosurePrism1") = m_oGeom3d
 
             'M1 Box Front Bolt
-            transVecLid = New Ingr.SP3D.Common.Middle.Vector(-0.5 * DimXX.Value * 0.1 - DimThk.Value, -0.5 * DimYY.Value, 0)
-            rotVecLid = New Ingr.SP3D.Common.Middle.Vector(0, 0, 0)
+            transVec = New Ingr.SP3D.Common.Middle.Vector(-0.5 * DimXX.Value * 0.1 - DimThk.Value, -0.5 * DimYY.Value, 0)
+            rotVec = New Ingr.SP3D.Common.Middle.Vector(0, 0, 0)
 
-            matM1BoxBefMir = GetTransformationMatrix(transVecLid, rotVecLid)
+            matM1BoxBefMir = GetTransformationMatrix(transVec, rotVec)
 
             'Bolt hole box
             If (DimAA.Value * 0.15) > 0 Then
@@ -424,12 +424,12 @@ Public Class EJB_C
                 ' ZZ - WW/2. With the defaults that is 0.28575 - 0.155575 = 0.130175. The same
                 ' expression recurs for M2, M3 and M4, so a change here must be repeated in all
                 ' four.
-                transVecLid = New Ingr.SP3D.Common.Middle.Vector(0, 0, DimZZ.Value * 0.5 + (DimWW.Value / 2.0 - DimZZ.Value / 2.0) - (DimWW.Value / 2.0 - DimZZ.Value / 2.0) * 2)
+                transVec = New Ingr.SP3D.Common.Middle.Vector(0, 0, DimZZ.Value * 0.5 + (DimWW.Value / 2.0 - DimZZ.Value / 2.0) - (DimWW.Value / 2.0 - DimZZ.Value / 2.0) * 2)
                 ' A quarter turn about Y turns the +X extrusion onto the Z axis, so the bolt hole
                 ' box and its strips are extruded along Z.
-                rotVecLid = New Ingr.SP3D.Common.Middle.Vector(0, 0.5 * Math.PI, 0)
+                rotVec = New Ingr.SP3D.Common.Middle.Vector(0, 0.5 * Math.PI, 0)
 
-                matM1BoxAftMir = GetTransformationMatrix(transVecLid, rotVecLid)
+                matM1BoxAftMir = GetTransformationMatrix(transVec, rotVec)
                 matM1BoxAftMir = matM1BoxBefMir * matM1BoxAftMir
 
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
@@ -453,10 +453,10 @@ Public Class EJB_C
                 ' The Y offset reduces to -BB·0.1/3, which puts this strip flush with one outer
                 ' face of the bolt hole box. The Z offset reduces to WW/2. With the defaults these
                 ' are -0.0127265 and 0.155575.
-                transVecLid = New Ingr.SP3D.Common.Middle.Vector(0, (DimBB.Value * 0.1 / 3.0) / 2.0 - (DimBB.Value * 0.1) / 2.0, DimZZ.Value * 0.5 + (DimWW.Value / 2.0 - DimZZ.Value / 2.0))
-                rotVecLid = New Ingr.SP3D.Common.Middle.Vector(0, 0.5 * Math.PI, 0)
+                transVec = New Ingr.SP3D.Common.Middle.Vector(0, (DimBB.Value * 0.1 / 3.0) / 2.0 - (DimBB.Value * 0.1) / 2.0, DimZZ.Value * 0.5 + (DimWW.Value / 2.0 - DimZZ.Value / 2.0))
+                rotVec = New Ingr.SP3D.Common.Middle.Vector(0, 0.5 * Math.PI, 0)
 
-                matM1BoxAftMir = GetTransformationMatrix(transVecLid, rotVecLid)
+                matM1BoxAftMir = GetTransformationMatrix(transVec, rotVec)
                 matM1BoxAftMir = matM1BoxBefMir * matM1BoxAftMir
 
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
@@ -480,10 +480,10 @@ Public Class EJB_C
             'Adding the plate.. Front Bolt...
             If ((DimWW.Value / 2.0 - DimZZ.Value / 2.0) * 2) > 0 Then
                 ' This mirrors the previous strip in Y, at +BB·0.1/3.
-                transVecLid = New Ingr.SP3D.Common.Middle.Vector(0, -(DimBB.Value * 0.1 / 3.0) / 2.0 + (DimBB.Value * 0.1) / 2.0, DimZZ.Value * 0.5 + (DimWW.Value / 2.0 - DimZZ.Value / 2.0))
-                rotVecLid = New Ingr.SP3D.Common.Middle.Vector(0, 0.5 * Math.PI, 0)
+                transVec = New Ingr.SP3D.Common.Middle.Vector(0, -(DimBB.Value * 0.1 / 3.0) / 2.0 + (DimBB.Value * 0.1) / 2.0, DimZZ.Value * 0.5 + (DimWW.Value / 2.0 - DimZZ.Value / 2.0))
+                rotVec = New Ingr.SP3D.Common.Middle.Vector(0, 0.5 * Math.PI, 0)
 
-                matM1BoxAftMir = GetTransformationMatrix(transVecLid, rotVecLid)
+                matM1BoxAftMir = GetTransformationMatrix(transVec, rotVec)
                 matM1BoxAftMir = matM1BoxBefMir * matM1BoxAftMir
 
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
@@ -501,17 +501,17 @@ Public Class EJB_C
             End If
 
             'Back Bolt...
-            transVecLid = New Ingr.SP3D.Common.Middle.Vector(-0.5 * DimXX.Value * 0.1 - DimThk.Value, 0.5 * DimYY.Value, 0)
-            rotVecLid = New Ingr.SP3D.Common.Middle.Vector(0, 0, 0)
+            transVec = New Ingr.SP3D.Common.Middle.Vector(-0.5 * DimXX.Value * 0.1 - DimThk.Value, 0.5 * DimYY.Value, 0)
+            rotVec = New Ingr.SP3D.Common.Middle.Vector(0, 0, 0)
 
-            matM2BoxBefMir = GetTransformationMatrix(transVecLid, rotVecLid)
+            matM2BoxBefMir = GetTransformationMatrix(transVec, rotVec)
 
             'Bolt hole box
             If (DimAA.Value * 0.15) > 0 Then
-                transVecLid = New Ingr.SP3D.Common.Middle.Vector(0, 0, DimZZ.Value * 0.5 + (DimWW.Value / 2.0 - DimZZ.Value / 2.0) - (DimWW.Value / 2.0 - DimZZ.Value / 2.0) * 2)
-                rotVecLid = New Ingr.SP3D.Common.Middle.Vector(0, 0.5 * Math.PI, 0)
+                transVec = New Ingr.SP3D.Common.Middle.Vector(0, 0, DimZZ.Value * 0.5 + (DimWW.Value / 2.0 - DimZZ.Value / 2.0) - (DimWW.Value / 2.0 - DimZZ.Value / 2.0) * 2)
+                rotVec = New Ingr.SP3D.Common.Middle.Vector(0, 0.5 * Math.PI, 0)
 
-                matM2BoxAftMir = GetTransformationMatrix(transVecLid, rotVecLid)
+                matM2BoxAftMir = GetTransformationMatrix(transVec, rotVec)
                 matM2BoxAftMir = matM2BoxBefMir * matM2BoxAftMir
 
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
@@ -530,10 +530,10 @@ Public Class EJB_C
 
             'Adding the plate..Back bolt...
             If ((DimWW.Value / 2.0 - DimZZ.Value / 2.0) * 2) > 0 Then
-                transVecLid = New Ingr.SP3D.Common.Middle.Vector(0, (DimBB.Value * 0.1 / 3.0) / 2.0 - (DimBB.Value * 0.1) / 2.0, DimZZ.Value * 0.5 + (DimWW.Value / 2.0 - DimZZ.Value / 2.0))
-                rotVecLid = New Ingr.SP3D.Common.Middle.Vector(0, 0.5 * Math.PI, 0)
+                transVec = New Ingr.SP3D.Common.Middle.Vector(0, (DimBB.Value * 0.1 / 3.0) / 2.0 - (DimBB.Value * 0.1) / 2.0, DimZZ.Value * 0.5 + (DimWW.Value / 2.0 - DimZZ.Value / 2.0))
+                rotVec = New Ingr.SP3D.Common.Middle.Vector(0, 0.5 * Math.PI, 0)
 
-                matM2BoxAftMir = GetTransformationMatrix(transVecLid, rotVecLid)
+                matM2BoxAftMir = GetTransformationMatrix(transVec, rotVec)
                 matM2BoxAftMir = matM2BoxBefMir * matM2BoxAftMir
 
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
@@ -552,10 +552,10 @@ Public Class EJB_C
 
             'Adding the plate.. Back bolt...
             If ((DimWW.Value / 2.0 - DimZZ.Value / 2.0) * 2) > 0 Then
-                transVecLid = New Ingr.SP3D.Common.Middle.Vector(0, -(DimBB.Value * 0.1 / 3.0) / 2.0 + (DimBB.Value * 0.1) / 2.0, DimZZ.Value * 0.5 + (DimWW.Value / 2.0 - DimZZ.Value / 2.0))
-                rotVecLid = New Ingr.SP3D.Common.Middle.Vector(0, 0.5 * Math.PI, 0)
+                transVec = New Ingr.SP3D.Common.Middle.Vector(0, -(DimBB.Value * 0.1 / 3.0) / 2.0 + (DimBB.Value * 0.1) / 2.0, DimZZ.Value * 0.5 + (DimWW.Value / 2.0 - DimZZ.Value / 2.0))
+                rotVec = New Ingr.SP3D.Common.Middle.Vector(0, 0.5 * Math.PI, 0)
 
-                matM2BoxAftMir = GetTransformationMatrix(transVecLid, rotVecLid)
+                matM2BoxAftMir = GetTransformationMatrix(transVec, rotVec)
                 matM2BoxAftMir = matM2BoxBefMir * matM2BoxAftMir
 
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
@@ -573,20 +573,20 @@ Public Class EJB_C
             End If
 
             'Front Bolt MR1
-            transVecLid = New Ingr.SP3D.Common.Middle.Vector(-0.5 * DimXX.Value * 0.1 - DimThk.Value, -0.5 * DimYY.Value, 0)
+            transVec = New Ingr.SP3D.Common.Middle.Vector(-0.5 * DimXX.Value * 0.1 - DimThk.Value, -0.5 * DimYY.Value, 0)
             ' This frame has the same offset as M1 plus a half turn about Y. The four frames
             ' differ only in the sign of the Y offset and in this turn. The part offsets below are
             ' therefore identical for all four brackets and must stay so.
-            rotVecLid = New Ingr.SP3D.Common.Middle.Vector(0, Math.PI, 0)
+            rotVec = New Ingr.SP3D.Common.Middle.Vector(0, Math.PI, 0)
 
-            matM3BoxBefMir = GetTransformationMatrix(transVecLid, rotVecLid)
+            matM3BoxBefMir = GetTransformationMatrix(transVec, rotVec)
 
             'Bolt hole box
             If (DimAA.Value * 0.15) > 0 Then
-                transVecLid = New Ingr.SP3D.Common.Middle.Vector(0, 0, DimZZ.Value * 0.5 + (DimWW.Value / 2.0 - DimZZ.Value / 2.0) - (DimWW.Value / 2.0 - DimZZ.Value / 2.0) * 2)
-                rotVecLid = New Ingr.SP3D.Common.Middle.Vector(0, 0.5 * Math.PI, 0)
+                transVec = New Ingr.SP3D.Common.Middle.Vector(0, 0, DimZZ.Value * 0.5 + (DimWW.Value / 2.0 - DimZZ.Value / 2.0) - (DimWW.Value / 2.0 - DimZZ.Value / 2.0) * 2)
+                rotVec = New Ingr.SP3D.Common.Middle.Vector(0, 0.5 * Math.PI, 0)
 
-                matM3BoxAftMir = GetTransformationMatrix(transVecLid, rotVecLid)
+                matM3BoxAftMir = GetTransformationMatrix(transVec, rotVec)
                 matM3BoxAftMir = matM3BoxBefMir * matM3BoxAftMir
 
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
@@ -605,10 +605,10 @@ Public Class EJB_C
 
             'Adding the plate.. Front Bolt MR1
             If ((DimWW.Value / 2.0 - DimZZ.Value / 2.0) * 2) > 0 Then
-                transVecLid = New Ingr.SP3D.Common.Middle.Vector(0, (DimBB.Value * 0.1 / 3.0) / 2.0 - (DimBB.Value * 0.1) / 2.0, DimZZ.Value * 0.5 + (DimWW.Value / 2.0 - DimZZ.Value / 2.0))
-                rotVecLid = New Ingr.SP3D.Common.Middle.Vector(0, 0.5 * Math.PI, 0)
+                transVec = New Ingr.SP3D.Common.Middle.Vector(0, (DimBB.Value * 0.1 / 3.0) / 2.0 - (DimBB.Value * 0.1) / 2.0, DimZZ.Value * 0.5 + (DimWW.Value / 2.0 - DimZZ.Value / 2.0))
+                rotVec = New Ingr.SP3D.Common.Middle.Vector(0, 0.5 * Math.PI, 0)
 
-                matM3BoxAftMir = GetTransformationMatrix(transVecLid, rotVecLid)
+                matM3BoxAftMir = GetTransformationMatrix(transVec, rotVec)
                 matM3BoxAftMir = matM3BoxBefMir * matM3BoxAftMir
 
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
@@ -627,10 +627,10 @@ Public Class EJB_C
 
             'Adding the plate.. Front Bolt MR1
             If ((DimWW.Value / 2.0 - DimZZ.Value / 2.0) * 2) > 0 Then
-                transVecLid = New Ingr.SP3D.Common.Middle.Vector(0, -(DimBB.Value * 0.1 / 3.0) / 2.0 + (DimBB.Value * 0.1) / 2.0, DimZZ.Value * 0.5 + (DimWW.Value / 2.0 - DimZZ.Value / 2.0))
-                rotVecLid = New Ingr.SP3D.Common.Middle.Vector(0, 0.5 * Math.PI, 0)
+                transVec = New Ingr.SP3D.Common.Middle.Vector(0, -(DimBB.Value * 0.1 / 3.0) / 2.0 + (DimBB.Value * 0.1) / 2.0, DimZZ.Value * 0.5 + (DimWW.Value / 2.0 - DimZZ.Value / 2.0))
+                rotVec = New Ingr.SP3D.Common.Middle.Vector(0, 0.5 * Math.PI, 0)
 
-                matM3BoxAftMir = GetTransformationMatrix(transVecLid, rotVecLid)
+                matM3BoxAftMir = GetTransformationMatrix(transVec, rotVec)
                 matM3BoxAftMir = matM3BoxBefMir * matM3BoxAftMir
 
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
@@ -648,17 +648,17 @@ Public Class EJB_C
             End If
 
             'Front Bolt MR2
-            transVecLid = New Ingr.SP3D.Common.Middle.Vector(-0.5 * DimXX.Value * 0.1 - DimThk.Value, 0.5 * DimYY.Value, 0)
-            rotVecLid = New Ingr.SP3D.Common.Middle.Vector(0, Math.PI, 0)
+            transVec = New Ingr.SP3D.Common.Middle.Vector(-0.5 * DimXX.Value * 0.1 - DimThk.Value, 0.5 * DimYY.Value, 0)
+            rotVec = New Ingr.SP3D.Common.Middle.Vector(0, Math.PI, 0)
 
-            matM4BoxBefMir = GetTransformationMatrix(transVecLid, rotVecLid)
+            matM4BoxBefMir = GetTransformationMatrix(transVec, rotVec)
 
             'Bolt hole box
             If (DimAA.Value * 0.15) > 0 Then
-                transVecLid = New Ingr.SP3D.Common.Middle.Vector(0, 0, DimZZ.Value * 0.5 + (DimWW.Value / 2.0 - DimZZ.Value / 2.0) - (DimWW.Value / 2.0 - DimZZ.Value / 2.0) * 2)
-                rotVecLid = New Ingr.SP3D.Common.Middle.Vector(0, 0.5 * Math.PI, 0)
+                transVec = New Ingr.SP3D.Common.Middle.Vector(0, 0, DimZZ.Value * 0.5 + (DimWW.Value / 2.0 - DimZZ.Value / 2.0) - (DimWW.Value / 2.0 - DimZZ.Value / 2.0) * 2)
+                rotVec = New Ingr.SP3D.Common.Middle.Vector(0, 0.5 * Math.PI, 0)
 
-                matM4BoxAftMir = GetTransformationMatrix(transVecLid, rotVecLid)
+                matM4BoxAftMir = GetTransformationMatrix(transVec, rotVec)
                 matM4BoxAftMir = matM4BoxBefMir * matM4BoxAftMir
 
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
@@ -677,10 +677,10 @@ Public Class EJB_C
 
             'Adding the plate.. Front Bolt MR2
             If ((DimWW.Value / 2.0 - DimZZ.Value / 2.0) * 2) > 0 Then
-                transVecLid = New Ingr.SP3D.Common.Middle.Vector(0, (DimBB.Value * 0.1 / 3.0) / 2.0 - (DimBB.Value * 0.1) / 2.0, DimZZ.Value * 0.5 + (DimWW.Value / 2.0 - DimZZ.Value / 2.0))
-                rotVecLid = New Ingr.SP3D.Common.Middle.Vector(0, 0.5 * Math.PI, 0)
+                transVec = New Ingr.SP3D.Common.Middle.Vector(0, (DimBB.Value * 0.1 / 3.0) / 2.0 - (DimBB.Value * 0.1) / 2.0, DimZZ.Value * 0.5 + (DimWW.Value / 2.0 - DimZZ.Value / 2.0))
+                rotVec = New Ingr.SP3D.Common.Middle.Vector(0, 0.5 * Math.PI, 0)
 
-                matM4BoxAftMir = GetTransformationMatrix(transVecLid, rotVecLid)
+                matM4BoxAftMir = GetTransformationMatrix(transVec, rotVec)
                 matM4BoxAftMir = matM4BoxBefMir * matM4BoxAftMir
 
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
@@ -699,10 +699,10 @@ Public Class EJB_C
 
             'Adding the plate.. Front Bolt MR2
             If ((DimWW.Value / 2.0 - DimZZ.Value / 2.0) * 2) > 0 Then
-                transVecLid = New Ingr.SP3D.Common.Middle.Vector(0, -(DimBB.Value * 0.1 / 3.0) / 2.0 + (DimBB.Value * 0.1) / 2.0, DimZZ.Value * 0.5 + (DimWW.Value / 2.0 - DimZZ.Value / 2.0))
-                rotVecLid = New Ingr.SP3D.Common.Middle.Vector(0, 0.5 * Math.PI, 0)
+                transVec = New Ingr.SP3D.Common.Middle.Vector(0, -(DimBB.Value * 0.1 / 3.0) / 2.0 + (DimBB.Value * 0.1) / 2.0, DimZZ.Value * 0.5 + (DimWW.Value / 2.0 - DimZZ.Value / 2.0))
+                rotVec = New Ingr.SP3D.Common.Middle.Vector(0, 0.5 * Math.PI, 0)
 
-                matM4BoxAftMir = GetTransformationMatrix(transVecLid, rotVecLid)
+                matM4BoxAftMir = GetTransformationMatrix(transVec, rotVec)
                 matM4BoxAftMir = matM4BoxBefMir * matM4BoxAftMir
 
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
@@ -720,11 +720,11 @@ Public Class EJB_C
             End If
 
             'Mounting plates
-            transVecLid = New Ingr.SP3D.Common.Middle.Vector(0, 0, 0)
-            rotVecLid = New Ingr.SP3D.Common.Middle.Vector(0, 0, 0)
+            transVec = New Ingr.SP3D.Common.Middle.Vector(0, 0, 0)
+            rotVec = New Ingr.SP3D.Common.Middle.Vector(0, 0, 0)
             ' Zero translation and zero angles give the identity, so each plate's final matrix
             ' equals its own offset matrix.
-            matPlatBox1BefMir = GetTransformationMatrix(transVecLid, rotVecLid)
+            matPlatBox1BefMir = GetTransformationMatrix(transVec, rotVec)
 
             ' Thk is the extrusion depth of all three plates. When it is zero or less, none of
             ' them is produced.
@@ -732,10 +732,10 @@ Public Class EJB_C
                 ' PlateBox1 is (W - W1) wide and centred at Y = W1/2, so it spans W1 - W/2 to W/2.
                 ' The two end strips below cover -W/2 to W1 - W/2. With the defaults it is
                 ' 0.193675 by 0.1778, centred at 0.0174625.
-                transVecLid = New Ingr.SP3D.Common.Middle.Vector(0, DimW1.Value * 0.5, 0)
-                rotVecLid = New Ingr.SP3D.Common.Middle.Vector(0, Math.PI, 0)
+                transVec = New Ingr.SP3D.Common.Middle.Vector(0, DimW1.Value * 0.5, 0)
+                rotVec = New Ingr.SP3D.Common.Middle.Vector(0, Math.PI, 0)
 
-                matPlatBox1AftMir = GetTransformationMatrix(transVecLid, rotVecLid)
+                matPlatBox1AftMir = GetTransformationMatrix(transVec, rotVec)
                 matPlatBox1AftMir = matPlatBox1BefMir * matPlatBox1AftMir
 
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
@@ -758,10 +758,10 @@ Public Class EJB_C
                 ' outer edge at L/2 and its inner edge at L1/2. A Y centre of W1/2 - W/2 with a
                 ' half width of W1/2 spans -W/2 to W1 - W/2. With the defaults the centre is
                 ' (-0.0968375, 0.07699375) and the size is 0.034925 by 0.0238125.
-                transVecLid = New Ingr.SP3D.Common.Middle.Vector(0, 0.5 * DimW1.Value - 0.5 * DimW.Value, -(DimL.Value - DimL1.Value) * 0.25 + 0.5 * DimL.Value)
-                rotVecLid = New Ingr.SP3D.Common.Middle.Vector(0, Math.PI, 0)
+                transVec = New Ingr.SP3D.Common.Middle.Vector(0, 0.5 * DimW1.Value - 0.5 * DimW.Value, -(DimL.Value - DimL1.Value) * 0.25 + 0.5 * DimL.Value)
+                rotVec = New Ingr.SP3D.Common.Middle.Vector(0, Math.PI, 0)
 
-                matPlatBox1AftMir = GetTransformationMatrix(transVecLid, rotVecLid)
+                matPlatBox1AftMir = GetTransformationMatrix(transVec, rotVec)
                 matPlatBox1AftMir = matPlatBox1BefMir * matPlatBox1AftMir
 
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
@@ -782,10 +782,10 @@ Public Class EJB_C
                 ' This is the same strip at -Z. A gap of L1 along Z remains between the two
                 ' strips. With PlateBox1 this leaves a W1 by L1 notch at one long edge of a W by L
                 ' plate.
-                transVecLid = New Ingr.SP3D.Common.Middle.Vector(0, 0.5 * DimW1.Value - 0.5 * DimW.Value, (DimL.Value - DimL1.Value) * 0.25 - 0.5 * DimL.Value)
-                rotVecLid = New Ingr.SP3D.Common.Middle.Vector(0, Math.PI, 0)
+                transVec = New Ingr.SP3D.Common.Middle.Vector(0, 0.5 * DimW1.Value - 0.5 * DimW.Value, (DimL.Value - DimL1.Value) * 0.25 - 0.5 * DimL.Value)
+                rotVec = New Ingr.SP3D.Common.Middle.Vector(0, Math.PI, 0)
 
-                matPlatBox1AftMir = GetTransformationMatrix(transVecLid, rotVecLid)
+                matPlatBox1AftMir = GetTransformationMatrix(transVec, rotVec)
                 matPlatBox1AftMir = matPlatBox1BefMir * matPlatBox1AftMir
 
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)

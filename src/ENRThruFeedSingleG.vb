@@ -409,12 +409,12 @@ Public Class ENRThruFeedSingleG : Inherits EquipmentAssemblyDefinition : Impleme
             End If
 
             'HG
-            Dim spin As Double = DimENR_HB.Value / 4 / 1.42 - DimENR_L.Value
-            Dim pitch As Double = 45 * Math.PI / 180
-            origin = New Vector(0, spin, (DimENR_A.Value / 1.2) / 2.83 - DimENR_H.Value / 2 - (DimENR_TH.Value - DimENR_H.Value) / 2)
-            ' The value named pitch goes into X, which GetTransformationMatrix reads as roll,
+            Dim originY As Double = DimENR_HB.Value / 4 / 1.42 - DimENR_L.Value
+            Dim roll As Double = 45 * Math.PI / 180
+            origin = New Vector(0, originY, (DimENR_A.Value / 1.2) / 2.83 - DimENR_H.Value / 2 - (DimENR_TH.Value - DimENR_H.Value) / 2)
+            ' The angle goes into X, which GetTransformationMatrix reads as roll,
             ' so this frame is turned 45 degrees about X.
-            eulerAngles = New Vector(pitch, 0, 0) '(x,y,z)
+            eulerAngles = New Vector(roll, 0, 0) '(x,y,z)
             matrixForBodyToSupport = CType(GetTransformationMatrix(origin, eulerAngles), Matrix4X4)
 
 
@@ -469,40 +469,40 @@ Public Class ENRThruFeedSingleG : Inherits EquipmentAssemblyDefinition : Impleme
             End If
 
 
-            spin = DimENR_HB.Value / 4 / 1.42 - DimENR_L.Value
-            pitch = 45 * Math.PI / 180
-            origin = New Vector(0, spin, (DimENR_A.Value / 1.2) / 2.83 - DimENR_H.Value / 2 - (DimENR_TH.Value - DimENR_H.Value) / 2)
-            eulerAngles = New Vector(pitch, 0, 0) '(x,y,z)
+            originY = DimENR_HB.Value / 4 / 1.42 - DimENR_L.Value
+            roll = 45 * Math.PI / 180
+            origin = New Vector(0, originY, (DimENR_A.Value / 1.2) / 2.83 - DimENR_H.Value / 2 - (DimENR_TH.Value - DimENR_H.Value) / 2)
+            eulerAngles = New Vector(roll, 0, 0) '(x,y,z)
             matrixForBodyToSupport = CType(GetTransformationMatrix(origin, eulerAngles), Matrix4X4)
 
-            spin = DimENR_HB.Value / 4 / 1.42 - DimENR_L.Value
-            pitch = 45 * Math.PI / 180
-            origin = New Vector(0, spin, (DimENR_A.Value / 1.2) / 2.83 - DimENR_H.Value / 2 - (DimENR_TH.Value - DimENR_H.Value) / 2)
-            eulerAngles = New Vector(pitch, 0, 0) '(x,y,z)
+            originY = DimENR_HB.Value / 4 / 1.42 - DimENR_L.Value
+            roll = 45 * Math.PI / 180
+            origin = New Vector(0, originY, (DimENR_A.Value / 1.2) / 2.83 - DimENR_H.Value / 2 - (DimENR_TH.Value - DimENR_H.Value) / 2)
+            eulerAngles = New Vector(roll, 0, 0) '(x,y,z)
             matrixForBodyToSupport = CType(GetTransformationMatrix(origin, eulerAngles), Matrix4X4)
 
-            spin = DimENR_HB.Value / 4 / 1.42 - DimENR_L.Value
-            pitch = 45 * Math.PI / 180
-            origin = New Vector(0, spin, (DimENR_A.Value / 1.2) / 2.83 - DimENR_H.Value / 2 - (DimENR_TH.Value - DimENR_H.Value) / 2)
-            eulerAngles = New Vector(pitch, 0, 0) '(x,y,z)
+            originY = DimENR_HB.Value / 4 / 1.42 - DimENR_L.Value
+            roll = 45 * Math.PI / 180
+            origin = New Vector(0, originY, (DimENR_A.Value / 1.2) / 2.83 - DimENR_H.Value / 2 - (DimENR_TH.Value - DimENR_H.Value) / 2)
+            eulerAngles = New Vector(roll, 0, 0) '(x,y,z)
             matrixForBodyToSupport = CType(GetTransformationMatrix(origin, eulerAngles), Matrix4X4)
 
-            spin = DimENR_HB.Value / 4 / 1.42 - DimENR_L.Value
-            pitch = 45 * Math.PI / 180
-            origin = New Vector(0, spin, (DimENR_A.Value / 1.2) / 2.83 - DimENR_H.Value / 2 - (DimENR_TH.Value - DimENR_H.Value) / 2)
-            eulerAngles = New Vector(pitch, 0, 0) '(x,y,z)
+            originY = DimENR_HB.Value / 4 / 1.42 - DimENR_L.Value
+            roll = 45 * Math.PI / 180
+            origin = New Vector(0, originY, (DimENR_A.Value / 1.2) / 2.83 - DimENR_H.Value / 2 - (DimENR_TH.Value - DimENR_H.Value) / 2)
+            eulerAngles = New Vector(roll, 0, 0) '(x,y,z)
             matrixForBodyToSupport = CType(GetTransformationMatrix(origin, eulerAngles), Matrix4X4)
 
-            spin = DimENR_HB.Value / 4 / 1.42 - DimENR_L.Value
-            pitch = 45 * Math.PI / 180
-            origin = New Vector(0, spin, (DimENR_A.Value / 1.2) / 2.83 - DimENR_H.Value / 2 - (DimENR_TH.Value - DimENR_H.Value) / 2)
-            eulerAngles = New Vector(pitch, 0, 0) '(x,y,z)
+            originY = DimENR_HB.Value / 4 / 1.42 - DimENR_L.Value
+            roll = 45 * Math.PI / 180
+            origin = New Vector(0, originY, (DimENR_A.Value / 1.2) / 2.83 - DimENR_H.Value / 2 - (DimENR_TH.Value - DimENR_H.Value) / 2)
+            eulerAngles = New Vector(roll, 0, 0) '(x,y,z)
             matrixForBodyToSupport = CType(GetTransformationMatrix(origin, eulerAngles), Matrix4X4)
 
-            spin = DimENR_HB.Value / 4 / 1.42 - DimENR_L.Value
-            pitch = 45 * Math.PI / 180
-            origin = New Vector(0, spin, (DimENR_A.Value / 1.2) / 2.83 - DimENR_H.Value / 2 - (DimENR_TH.Value - DimENR_H.Value) / 2)
-            eulerAngles = New Vector(pitch, 0, 0) '(x,y,z)
+            originY = DimENR_HB.Value / 4 / 1.42 - DimENR_L.Value
+            roll = 45 * Math.PI / 180
+            origin = New Vector(0, originY, (DimENR_A.Value / 1.2) / 2.83 - DimENR_H.Value / 2 - (DimENR_TH.Value - DimENR_H.Value) / 2)
+            eulerAngles = New Vector(roll, 0, 0) '(x,y,z)
             matrixForBodyToSupport = CType(GetTransformationMatrix(origin, eulerAngles), Matrix4X4)
 
         Catch ex As Exception
