@@ -324,17 +324,17 @@ Public Class EJB_C
 
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
 
-                Dim oAttributes As New Collection(Of Ingr.SP3D.Common.Middle.Position)()
+                Dim oPoints As New Collection(Of Ingr.SP3D.Common.Middle.Position)()
                 ' This is a closed rectangle in the YZ plane, BB along Y and AA along Z, centred
                 ' on the origin. The fifth point repeats the first to close it. With the defaults
                 ' it is 0.38179375 by 0.33099375 and 0.02174875 deep.
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, (-0.5 * DimBB.Value), -0.5 * DimAA.Value, False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, (0.5 * DimBB.Value), -0.5 * DimAA.Value, False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, (0.5 * DimBB.Value), 0.5 * DimAA.Value, False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, (-0.5 * DimBB.Value), 0.5 * DimAA.Value, False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, (-0.5 * DimBB.Value), -0.5 * DimAA.Value, False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, (-0.5 * DimBB.Value), -0.5 * DimAA.Value, False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, (0.5 * DimBB.Value), -0.5 * DimAA.Value, False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, (0.5 * DimBB.Value), 0.5 * DimAA.Value, False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, (-0.5 * DimBB.Value), 0.5 * DimAA.Value, False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, (-0.5 * DimBB.Value), -0.5 * DimAA.Value, False))
 
-                m_oGeom3d = New Ingr.SP3D.Common.Middle.Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(oAttributes), New Ingr.SP3D.Common.Middle.Vector(1.0, 0, 0), (DimXX.Value * 0.1), True)
+                m_oGeom3d = New Ingr.SP3D.Common.Middle.Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(oPoints), New Ingr.SP3D.Common.Middle.Vector(1.0, 0, 0), (DimXX.Value * 0.1), True)
                 m_oGeom3d.Transform(matEncBoxBefMir)
                 SimplePhysical.Outputs("EnclosureBox1") = m_oGeom3d
             End If
@@ -349,16 +349,16 @@ Public Class EJB_C
 
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
 
-                Dim oAttributes As New Collection(Of Ingr.SP3D.Common.Middle.Position)()
+                Dim oPoints As New Collection(Of Ingr.SP3D.Common.Middle.Position)()
                 ' The inner body is 80 percent of BB and AA (0.305435 by 0.264795) and 0.65·XX
                 ' deep (0.1413669).
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * (DimBB.Value * 0.8), -0.5 * (DimAA.Value * 0.8), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * (DimBB.Value * 0.8), -0.5 * (DimAA.Value * 0.8), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * (DimBB.Value * 0.8), 0.5 * (DimAA.Value * 0.8), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * (DimBB.Value * 0.8), 0.5 * (DimAA.Value * 0.8), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * (DimBB.Value * 0.8), -0.5 * (DimAA.Value * 0.8), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * (DimBB.Value * 0.8), -0.5 * (DimAA.Value * 0.8), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * (DimBB.Value * 0.8), -0.5 * (DimAA.Value * 0.8), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * (DimBB.Value * 0.8), 0.5 * (DimAA.Value * 0.8), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * (DimBB.Value * 0.8), 0.5 * (DimAA.Value * 0.8), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * (DimBB.Value * 0.8), -0.5 * (DimAA.Value * 0.8), False))
 
-                m_oGeom3d = New Ingr.SP3D.Common.Middle.Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(oAttributes), New Ingr.SP3D.Common.Middle.Vector(1.0, 0, 0), (DimXX.Value * 0.65), True)
+                m_oGeom3d = New Ingr.SP3D.Common.Middle.Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(oPoints), New Ingr.SP3D.Common.Middle.Vector(1.0, 0, 0), (DimXX.Value * 0.65), True)
                 m_oGeom3d.Transform(matEncBoxAftMir)
                 SimplePhysical.Outputs("EnclosureBox2") = m_oGeom3d
             End If
@@ -373,16 +373,16 @@ Public Class EJB_C
 
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
 
-                Dim oAttributes As New Collection(Of Ingr.SP3D.Common.Middle.Position)()
+                Dim oPoints As New Collection(Of Ingr.SP3D.Common.Middle.Position)()
                 ' This piece keeps the full BB but only 97.5 percent of AA, which is 0.32272 with
                 ' the defaults.
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * DimBB.Value, -0.5 * (DimAA.Value * 0.975), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * DimBB.Value, -0.5 * (DimAA.Value * 0.975), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * DimBB.Value, 0.5 * (DimAA.Value * 0.975), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * DimBB.Value, 0.5 * (DimAA.Value * 0.975), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * DimBB.Value, -0.5 * (DimAA.Value * 0.975), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * DimBB.Value, -0.5 * (DimAA.Value * 0.975), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * DimBB.Value, -0.5 * (DimAA.Value * 0.975), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * DimBB.Value, 0.5 * (DimAA.Value * 0.975), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * DimBB.Value, 0.5 * (DimAA.Value * 0.975), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * DimBB.Value, -0.5 * (DimAA.Value * 0.975), False))
 
-                m_oGeom3d = New Ingr.SP3D.Common.Middle.Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(oAttributes), New Ingr.SP3D.Common.Middle.Vector(1.0, 0, 0), (DimXX.Value * 0.1), True)
+                m_oGeom3d = New Ingr.SP3D.Common.Middle.Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(oPoints), New Ingr.SP3D.Common.Middle.Vector(1.0, 0, 0), (DimXX.Value * 0.1), True)
                 m_oGeom3d.Transform(matEncBoxAftMir)
                 SimplePhysical.Outputs("EnclosureBox3") = m_oGeom3d
             End If
@@ -434,16 +434,16 @@ Public Class EJB_C
 
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
 
-                Dim oAttributes As New Collection(Of Ingr.SP3D.Common.Middle.Position)()
+                Dim oPoints As New Collection(Of Ingr.SP3D.Common.Middle.Position)()
                 ' The cross-section is 0.1·BB by 0.1·XX, which is 0.0381794 by 0.0217488 with the
                 ' defaults.
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * (DimBB.Value * 0.1), -0.5 * (DimXX.Value * 0.1), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * (DimBB.Value * 0.1), -0.5 * (DimXX.Value * 0.1), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * (DimBB.Value * 0.1), 0.5 * (DimXX.Value * 0.1), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * (DimBB.Value * 0.1), 0.5 * (DimXX.Value * 0.1), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * (DimBB.Value * 0.1), -0.5 * (DimXX.Value * 0.1), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * (DimBB.Value * 0.1), -0.5 * (DimXX.Value * 0.1), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * (DimBB.Value * 0.1), -0.5 * (DimXX.Value * 0.1), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * (DimBB.Value * 0.1), 0.5 * (DimXX.Value * 0.1), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * (DimBB.Value * 0.1), 0.5 * (DimXX.Value * 0.1), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * (DimBB.Value * 0.1), -0.5 * (DimXX.Value * 0.1), False))
 
-                m_oGeom3d = New Ingr.SP3D.Common.Middle.Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(oAttributes), New Ingr.SP3D.Common.Middle.Vector(1.0, 0, 0), (DimAA.Value * 0.15), True)
+                m_oGeom3d = New Ingr.SP3D.Common.Middle.Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(oPoints), New Ingr.SP3D.Common.Middle.Vector(1.0, 0, 0), (DimAA.Value * 0.15), True)
                 m_oGeom3d.Transform(matM1BoxAftMir)
                 SimplePhysical.Outputs("M1Box1") = m_oGeom3d
             End If
@@ -461,18 +461,18 @@ Public Class EJB_C
 
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
 
-                Dim oAttributes As New Collection(Of Ingr.SP3D.Common.Middle.Position)()
+                Dim oPoints As New Collection(Of Ingr.SP3D.Common.Middle.Position)()
                 ' The strip width is a third of the bolt box width (0.1·BB/3, 0.0127265 with the
                 ' defaults). The two strips take the outer thirds and leave the middle third open.
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * ((DimBB.Value * 0.1) / 3.0), -0.5 * (DimXX.Value * 0.1), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * (DimBB.Value * 0.1) / 3.0, -0.5 * (DimXX.Value * 0.1), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * (DimBB.Value * 0.1) / 3.0, 0.5 * (DimXX.Value * 0.1), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * ((DimBB.Value * 0.1) / 3.0), 0.5 * (DimXX.Value * 0.1), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * ((DimBB.Value * 0.1) / 3.0), -0.5 * (DimXX.Value * 0.1), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * ((DimBB.Value * 0.1) / 3.0), -0.5 * (DimXX.Value * 0.1), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * (DimBB.Value * 0.1) / 3.0, -0.5 * (DimXX.Value * 0.1), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * (DimBB.Value * 0.1) / 3.0, 0.5 * (DimXX.Value * 0.1), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * ((DimBB.Value * 0.1) / 3.0), 0.5 * (DimXX.Value * 0.1), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * ((DimBB.Value * 0.1) / 3.0), -0.5 * (DimXX.Value * 0.1), False))
 
                 ' The length WW - ZZ is exactly the distance from this strip's offset (WW/2) to
                 ' the bolt hole box offset (ZZ - WW/2). With the defaults that is 0.0254.
-                m_oGeom3d = New Ingr.SP3D.Common.Middle.Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(oAttributes), New Ingr.SP3D.Common.Middle.Vector(1.0, 0, 0), (DimWW.Value / 2.0 - DimZZ.Value / 2.0) * 2, True)
+                m_oGeom3d = New Ingr.SP3D.Common.Middle.Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(oPoints), New Ingr.SP3D.Common.Middle.Vector(1.0, 0, 0), (DimWW.Value / 2.0 - DimZZ.Value / 2.0) * 2, True)
                 m_oGeom3d.Transform(matM1BoxAftMir)
                 SimplePhysical.Outputs("M1Box2") = m_oGeom3d
             End If
@@ -488,14 +488,14 @@ Public Class EJB_C
 
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
 
-                Dim oAttributes As New Collection(Of Ingr.SP3D.Common.Middle.Position)()
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * ((DimBB.Value * 0.1 / 3.0)), -0.5 * (DimXX.Value * 0.1), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * (DimBB.Value * 0.1 / 3.0), -0.5 * (DimXX.Value * 0.1), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * (DimBB.Value * 0.1 / 3.0), 0.5 * (DimXX.Value * 0.1), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * ((DimBB.Value * 0.1 / 3.0)), 0.5 * (DimXX.Value * 0.1), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * ((DimBB.Value * 0.1 / 3.0)), -0.5 * (DimXX.Value * 0.1), False))
+                Dim oPoints As New Collection(Of Ingr.SP3D.Common.Middle.Position)()
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * ((DimBB.Value * 0.1 / 3.0)), -0.5 * (DimXX.Value * 0.1), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * (DimBB.Value * 0.1 / 3.0), -0.5 * (DimXX.Value * 0.1), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * (DimBB.Value * 0.1 / 3.0), 0.5 * (DimXX.Value * 0.1), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * ((DimBB.Value * 0.1 / 3.0)), 0.5 * (DimXX.Value * 0.1), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * ((DimBB.Value * 0.1 / 3.0)), -0.5 * (DimXX.Value * 0.1), False))
 
-                m_oGeom3d = New Ingr.SP3D.Common.Middle.Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(oAttributes), New Ingr.SP3D.Common.Middle.Vector(1.0, 0, 0), (DimWW.Value / 2.0 - DimZZ.Value / 2.0) * 2, True)
+                m_oGeom3d = New Ingr.SP3D.Common.Middle.Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(oPoints), New Ingr.SP3D.Common.Middle.Vector(1.0, 0, 0), (DimWW.Value / 2.0 - DimZZ.Value / 2.0) * 2, True)
                 m_oGeom3d.Transform(matM1BoxAftMir)
                 SimplePhysical.Outputs("M1Box3") = m_oGeom3d
             End If
@@ -516,14 +516,14 @@ Public Class EJB_C
 
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
 
-                Dim oAttributes As New Collection(Of Ingr.SP3D.Common.Middle.Position)()
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * (DimBB.Value * 0.1), -0.5 * (DimXX.Value * 0.1), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * (DimBB.Value * 0.1), -0.5 * (DimXX.Value * 0.1), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * (DimBB.Value * 0.1), 0.5 * (DimXX.Value * 0.1), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * (DimBB.Value * 0.1), 0.5 * (DimXX.Value * 0.1), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * (DimBB.Value * 0.1), -0.5 * (DimXX.Value * 0.1), False))
+                Dim oPoints As New Collection(Of Ingr.SP3D.Common.Middle.Position)()
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * (DimBB.Value * 0.1), -0.5 * (DimXX.Value * 0.1), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * (DimBB.Value * 0.1), -0.5 * (DimXX.Value * 0.1), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * (DimBB.Value * 0.1), 0.5 * (DimXX.Value * 0.1), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * (DimBB.Value * 0.1), 0.5 * (DimXX.Value * 0.1), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * (DimBB.Value * 0.1), -0.5 * (DimXX.Value * 0.1), False))
 
-                m_oGeom3d = New Ingr.SP3D.Common.Middle.Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(oAttributes), New Ingr.SP3D.Common.Middle.Vector(1.0, 0, 0), (DimAA.Value * 0.15), True)
+                m_oGeom3d = New Ingr.SP3D.Common.Middle.Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(oPoints), New Ingr.SP3D.Common.Middle.Vector(1.0, 0, 0), (DimAA.Value * 0.15), True)
                 m_oGeom3d.Transform(matM2BoxAftMir)
                 SimplePhysical.Outputs("M2Box1") = m_oGeom3d
             End If
@@ -538,14 +538,14 @@ Public Class EJB_C
 
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
 
-                Dim oAttributes As New Collection(Of Ingr.SP3D.Common.Middle.Position)()
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * ((DimBB.Value * 0.1 / 3.0)), -0.5 * (DimXX.Value * 0.1), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * (DimBB.Value * 0.1 / 3.0), -0.5 * (DimXX.Value * 0.1), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * (DimBB.Value * 0.1 / 3.0), 0.5 * (DimXX.Value * 0.1), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * ((DimBB.Value * 0.1 / 3.0)), 0.5 * (DimXX.Value * 0.1), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * ((DimBB.Value * 0.1 / 3.0)), -0.5 * (DimXX.Value * 0.1), False))
+                Dim oPoints As New Collection(Of Ingr.SP3D.Common.Middle.Position)()
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * ((DimBB.Value * 0.1 / 3.0)), -0.5 * (DimXX.Value * 0.1), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * (DimBB.Value * 0.1 / 3.0), -0.5 * (DimXX.Value * 0.1), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * (DimBB.Value * 0.1 / 3.0), 0.5 * (DimXX.Value * 0.1), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * ((DimBB.Value * 0.1 / 3.0)), 0.5 * (DimXX.Value * 0.1), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * ((DimBB.Value * 0.1 / 3.0)), -0.5 * (DimXX.Value * 0.1), False))
 
-                m_oGeom3d = New Ingr.SP3D.Common.Middle.Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(oAttributes), New Ingr.SP3D.Common.Middle.Vector(1.0, 0, 0), (DimWW.Value / 2.0 - DimZZ.Value / 2.0) * 2, True)
+                m_oGeom3d = New Ingr.SP3D.Common.Middle.Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(oPoints), New Ingr.SP3D.Common.Middle.Vector(1.0, 0, 0), (DimWW.Value / 2.0 - DimZZ.Value / 2.0) * 2, True)
                 m_oGeom3d.Transform(matM2BoxAftMir)
                 SimplePhysical.Outputs("M2Box2") = m_oGeom3d
             End If
@@ -560,14 +560,14 @@ Public Class EJB_C
 
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
 
-                Dim oAttributes As New Collection(Of Ingr.SP3D.Common.Middle.Position)()
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * ((DimBB.Value * 0.1 / 3.0)), -0.5 * (DimXX.Value * 0.1), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * (DimBB.Value * 0.1 / 3.0), -0.5 * (DimXX.Value * 0.1), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * (DimBB.Value * 0.1 / 3.0), 0.5 * (DimXX.Value * 0.1), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * ((DimBB.Value * 0.1 / 3.0)), 0.5 * (DimXX.Value * 0.1), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * ((DimBB.Value * 0.1 / 3.0)), -0.5 * (DimXX.Value * 0.1), False))
+                Dim oPoints As New Collection(Of Ingr.SP3D.Common.Middle.Position)()
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * ((DimBB.Value * 0.1 / 3.0)), -0.5 * (DimXX.Value * 0.1), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * (DimBB.Value * 0.1 / 3.0), -0.5 * (DimXX.Value * 0.1), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * (DimBB.Value * 0.1 / 3.0), 0.5 * (DimXX.Value * 0.1), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * ((DimBB.Value * 0.1 / 3.0)), 0.5 * (DimXX.Value * 0.1), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * ((DimBB.Value * 0.1 / 3.0)), -0.5 * (DimXX.Value * 0.1), False))
 
-                m_oGeom3d = New Ingr.SP3D.Common.Middle.Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(oAttributes), New Ingr.SP3D.Common.Middle.Vector(1.0, 0, 0), (DimWW.Value / 2.0 - DimZZ.Value / 2.0) * 2, True)
+                m_oGeom3d = New Ingr.SP3D.Common.Middle.Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(oPoints), New Ingr.SP3D.Common.Middle.Vector(1.0, 0, 0), (DimWW.Value / 2.0 - DimZZ.Value / 2.0) * 2, True)
                 m_oGeom3d.Transform(matM2BoxAftMir)
                 SimplePhysical.Outputs("M2Box3") = m_oGeom3d
             End If
@@ -591,14 +591,14 @@ Public Class EJB_C
 
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
 
-                Dim oAttributes As New Collection(Of Ingr.SP3D.Common.Middle.Position)()
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * (DimBB.Value * 0.1), -0.5 * (DimXX.Value * 0.1), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * (DimBB.Value * 0.1), -0.5 * (DimXX.Value * 0.1), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * (DimBB.Value * 0.1), 0.5 * (DimXX.Value * 0.1), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * (DimBB.Value * 0.1), 0.5 * (DimXX.Value * 0.1), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * (DimBB.Value * 0.1), -0.5 * (DimXX.Value * 0.1), False))
+                Dim oPoints As New Collection(Of Ingr.SP3D.Common.Middle.Position)()
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * (DimBB.Value * 0.1), -0.5 * (DimXX.Value * 0.1), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * (DimBB.Value * 0.1), -0.5 * (DimXX.Value * 0.1), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * (DimBB.Value * 0.1), 0.5 * (DimXX.Value * 0.1), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * (DimBB.Value * 0.1), 0.5 * (DimXX.Value * 0.1), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * (DimBB.Value * 0.1), -0.5 * (DimXX.Value * 0.1), False))
 
-                m_oGeom3d = New Ingr.SP3D.Common.Middle.Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(oAttributes), New Ingr.SP3D.Common.Middle.Vector(1.0, 0, 0), (DimAA.Value * 0.15), True)
+                m_oGeom3d = New Ingr.SP3D.Common.Middle.Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(oPoints), New Ingr.SP3D.Common.Middle.Vector(1.0, 0, 0), (DimAA.Value * 0.15), True)
                 m_oGeom3d.Transform(matM3BoxAftMir)
                 SimplePhysical.Outputs("M3Box1") = m_oGeom3d
             End If
@@ -613,14 +613,14 @@ Public Class EJB_C
 
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
 
-                Dim oAttributes As New Collection(Of Ingr.SP3D.Common.Middle.Position)()
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * ((DimBB.Value * 0.1 / 3.0)), -0.5 * (DimXX.Value * 0.1), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * (DimBB.Value * 0.1 / 3.0), -0.5 * (DimXX.Value * 0.1), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * (DimBB.Value * 0.1 / 3.0), 0.5 * (DimXX.Value * 0.1), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * ((DimBB.Value * 0.1 / 3.0)), 0.5 * (DimXX.Value * 0.1), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * ((DimBB.Value * 0.1 / 3.0)), -0.5 * (DimXX.Value * 0.1), False))
+                Dim oPoints As New Collection(Of Ingr.SP3D.Common.Middle.Position)()
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * ((DimBB.Value * 0.1 / 3.0)), -0.5 * (DimXX.Value * 0.1), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * (DimBB.Value * 0.1 / 3.0), -0.5 * (DimXX.Value * 0.1), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * (DimBB.Value * 0.1 / 3.0), 0.5 * (DimXX.Value * 0.1), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * ((DimBB.Value * 0.1 / 3.0)), 0.5 * (DimXX.Value * 0.1), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * ((DimBB.Value * 0.1 / 3.0)), -0.5 * (DimXX.Value * 0.1), False))
 
-                m_oGeom3d = New Ingr.SP3D.Common.Middle.Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(oAttributes), New Ingr.SP3D.Common.Middle.Vector(1.0, 0, 0), (DimWW.Value / 2.0 - DimZZ.Value / 2.0) * 2, True)
+                m_oGeom3d = New Ingr.SP3D.Common.Middle.Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(oPoints), New Ingr.SP3D.Common.Middle.Vector(1.0, 0, 0), (DimWW.Value / 2.0 - DimZZ.Value / 2.0) * 2, True)
                 m_oGeom3d.Transform(matM3BoxAftMir)
                 SimplePhysical.Outputs("M3Box2") = m_oGeom3d
             End If
@@ -635,14 +635,14 @@ Public Class EJB_C
 
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
 
-                Dim oAttributes As New Collection(Of Ingr.SP3D.Common.Middle.Position)()
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * ((DimBB.Value * 0.1 / 3.0)), -0.5 * (DimXX.Value * 0.1), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * (DimBB.Value * 0.1 / 3.0), -0.5 * (DimXX.Value * 0.1), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * (DimBB.Value * 0.1 / 3.0), 0.5 * (DimXX.Value * 0.1), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * ((DimBB.Value * 0.1 / 3.0)), 0.5 * (DimXX.Value * 0.1), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * ((DimBB.Value * 0.1 / 3.0)), -0.5 * (DimXX.Value * 0.1), False))
+                Dim oPoints As New Collection(Of Ingr.SP3D.Common.Middle.Position)()
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * ((DimBB.Value * 0.1 / 3.0)), -0.5 * (DimXX.Value * 0.1), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * (DimBB.Value * 0.1 / 3.0), -0.5 * (DimXX.Value * 0.1), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * (DimBB.Value * 0.1 / 3.0), 0.5 * (DimXX.Value * 0.1), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * ((DimBB.Value * 0.1 / 3.0)), 0.5 * (DimXX.Value * 0.1), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * ((DimBB.Value * 0.1 / 3.0)), -0.5 * (DimXX.Value * 0.1), False))
 
-                m_oGeom3d = New Ingr.SP3D.Common.Middle.Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(oAttributes), New Ingr.SP3D.Common.Middle.Vector(1.0, 0, 0), (DimWW.Value / 2.0 - DimZZ.Value / 2.0) * 2, True)
+                m_oGeom3d = New Ingr.SP3D.Common.Middle.Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(oPoints), New Ingr.SP3D.Common.Middle.Vector(1.0, 0, 0), (DimWW.Value / 2.0 - DimZZ.Value / 2.0) * 2, True)
                 m_oGeom3d.Transform(matM3BoxAftMir)
                 SimplePhysical.Outputs("M3Box3") = m_oGeom3d
             End If
@@ -663,14 +663,14 @@ Public Class EJB_C
 
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
 
-                Dim oAttributes As New Collection(Of Ingr.SP3D.Common.Middle.Position)()
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * (DimBB.Value * 0.1), -0.5 * (DimXX.Value * 0.1), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * (DimBB.Value * 0.1), -0.5 * (DimXX.Value * 0.1), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * (DimBB.Value * 0.1), 0.5 * (DimXX.Value * 0.1), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * (DimBB.Value * 0.1), 0.5 * (DimXX.Value * 0.1), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * (DimBB.Value * 0.1), -0.5 * (DimXX.Value * 0.1), False))
+                Dim oPoints As New Collection(Of Ingr.SP3D.Common.Middle.Position)()
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * (DimBB.Value * 0.1), -0.5 * (DimXX.Value * 0.1), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * (DimBB.Value * 0.1), -0.5 * (DimXX.Value * 0.1), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * (DimBB.Value * 0.1), 0.5 * (DimXX.Value * 0.1), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * (DimBB.Value * 0.1), 0.5 * (DimXX.Value * 0.1), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * (DimBB.Value * 0.1), -0.5 * (DimXX.Value * 0.1), False))
 
-                m_oGeom3d = New Ingr.SP3D.Common.Middle.Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(oAttributes), New Ingr.SP3D.Common.Middle.Vector(1.0, 0, 0), (DimAA.Value * 0.15), True)
+                m_oGeom3d = New Ingr.SP3D.Common.Middle.Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(oPoints), New Ingr.SP3D.Common.Middle.Vector(1.0, 0, 0), (DimAA.Value * 0.15), True)
                 m_oGeom3d.Transform(matM4BoxAftMir)
                 SimplePhysical.Outputs("M4Box1") = m_oGeom3d
             End If
@@ -685,14 +685,14 @@ Public Class EJB_C
 
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
 
-                Dim oAttributes As New Collection(Of Ingr.SP3D.Common.Middle.Position)()
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * ((DimBB.Value * 0.1 / 3.0)), -0.5 * (DimXX.Value * 0.1), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * (DimBB.Value * 0.1 / 3.0), -0.5 * (DimXX.Value * 0.1), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * (DimBB.Value * 0.1 / 3.0), 0.5 * (DimXX.Value * 0.1), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * ((DimBB.Value * 0.1 / 3.0)), 0.5 * (DimXX.Value * 0.1), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * ((DimBB.Value * 0.1 / 3.0)), -0.5 * (DimXX.Value * 0.1), False))
+                Dim oPoints As New Collection(Of Ingr.SP3D.Common.Middle.Position)()
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * ((DimBB.Value * 0.1 / 3.0)), -0.5 * (DimXX.Value * 0.1), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * (DimBB.Value * 0.1 / 3.0), -0.5 * (DimXX.Value * 0.1), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * (DimBB.Value * 0.1 / 3.0), 0.5 * (DimXX.Value * 0.1), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * ((DimBB.Value * 0.1 / 3.0)), 0.5 * (DimXX.Value * 0.1), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * ((DimBB.Value * 0.1 / 3.0)), -0.5 * (DimXX.Value * 0.1), False))
 
-                m_oGeom3d = New Ingr.SP3D.Common.Middle.Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(oAttributes), New Ingr.SP3D.Common.Middle.Vector(1.0, 0, 0), (DimWW.Value / 2.0 - DimZZ.Value / 2.0) * 2, True)
+                m_oGeom3d = New Ingr.SP3D.Common.Middle.Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(oPoints), New Ingr.SP3D.Common.Middle.Vector(1.0, 0, 0), (DimWW.Value / 2.0 - DimZZ.Value / 2.0) * 2, True)
                 m_oGeom3d.Transform(matM4BoxAftMir)
                 SimplePhysical.Outputs("M4Box2") = m_oGeom3d
             End If
@@ -707,14 +707,14 @@ Public Class EJB_C
 
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
 
-                Dim oAttributes As New Collection(Of Ingr.SP3D.Common.Middle.Position)()
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * ((DimBB.Value * 0.1 / 3.0)), -0.5 * (DimXX.Value * 0.1), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * (DimBB.Value * 0.1 / 3.0), -0.5 * (DimXX.Value * 0.1), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * (DimBB.Value * 0.1 / 3.0), 0.5 * (DimXX.Value * 0.1), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * ((DimBB.Value * 0.1 / 3.0)), 0.5 * (DimXX.Value * 0.1), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * ((DimBB.Value * 0.1 / 3.0)), -0.5 * (DimXX.Value * 0.1), False))
+                Dim oPoints As New Collection(Of Ingr.SP3D.Common.Middle.Position)()
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * ((DimBB.Value * 0.1 / 3.0)), -0.5 * (DimXX.Value * 0.1), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * (DimBB.Value * 0.1 / 3.0), -0.5 * (DimXX.Value * 0.1), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, 0.5 * (DimBB.Value * 0.1 / 3.0), 0.5 * (DimXX.Value * 0.1), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * ((DimBB.Value * 0.1 / 3.0)), 0.5 * (DimXX.Value * 0.1), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -0.5 * ((DimBB.Value * 0.1 / 3.0)), -0.5 * (DimXX.Value * 0.1), False))
 
-                m_oGeom3d = New Ingr.SP3D.Common.Middle.Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(oAttributes), New Ingr.SP3D.Common.Middle.Vector(1.0, 0, 0), (DimWW.Value / 2.0 - DimZZ.Value / 2.0) * 2, True)
+                m_oGeom3d = New Ingr.SP3D.Common.Middle.Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(oPoints), New Ingr.SP3D.Common.Middle.Vector(1.0, 0, 0), (DimWW.Value / 2.0 - DimZZ.Value / 2.0) * 2, True)
                 m_oGeom3d.Transform(matM4BoxAftMir)
                 SimplePhysical.Outputs("M4Box3") = m_oGeom3d
             End If
@@ -740,14 +740,14 @@ Public Class EJB_C
 
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
 
-                Dim oAttributes As New Collection(Of Ingr.SP3D.Common.Middle.Position)()
+                Dim oPoints As New Collection(Of Ingr.SP3D.Common.Middle.Position)()
 
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0, -0.5 * (DimW.Value - DimW1.Value), -0.5 * DimL.Value, False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0, 0.5 * (DimW.Value - DimW1.Value), -0.5 * DimL.Value, False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0, 0.5 * (DimW.Value - DimW1.Value), 0.5 * DimL.Value, False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0, -0.5 * (DimW.Value - DimW1.Value), 0.5 * DimL.Value, False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0, -0.5 * (DimW.Value - DimW1.Value), -0.5 * DimL.Value, False))
-                m_oGeom3d = New Ingr.SP3D.Common.Middle.Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(oAttributes), New Ingr.SP3D.Common.Middle.Vector(1.0, 0, 0), DimThk.Value, True)
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0, -0.5 * (DimW.Value - DimW1.Value), -0.5 * DimL.Value, False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0, 0.5 * (DimW.Value - DimW1.Value), -0.5 * DimL.Value, False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0, 0.5 * (DimW.Value - DimW1.Value), 0.5 * DimL.Value, False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0, -0.5 * (DimW.Value - DimW1.Value), 0.5 * DimL.Value, False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0, -0.5 * (DimW.Value - DimW1.Value), -0.5 * DimL.Value, False))
+                m_oGeom3d = New Ingr.SP3D.Common.Middle.Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(oPoints), New Ingr.SP3D.Common.Middle.Vector(1.0, 0, 0), DimThk.Value, True)
                 m_oGeom3d.Transform(matPlatBox1AftMir)
                 SimplePhysical.Outputs("PlateBox1") = m_oGeom3d
             End If
@@ -766,14 +766,14 @@ Public Class EJB_C
 
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
 
-                Dim oAttributes As New Collection(Of Ingr.SP3D.Common.Middle.Position)()
+                Dim oPoints As New Collection(Of Ingr.SP3D.Common.Middle.Position)()
 
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0, -0.5 * DimW1.Value, -0.5 * (0.5 * DimL.Value - 0.5 * DimL1.Value), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0, 0.5 * DimW1.Value, -0.5 * (0.5 * DimL.Value - 0.5 * DimL1.Value), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0, 0.5 * DimW1.Value, 0.5 * (0.5 * DimL.Value - 0.5 * DimL1.Value), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0, -0.5 * DimW1.Value, 0.5 * (0.5 * DimL.Value - 0.5 * DimL1.Value), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0, -0.5 * DimW1.Value, -0.5 * (0.5 * DimL.Value - 0.5 * DimL1.Value), False))
-                m_oGeom3d = New Ingr.SP3D.Common.Middle.Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(oAttributes), New Ingr.SP3D.Common.Middle.Vector(1.0, 0, 0), DimThk.Value, True)
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0, -0.5 * DimW1.Value, -0.5 * (0.5 * DimL.Value - 0.5 * DimL1.Value), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0, 0.5 * DimW1.Value, -0.5 * (0.5 * DimL.Value - 0.5 * DimL1.Value), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0, 0.5 * DimW1.Value, 0.5 * (0.5 * DimL.Value - 0.5 * DimL1.Value), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0, -0.5 * DimW1.Value, 0.5 * (0.5 * DimL.Value - 0.5 * DimL1.Value), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0, -0.5 * DimW1.Value, -0.5 * (0.5 * DimL.Value - 0.5 * DimL1.Value), False))
+                m_oGeom3d = New Ingr.SP3D.Common.Middle.Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(oPoints), New Ingr.SP3D.Common.Middle.Vector(1.0, 0, 0), DimThk.Value, True)
                 m_oGeom3d.Transform(matPlatBox1AftMir)
                 SimplePhysical.Outputs("PlateBox2") = m_oGeom3d
             End If
@@ -790,14 +790,14 @@ Public Class EJB_C
 
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
 
-                Dim oAttributes As New Collection(Of Ingr.SP3D.Common.Middle.Position)()
+                Dim oPoints As New Collection(Of Ingr.SP3D.Common.Middle.Position)()
 
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0, -0.5 * DimW1.Value, -0.5 * (0.5 * DimL.Value - 0.5 * DimL1.Value), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0, 0.5 * DimW1.Value, -0.5 * (0.5 * DimL.Value - 0.5 * DimL1.Value), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0, 0.5 * DimW1.Value, 0.5 * (0.5 * DimL.Value - 0.5 * DimL1.Value), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0, -0.5 * DimW1.Value, 0.5 * (0.5 * DimL.Value - 0.5 * DimL1.Value), False))
-                oAttributes.Add(New Ingr.SP3D.Common.Middle.Position(0, -0.5 * DimW1.Value, -0.5 * (0.5 * DimL.Value - 0.5 * DimL1.Value), False))
-                m_oGeom3d = New Ingr.SP3D.Common.Middle.Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(oAttributes), New Ingr.SP3D.Common.Middle.Vector(1.0, 0, 0), DimThk.Value, True)
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0, -0.5 * DimW1.Value, -0.5 * (0.5 * DimL.Value - 0.5 * DimL1.Value), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0, 0.5 * DimW1.Value, -0.5 * (0.5 * DimL.Value - 0.5 * DimL1.Value), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0, 0.5 * DimW1.Value, 0.5 * (0.5 * DimL.Value - 0.5 * DimL1.Value), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0, -0.5 * DimW1.Value, 0.5 * (0.5 * DimL.Value - 0.5 * DimL1.Value), False))
+                oPoints.Add(New Ingr.SP3D.Common.Middle.Position(0, -0.5 * DimW1.Value, -0.5 * (0.5 * DimL.Value - 0.5 * DimL1.Value), False))
+                m_oGeom3d = New Ingr.SP3D.Common.Middle.Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(oPoints), New Ingr.SP3D.Common.Middle.Vector(1.0, 0, 0), DimThk.Value, True)
                 m_oGeom3d.Transform(matPlatBox1AftMir)
                 SimplePhysical.Outputs("PlateBox3") = m_oGeom3d
             End If
