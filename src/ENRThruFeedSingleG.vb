@@ -578,8 +578,7 @@ Public Class ENRThruFeedSingleG : Inherits EquipmentAssemblyDefinition : Impleme
         Dim newPort = New CablePort(_equipment.Part.PartNumber,
                                     1,
                                     _equipment, False)
-        Dim genericPort As CablePort = newPort
-        genericPort.PortConstraint.ReferenceGeometry = CablePort1.Output
+        newPort.PortConstraint.ReferenceGeometry = CablePort1.Output
         Dim businessObject As BusinessObject = newPort
 
         EvaluateCablePort1(businessObject)
@@ -593,8 +592,7 @@ Public Class ENRThruFeedSingleG : Inherits EquipmentAssemblyDefinition : Impleme
     Private Sub EvaluateCablePort1(ByVal businessObject As BusinessObject)
         Dim port = DirectCast(businessObject, CablePort)
 
-        Dim genericPort As CablePort = port
-        genericPort.PortConstraint.PortPlacementType = CType(9, PortPlacementType)
+        port.PortConstraint.PortPlacementType = CType(9, PortPlacementType)
 
         ' H / 2 + (TH - H) / 2 is TH / 2, so this port sits at z = -TH / 2 (-0.085725 with
         ' defaults). That is the lower end of the hub, at the hub's y = -HU / 2.
@@ -605,10 +603,10 @@ Public Class ENRThruFeedSingleG : Inherits EquipmentAssemblyDefinition : Impleme
         ' The equipment's matrix is applied over the local placement, so Location and
         ' NormalVector follow the equipment when it is moved or turned.
         transMatrix = _equipment.Matrix * relativeMatrix
-        genericPort.Location = transMatrix.Origin
+        port.Location = transMatrix.Origin
         ' NormalVector is the rotated local X axis. Relative to the equipment, the Y rotation
         ' of pi/2 turns it onto -Z.
-        genericPort.NormalVector = transMatrix.XAxis
+        port.NormalVector = transMatrix.XAxis
     End Sub
 
 
@@ -619,8 +617,7 @@ Public Class ENRThruFeedSingleG : Inherits EquipmentAssemblyDefinition : Impleme
         Dim newPort = New CablePort(_equipment.Part.PartNumber,
                                     2,
                                     _equipment, False)
-        Dim genericPort As CablePort = newPort
-        genericPort.PortConstraint.ReferenceGeometry = CablePort2.Output
+        newPort.PortConstraint.ReferenceGeometry = CablePort2.Output
         Dim businessObject As BusinessObject = newPort
 
         EvaluateCablePort2(businessObject)
@@ -630,8 +627,7 @@ Public Class ENRThruFeedSingleG : Inherits EquipmentAssemblyDefinition : Impleme
     Private Sub EvaluateCablePort2(ByVal businessObject As BusinessObject)
         Dim port = DirectCast(businessObject, CablePort)
 
-        Dim genericPort As CablePort = port
-        genericPort.PortConstraint.PortPlacementType = CType(9, PortPlacementType)
+        port.PortConstraint.PortPlacementType = CType(9, PortPlacementType)
 
         ' Same rotation as CablePort1, with Z flipped to +TH / 2, the upper end of the hub.
         Dim origin = New Vector(0, (-DimENR_HU.Value / 2), (DimENR_H.Value / 2) + (DimENR_TH.Value - DimENR_H.Value) / 2)
@@ -639,8 +635,8 @@ Public Class ENRThruFeedSingleG : Inherits EquipmentAssemblyDefinition : Impleme
         Dim transMatrix As Matrix4X4
         Dim relativeMatrix As Matrix4X4 = CType(GetTransformationMatrix(origin, eulerAngles), Matrix4X4)
         transMatrix = _equipment.Matrix * relativeMatrix
-        genericPort.Location = transMatrix.Origin
-        genericPort.NormalVector = transMatrix.XAxis
+        port.Location = transMatrix.Origin
+        port.NormalVector = transMatrix.XAxis
     End Sub
 
     ''' <summary>
