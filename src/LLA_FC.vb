@@ -720,7 +720,7 @@ Imports Ingr.SP3D.ReferenceData.Middle
                 FlangeProjection = 0
                 SeatingDepth = 0
             End If
-            FlowDirection = CType(pipePortDef.FlowDirection, Ingr.SP3D.ReferenceData.Middle.FlowDirection)
+            FlowDirection = pipePortDef.FlowDirection
             ID = pipePortDef.Id
             LinerThicknessAtFaceOfFlange = pipePortDef.LinerThicknessAtFaceOfFlange
             LinerThicknessAtInsideDiameter = pipePortDef.LinerThicknessAtInsideDiameter
@@ -728,7 +728,7 @@ Imports Ingr.SP3D.ReferenceData.Middle
             NPDUnitType = pipePortDef.NPD.Units
             PipingInsideDiameter = pipePortDef.PipingInsideDiameter
             PipingOutsideDiameter = pipePortDef.PipingOutsideDiameter
-            PipingPointBasis = CType(pipePortDef.PipingPointBasis, Ingr.SP3D.ReferenceData.Middle.PipingPointBasis)
+            PipingPointBasis = pipePortDef.PipingPointBasis
             PortIndex = pipePortDef.PortIndex
             PressureRating = pipePortDef.PressureRating
             RaisedFaceOrSocketDiameter = pipePortDef.RaisedFaceOrSocketDiameter

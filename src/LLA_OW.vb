@@ -502,7 +502,7 @@ Public Class LLA_OW
             ' (H/1.5)/1.55 gives a ring. Its inner radius is (H/1.5)/1.55 - H/16 and its outer
             ' radius is (H/1.5)/1.55 + H/16; with the defaults, about 0.025210 and 0.033783.
             ' It has no size guard, so it is built for any H.
-            Dim geomout As Geometry3d = New Revolution3d(lineString2, New Vector(0, 0, 1), New Position(0, (DimMLLA_H.Value / 1.8 + ((DimMLLA_H.Value - (DimMLLA_H.Value / 1.8)) - (DimMLLA_H.Value - (DimMLLA_H.Value / 1.5)))) / 1.5 / 1.55, 0), CDbl(2 * Math.PI), True)
+            Dim geomout As Geometry3d = New Revolution3d(lineString2, New Vector(0, 0, 1), New Position(0, (DimMLLA_H.Value / 1.8 + ((DimMLLA_H.Value - (DimMLLA_H.Value / 1.8)) - (DimMLLA_H.Value - (DimMLLA_H.Value / 1.5)))) / 1.5 / 1.55, 0), 2 * Math.PI, True)
 
             geomout.Transform(transformationMatrix)
             SimplePhysical.Outputs("Offset2") = geomout
@@ -605,7 +605,7 @@ Public Class LLA_OW
             pointCollection1.Add(New Position(0, (DimMLLA_H.Value / 8) / 2, -(DimMLLA_H.Value / 4) / 2))
             pointCollection1.Add(New Position(0, -(DimMLLA_H.Value / 8) / 2, -(DimMLLA_H.Value / 4) / 2))
             Dim lineString1 = New LineString3d(pointCollection1)
-            Dim geomout1 As Geometry3d = New Revolution3d(lineString1, New Vector(0, 0, 1), New Position(0, (DimMLLA_H.Value / 1.8 + ((DimMLLA_H.Value - (DimMLLA_H.Value / 1.8)) - (DimMLLA_H.Value - (DimMLLA_H.Value / 1.5)))) / 1.5 / 1.55, 0), CDbl(2 * Math.PI), True)
+            Dim geomout1 As Geometry3d = New Revolution3d(lineString1, New Vector(0, 0, 1), New Position(0, (DimMLLA_H.Value / 1.8 + ((DimMLLA_H.Value - (DimMLLA_H.Value / 1.8)) - (DimMLLA_H.Value - (DimMLLA_H.Value / 1.5)))) / 1.5 / 1.55, 0), 2 * Math.PI, True)
             geomout1.Transform(transformationMatrix)
             SimplePhysical.Outputs("Offset5") = geomout1
 

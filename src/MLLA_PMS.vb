@@ -462,7 +462,7 @@ Public Class MLLA_PMS
         Dim cablePort As CablePort = New CablePort(_equipment.Part.PartNumber,
                                                            1, _equipment, False)
 
-        cablePort.PortConstraint.ReferenceGeometry = CType(Me.CablePort1.Output, BusinessObject)
+        cablePort.PortConstraint.ReferenceGeometry = Me.CablePort1.Output
 
         Dim businessObject As BusinessObject = cablePort
         EvaluateCablePort1(businessObject)
@@ -493,7 +493,7 @@ Public Class MLLA_PMS
         Dim cablePort As CablePort = New CablePort(_equipment.Part.PartNumber,
                                                            2, _equipment, False)
 
-        cablePort.PortConstraint.ReferenceGeometry = CType(Me.CablePort2.Output, BusinessObject)
+        cablePort.PortConstraint.ReferenceGeometry = Me.CablePort2.Output
 
         Dim businessObject As BusinessObject = cablePort
         EvaluateCablePort2(businessObject)
@@ -515,7 +515,7 @@ Public Class MLLA_PMS
     Private Function CreateCablePort3() As BusinessObject
         Dim cablePort As CablePort = New CablePort(_equipment.Part.PartNumber, 3, _equipment, False)
 
-        cablePort.PortConstraint.ReferenceGeometry = CType(Me.CablePort3.Output, BusinessObject)
+        cablePort.PortConstraint.ReferenceGeometry = Me.CablePort3.Output
         Dim businessObject As BusinessObject = cablePort
         EvaluateCablePort3(businessObject)
         Return businessObject
