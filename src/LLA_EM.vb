@@ -205,7 +205,7 @@ Public Class LLA_EM
             Dim lineString As LineString3d
             Dim geomProjection As Projection3d
             Dim centerPoint As Vector
-            Dim normalVector As Vector
+            Dim eulerAngles As Vector
             ' A/1.079 is positive exactly when A is. Every piece below is built only when its
             ' extrusion length is positive; otherwise its output is not set.
             If (DimMLLA_A.Value / 1.079) > 0.0# Then
@@ -215,8 +215,8 @@ Public Class LLA_EM
                 ' This centre sits at -0.01905 - 0.00762 = -0.02667, so the body spans z from
                 ' -0.04572 (-H/1.5) to -0.00762 (-H/9).
                 centerPoint = New Vector(-(DimMLLA_A.Value / 1.079) / 2, 0, -(DimMLLA_H.Value / 1.8) / 2 - (DimMLLA_H.Value - DimMLLA_H.Value / 1.8 - (DimMLLA_H.Value - DimMLLA_H.Value / 1.5)))
-                normalVector = New Vector(0, 0, 0)
-                matrix = GetTransformationMatrix(centerPoint, normalVector)
+                eulerAngles = New Vector(0, 0, 0)
+                matrix = GetTransformationMatrix(centerPoint, eulerAngles)
                 'ref:-(DimMLLA_H.Value / 1.8) / 2 - (DimMLLA_H.Value - DimMLLA_H.Value / 1.8 - (DimMLLA_H.Value - DimMLLA_H.Value / 1.5))
                 geometryHelper.SetActiveMatrix(New Matrix4X4())
                 ' Rectangle profile in the local YZ plane at x = 0, closed by repeating the
@@ -242,8 +242,8 @@ Public Class LLA_EM
                 ' at -H/18 and its profile spans ±H/18, so by default it runs from z -0.00762
                 ' to 0. It is W/1.75 wide (0.090279).
                 centerPoint = New Vector(-(DimMLLA_A.Value / 1.079) / 2, 0, (-(DimMLLA_H.Value - DimMLLA_H.Value / 1.8 - (DimMLLA_H.Value - DimMLLA_H.Value / 1.5)) / 2))
-                normalVector = New Vector(0, 0, 0)
-                matrix = GetTransformationMatrix(centerPoint, normalVector)
+                eulerAngles = New Vector(0, 0, 0)
+                matrix = GetTransformationMatrix(centerPoint, eulerAngles)
                 'ref: (-(DimMLLA_H.Value - DimMLLA_H.Value / 1.8 - (DimMLLA_H.Value - DimMLLA_H.Value / 1.5)) / 2)
                 geometryHelper.SetActiveMatrix(New Matrix4X4())
                 Dim pointCollection_102 As Collection(Of Position) = New Collection(Of Position)
@@ -262,8 +262,8 @@ Public Class LLA_EM
                 ' from -H/1.5 to 0 (by default -0.04572 to 0). Body3 starts at x = -A4/2 and
                 ' extends H/8 (0.0085725) inward.
                 centerPoint = New Vector(-DimMLLA_A4.Value / 2, 0, (-(DimMLLA_H.Value / 1.8 + (DimMLLA_H.Value - DimMLLA_H.Value / 1.8 - (DimMLLA_H.Value - DimMLLA_H.Value / 1.5))) / 2))
-                normalVector = New Vector(0, 0, 0)
-                matrix = GetTransformationMatrix(centerPoint, normalVector)
+                eulerAngles = New Vector(0, 0, 0)
+                matrix = GetTransformationMatrix(centerPoint, eulerAngles)
                 'ref: (-(DimMLLA_H.Value / 1.8 + (DimMLLA_H.Value - DimMLLA_H.Value / 1.8 - (DimMLLA_H.Value - DimMLLA_H.Value / 1.5))) / 2)
                 geometryHelper.SetActiveMatrix(New Matrix4X4())
                 Dim pointCollection_102 As Collection(Of Position) = New Collection(Of Position)
@@ -281,8 +281,8 @@ Public Class LLA_EM
                 ' Body4 starts H/8 inside +A4/2, so its outer face is flush with x = A4/2 (by
                 ' default 0.624586).
                 centerPoint = New Vector((-(DimMLLA_H.Value / 8) + DimMLLA_A4.Value / 2), 0, (-(DimMLLA_H.Value / 1.8 + (DimMLLA_H.Value - DimMLLA_H.Value / 1.8 - (DimMLLA_H.Value - DimMLLA_H.Value / 1.5))) / 2))
-                normalVector = New Vector(0, 0, 0)
-                matrix = GetTransformationMatrix(centerPoint, normalVector)
+                eulerAngles = New Vector(0, 0, 0)
+                matrix = GetTransformationMatrix(centerPoint, eulerAngles)
                 'ref:-(DimMLLA_H.Value / 1.8 + (DimMLLA_H.Value - DimMLLA_H.Value / 1.8 - (DimMLLA_H.Value - DimMLLA_H.Value / 1.5))) / 2
                 geometryHelper.SetActiveMatrix(New Matrix4X4())
                 Dim pointCollection_102 As Collection(Of Position) = New Collection(Of Position)
@@ -302,8 +302,8 @@ Public Class LLA_EM
                 ' at x = -A4/2 + A3, so A3 is measured from the left end plate, and it runs
                 ' A/10 along X.
                 centerPoint = New Vector((-DimMLLA_A4.Value / 2 + DimMLLA_A3.Value), 0, (-((DimMLLA_H.Value - DimMLLA_H.Value / 1.5) / 1.5) / 2 - DimMLLA_H.Value / 1.5))
-                normalVector = New Vector(0, 0, 0)
-                matrix = GetTransformationMatrix(centerPoint, normalVector)
+                eulerAngles = New Vector(0, 0, 0)
+                matrix = GetTransformationMatrix(centerPoint, eulerAngles)
                 'ref:- ((DimMLLA_H.Value - DimMLLA_H.Value / 1.5) / 1.5) / 2 - DimMLLA_H.Value / 1.5
                 geometryHelper.SetActiveMatrix(New Matrix4X4())
                 Dim pointCollection_102 As Collection(Of Position) = New Collection(Of Position)
@@ -322,8 +322,8 @@ Public Class LLA_EM
                 ' -H to -H/1.5. The X value here is where the extrusion starts, -A/2.25, not
                 ' its middle; the lens runs A/3 from there.
                 centerPoint = New Vector(-(DimMLLA_A.Value / 1.5) / 1.5, 0, (((DimMLLA_H.Value - DimMLLA_H.Value / 1.5) / 2) - DimMLLA_H.Value))
-                normalVector = New Vector(0, 0, 0)
-                matrix = GetTransformationMatrix(centerPoint, normalVector)
+                eulerAngles = New Vector(0, 0, 0)
+                matrix = GetTransformationMatrix(centerPoint, eulerAngles)
                 'ref:((DimMLLA_H.Value - DimMLLA_H.Value / 1.5) / 2) - DimMLLA_H.Value
                 geometryHelper.SetActiveMatrix(New Matrix4X4())
                 Dim pointCollection_102 As Collection(Of Position) = New Collection(Of Position)
@@ -341,8 +341,8 @@ Public Class LLA_EM
                 ' Lens2 spans z from -H2 up to -H2 + (H - H/1.48), so H2 sets how far its
                 ' bottom lies below z = 0. It starts at x = -A4/2 + A2 and runs A/2.6.
                 centerPoint = New Vector(-DimMLLA_A4.Value / 2 + DimMLLA_A2.Value, 0, (((DimMLLA_H.Value - DimMLLA_H.Value / 1.48) / 2) - DimMLLA_H2.Value))
-                normalVector = New Vector(0, 0, 0)
-                matrix = GetTransformationMatrix(centerPoint, normalVector)
+                eulerAngles = New Vector(0, 0, 0)
+                matrix = GetTransformationMatrix(centerPoint, eulerAngles)
                 'ref : ((DimMLLA_H.Value - DimMLLA_H.Value / 1.48) / 2) - DimMLLA_H2.Value
                 geometryHelper.SetActiveMatrix(New Matrix4X4())
                 Dim pointCollection_102 As Collection(Of Position) = New Collection(Of Position)
@@ -363,8 +363,8 @@ Public Class LLA_EM
                 ' -0.02286), the mid-height of the end plates. Terminal is centred A5 inside
                 ' the +A/2 end.
                 centerPoint = New Vector(DimMLLA_A.Value / 2 - DimMLLA_A5.Value, 0, (-(DimMLLA_H.Value / 1.8 + (DimMLLA_H.Value - DimMLLA_H.Value / 1.8 - (DimMLLA_H.Value - DimMLLA_H.Value / 1.5))) / 2))
-                normalVector = New Vector(0, 0, 0)
-                matrix = GetTransformationMatrix(centerPoint, normalVector)
+                eulerAngles = New Vector(0, 0, 0)
+                matrix = GetTransformationMatrix(centerPoint, eulerAngles)
                 'ref: -(DimMLLA_H.Value / 1.8 + (DimMLLA_H.Value - DimMLLA_H.Value / 1.8 - (DimMLLA_H.Value - DimMLLA_H.Value / 1.5))) / 2
                 geometryHelper.SetActiveMatrix(New Matrix4X4())
                 geomProjection = geometryHelper.CreateCylinder(OccurrenceConnection, (DimMLLA_Dia.Value * 1.2) / 2, (DimMLLA_A.Value - DimMLLA_A.Value / 1.08) / 12)
@@ -377,8 +377,8 @@ Public Class LLA_EM
                 centerPoint = New Vector(DimMLLA_A.Value / 2, 0, (-((DimMLLA_H.Value / 1.8 + (DimMLLA_H.Value - DimMLLA_H.Value / 1.8 - (DimMLLA_H.Value - DimMLLA_H.Value / 1.5))) / 1.5) / 2 - (DimMLLA_H.Value / 1.8 + (DimMLLA_H.Value - DimMLLA_H.Value / 1.8 - (DimMLLA_H.Value - DimMLLA_H.Value / 1.5))) / 6))
                 ' A rotation of PI about Y reverses this cylinder's local X and Z, so it is
                 ' built mirrored relative to Terminal4 at the other end.
-                normalVector = New Vector(0, Math.PI, 0)
-                matrix = GetTransformationMatrix(centerPoint, normalVector)
+                eulerAngles = New Vector(0, Math.PI, 0)
+                matrix = GetTransformationMatrix(centerPoint, eulerAngles)
                 '(-((DimMLLA_H.Value / 1.8 + (DimMLLA_H.Value - DimMLLA_H.Value / 1.8 - (DimMLLA_H.Value - DimMLLA_H.Value / 1.5))) / 1.5) / 2 - (DimMLLA_H.Value / 1.8 + (DimMLLA_H.Value - DimMLLA_H.Value / 1.8 - (DimMLLA_H.Value - DimMLLA_H.Value / 1.5))) / 6)
                 geometryHelper.SetActiveMatrix(New Matrix4X4())
                 geomProjection = geometryHelper.CreateCylinder(OccurrenceConnection, DimMLLA_Dia.Value / 2, DimMLLA_A5.Value)
@@ -389,8 +389,8 @@ Public Class LLA_EM
                 ' Terminal3 mirrors Terminal at the -X end: A5 inside -A/2, and given the same
                 ' half turn about Y.
                 centerPoint = New Vector(-DimMLLA_A.Value / 2 + DimMLLA_A5.Value, 0, (-(DimMLLA_H.Value / 1.8 + (DimMLLA_H.Value - DimMLLA_H.Value / 1.8 - (DimMLLA_H.Value - DimMLLA_H.Value / 1.5))) / 2))
-                normalVector = New Vector(0, Math.PI, 0)
-                matrix = GetTransformationMatrix(centerPoint, normalVector)
+                eulerAngles = New Vector(0, Math.PI, 0)
+                matrix = GetTransformationMatrix(centerPoint, eulerAngles)
                 'ref:-(DimMLLA_H.Value / 1.8 + (DimMLLA_H.Value - DimMLLA_H.Value / 1.8 - (DimMLLA_H.Value - DimMLLA_H.Value / 1.5))) / 2
                 geometryHelper.SetActiveMatrix(New Matrix4X4())
                 geomProjection = geometryHelper.CreateCylinder(OccurrenceConnection, (DimMLLA_Dia.Value * 1.2) / 2, (DimMLLA_A.Value - DimMLLA_A.Value / 1.08) / 12)
@@ -400,8 +400,8 @@ Public Class LLA_EM
             If DimMLLA_A5.Value > 0.0# Then
                 ' Terminal4 sits at x = -A/2, the CablePort2 location, with no rotation.
                 centerPoint = New Vector(-DimMLLA_A.Value / 2, 0, (-((DimMLLA_H.Value / 1.8 + (DimMLLA_H.Value - DimMLLA_H.Value / 1.8 - (DimMLLA_H.Value - DimMLLA_H.Value / 1.5))) / 1.5) / 2 - (DimMLLA_H.Value / 1.8 + (DimMLLA_H.Value - DimMLLA_H.Value / 1.8 - (DimMLLA_H.Value - DimMLLA_H.Value / 1.5))) / 6))
-                normalVector = New Vector(0, 0, 0)
-                matrix = GetTransformationMatrix(centerPoint, normalVector)
+                eulerAngles = New Vector(0, 0, 0)
+                matrix = GetTransformationMatrix(centerPoint, eulerAngles)
                 geometryHelper.SetActiveMatrix(New Matrix4X4())
                 geomProjection = geometryHelper.CreateCylinder(OccurrenceConnection, DimMLLA_Dia.Value / 2, DimMLLA_A5.Value)
                 geomProjection.Transform(matrix)

@@ -1669,7 +1669,7 @@ Public Class LLA_MPM
         ' parts along X add up to A exactly: body L + 2 Terminal lengths + 2
         ' Terminal2/Terminal4 lengths. Defaults: 0.630016 + 2 * 0.004442 + 2 * 0.040341 =
         ' 0.719582. Changing any of those lengths moves the shapes away from this port.
-        Dim maxWidthRect As Double = DimMLLA_A.Value / 2
+        Dim halfLength As Double = DimMLLA_A.Value / 2
 
 
         Dim trans2 As Matrix4X4
@@ -1681,7 +1681,7 @@ Public Class LLA_MPM
         ' axes once trans1 is applied. Defaults: 2 * 0.06858 / 3 - 0.113284 = -0.067564. The
         ' -MP_H2 is folded in here because this offset sits on the equipment matrix, not on
         ' trans1.
-        offset = New Vector(maxWidthRect, 0, -DimMLLA_MP_H2.Value + (DimMLLA_H.Value - DimMLLA_H.Value / 1.5) + DimMLLA_H.Value / 1.8 / 2 + (DimMLLA_H.Value - DimMLLA_H.Value / 1.8 - (DimMLLA_H.Value - DimMLLA_H.Value / 1.5)) / 2)
+        offset = New Vector(halfLength, 0, -DimMLLA_MP_H2.Value + (DimMLLA_H.Value - DimMLLA_H.Value / 1.5) + DimMLLA_H.Value / 1.8 / 2 + (DimMLLA_H.Value - DimMLLA_H.Value / 1.8 - (DimMLLA_H.Value - DimMLLA_H.Value / 1.5)) / 2)
         eulerAngles = New Vector(0, 0, 0)
         trans2 = GetTransformationMatrix(offset, eulerAngles)
         ' The port is placed in world terms from the equipment matrix. It does not pass
@@ -1724,7 +1724,7 @@ Public Class LLA_MPM
         port2.PortConstraint.PortPlacementType = CType(9, PortPlacementType)
 
         ' Mirror of CablePort1: the same Z, X negated to -A/2 (-0.359791 with defaults).
-        Dim maxWidthRect As Double = DimMLLA_A.Value / 2
+        Dim halfLength As Double = DimMLLA_A.Value / 2
 
 
         Dim trans2 As Matrix4X4
@@ -1733,7 +1733,7 @@ Public Class LLA_MPM
 
         ' The Z term is identical to CablePort1's, so both ports share the terminal axis
         ' height 2H/3 - MP_H2.
-        offset = New Vector(-maxWidthRect, 0, -DimMLLA_MP_H2.Value + (DimMLLA_H.Value - DimMLLA_H.Value / 1.5) + DimMLLA_H.Value / 1.8 / 2 + (DimMLLA_H.Value - DimMLLA_H.Value / 1.8 - (DimMLLA_H.Value - DimMLLA_H.Value / 1.5)) / 2)
+        offset = New Vector(-halfLength, 0, -DimMLLA_MP_H2.Value + (DimMLLA_H.Value - DimMLLA_H.Value / 1.5) + DimMLLA_H.Value / 1.8 / 2 + (DimMLLA_H.Value - DimMLLA_H.Value / 1.8 - (DimMLLA_H.Value - DimMLLA_H.Value / 1.5)) / 2)
         eulerAngles = New Vector(0, 0, 0)
         trans2 = GetTransformationMatrix(offset, eulerAngles)
         Dim actualTransMain As Matrix4X4 = _equipment.Matrix

@@ -115,7 +115,7 @@ Public Class LLA_PM
             Dim translationOrigin As Ingr.SP3D.Common.Middle.Vector
             Dim rotationOrigin As Ingr.SP3D.Common.Middle.Vector
 
-            Dim cylinder As Ingr.SP3D.Common.Middle.Geometry3d
+            Dim geometry As Ingr.SP3D.Common.Middle.Geometry3d
             Dim torus As Ingr.SP3D.Common.Middle.Geometry3d
 
             Dim trMatrix As New Ingr.SP3D.Common.Middle.Matrix4X4
@@ -139,10 +139,10 @@ Public Class LLA_PM
                 ' H/1.8 + (H - H/1.8 - (H - H/1.5)) reduces to H/1.5, and the same pattern with
                 ' H/2 in place of H/1.5 reduces to H/2. The radius here is (H/1.5)/1.5/4 = H/9,
                 ' which is 0.00762 for the default H.
-                cylinder = symbolGeometryHelper.CreateCylinder(OccurrenceConnection, ((DimMLLA_H.Value / 1.8) + ((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.8) - ((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.5)))) / 1.5 / 2 / 2, DimMLLA_PM_D.Value / 1.06)
+                geometry = symbolGeometryHelper.CreateCylinder(OccurrenceConnection, ((DimMLLA_H.Value / 1.8) + ((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.8) - ((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.5)))) / 1.5 / 2 / 2, DimMLLA_PM_D.Value / 1.06)
 
-                cylinder.Transform(trMatrix)
-                SimplePhysical.Outputs("Connector6") = cylinder
+                geometry.Transform(trMatrix)
+                SimplePhysical.Outputs("Connector6") = geometry
             End If
 
             ' trMatrix2 is the base frame for every part except Connector6. Its Z reduces to 7H/12
@@ -181,9 +181,9 @@ Public Class LLA_PM
                 ' The profile lies in the X = 0 plane and is closed, because its fifth point
                 ' repeats the first. It is extruded along +X by B from X = -B/2, so Body spans
                 ' -B/2 to B/2.
-                cylinder = New Ingr.SP3D.Common.Middle.Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(BodyShape), New Ingr.SP3D.Common.Middle.Vector(1, 0, 0), DimMLLA_PM_B.Value, True)
-                cylinder.Transform(trMatrix)
-                SimplePhysical.Outputs("Body") = cylinder
+                geometry = New Ingr.SP3D.Common.Middle.Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(BodyShape), New Ingr.SP3D.Common.Middle.Vector(1, 0, 0), DimMLLA_PM_B.Value, True)
+                geometry.Transform(trMatrix)
+                SimplePhysical.Outputs("Body") = geometry
             End If
 
             If DimMLLA_PM_B.Value > 0 Then
@@ -206,9 +206,9 @@ Public Class LLA_PM
                 BodyShape2.Add(New Ingr.SP3D.Common.Middle.Position(0, (-((DimMLLA_W.Value / 1.75) / 2)), (((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.8) - ((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.5))) / 2), False))
                 BodyShape2.Add(New Ingr.SP3D.Common.Middle.Position(0, (-((DimMLLA_W.Value / 1.75) / 2)), (-(((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.8) - ((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.5))) / 2)), False))
 
-                cylinder = New Ingr.SP3D.Common.Middle.Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(BodyShape2), New Ingr.SP3D.Common.Middle.Vector(1, 0, 0), DimMLLA_PM_B.Value, True)
-                cylinder.Transform(trMatrix)
-                SimplePhysical.Outputs("Body2") = cylinder
+                geometry = New Ingr.SP3D.Common.Middle.Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(BodyShape2), New Ingr.SP3D.Common.Middle.Vector(1, 0, 0), DimMLLA_PM_B.Value, True)
+                geometry.Transform(trMatrix)
+                SimplePhysical.Outputs("Body2") = geometry
             End If
 
             ' Dividing by a positive constant does not change the sign, so H / 18 > 0, like the
@@ -286,9 +286,9 @@ Public Class LLA_PM
                 trMatrix = trMatrix2 * trMatrix
 
                 symbolGeometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4)
-                cylinder = symbolGeometryHelper.CreateCylinder(OccurrenceConnection, ((DimMLLA_H.Value / 1.8) + ((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.8) - ((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.5)))) / 1.5 / 2 / 2, DimMLLA_H.Value / 18)
-                cylinder.Transform(trMatrix)
-                SimplePhysical.Outputs("Connector") = cylinder
+                geometry = symbolGeometryHelper.CreateCylinder(OccurrenceConnection, ((DimMLLA_H.Value / 1.8) + ((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.8) - ((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.5)))) / 1.5 / 2 / 2, DimMLLA_H.Value / 18)
+                geometry.Transform(trMatrix)
+                SimplePhysical.Outputs("Connector") = geometry
             End If
 
             If DimMLLA_H.Value / 3.5 > 0 Then
@@ -302,9 +302,9 @@ Public Class LLA_PM
                 trMatrix = trMatrix2 * trMatrix
 
                 symbolGeometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4)
-                cylinder = symbolGeometryHelper.CreateCylinder(OccurrenceConnection, (DimMLLA_H.Value / 1.8 + ((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.8) - ((DimMLLA_H.Value) - (DimMLLA_H.Value / 2)))) / 2, DimMLLA_H.Value / 3.5)
-                cylinder.Transform(trMatrix)
-                SimplePhysical.Outputs("Connector2") = cylinder
+                geometry = symbolGeometryHelper.CreateCylinder(OccurrenceConnection, (DimMLLA_H.Value / 1.8 + ((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.8) - ((DimMLLA_H.Value) - (DimMLLA_H.Value / 2)))) / 2, DimMLLA_H.Value / 3.5)
+                geometry.Transform(trMatrix)
+                SimplePhysical.Outputs("Connector2") = geometry
             End If
 
             If DimMLLA_H.Value / 21 > 0 Then
@@ -315,9 +315,9 @@ Public Class LLA_PM
                 trMatrix = trMatrix2 * trMatrix
 
                 symbolGeometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4)
-                cylinder = symbolGeometryHelper.CreateCylinder(OccurrenceConnection, ((DimMLLA_H.Value / 1.8) + ((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.8) - ((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.5)))) / 1.5 / 2, DimMLLA_H.Value / 21)
-                cylinder.Transform(trMatrix)
-                SimplePhysical.Outputs("Connector3") = cylinder
+                geometry = symbolGeometryHelper.CreateCylinder(OccurrenceConnection, ((DimMLLA_H.Value / 1.8) + ((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.8) - ((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.5)))) / 1.5 / 2, DimMLLA_H.Value / 21)
+                geometry.Transform(trMatrix)
+                SimplePhysical.Outputs("Connector3") = geometry
             End If
 
             ' Connector4's length is E - A - 0.9H, because H/21 + H/2.5 + H/3.5 + H/6 = 0.9H. The
@@ -333,10 +333,10 @@ Public Class LLA_PM
                 trMatrix = trMatrix2 * trMatrix
 
                 symbolGeometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4)
-                cylinder = symbolGeometryHelper.CreateCylinder(OccurrenceConnection, (DimMLLA_H.Value / 1.8 + ((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.8) - ((DimMLLA_H.Value) - (DimMLLA_H.Value / 2)))) / 2, (DimMLLA_PM_E.Value - DimMLLA_A.Value - (DimMLLA_H.Value / 21) - (DimMLLA_H.Value / 2.5) - (DimMLLA_H.Value / 3.5) - ((DimMLLA_H.Value / 18) * 3)))
+                geometry = symbolGeometryHelper.CreateCylinder(OccurrenceConnection, (DimMLLA_H.Value / 1.8 + ((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.8) - ((DimMLLA_H.Value) - (DimMLLA_H.Value / 2)))) / 2, (DimMLLA_PM_E.Value - DimMLLA_A.Value - (DimMLLA_H.Value / 21) - (DimMLLA_H.Value / 2.5) - (DimMLLA_H.Value / 3.5) - ((DimMLLA_H.Value / 18) * 3)))
 
-                cylinder.Transform(trMatrix)
-                SimplePhysical.Outputs("Connector4") = cylinder
+                geometry.Transform(trMatrix)
+                SimplePhysical.Outputs("Connector4") = geometry
             End If
 
             ' The torus has no size test, so Connector5 is always added, even when H is zero.
@@ -377,9 +377,9 @@ Public Class LLA_PM
                 BodyShape3.Add(New Ingr.SP3D.Common.Middle.Position(0, (-((DimMLLA_W.Value / 1.2) / 2)), (((DimMLLA_H.Value - (DimMLLA_H.Value / 1.5))) / 1.5 / 2), False))
                 BodyShape3.Add(New Ingr.SP3D.Common.Middle.Position(0, (-((DimMLLA_W.Value / 1.2) / 2)), (-(((DimMLLA_H.Value - (DimMLLA_H.Value / 1.5))) / 1.5) / 2), False))
 
-                cylinder = New Ingr.SP3D.Common.Middle.Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(BodyShape3), New Ingr.SP3D.Common.Middle.Vector(1, 0, 0), DimMLLA_H.Value * 1.8, True)
-                cylinder.Transform(trMatrix)
-                SimplePhysical.Outputs("Housing") = cylinder
+                geometry = New Ingr.SP3D.Common.Middle.Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(BodyShape3), New Ingr.SP3D.Common.Middle.Vector(1, 0, 0), DimMLLA_H.Value * 1.8, True)
+                geometry.Transform(trMatrix)
+                SimplePhysical.Outputs("Housing") = geometry
             End If
 
             ' The LED length is A - 4.32H, because 1.8 * 2.4 = 4.32. With the defaults this is
@@ -405,9 +405,9 @@ Public Class LLA_PM
                 BodyShape4.Add(New Ingr.SP3D.Common.Middle.Position(0, (-((DimMLLA_W.Value / 1.2) / 2)), (((DimMLLA_H.Value - (DimMLLA_H.Value / 1.5))) / 2), False))
                 BodyShape4.Add(New Ingr.SP3D.Common.Middle.Position(0, (-((DimMLLA_W.Value / 1.2) / 2)), (-(((DimMLLA_H.Value - (DimMLLA_H.Value / 1.5))) / 2)), False))
 
-                cylinder = New Ingr.SP3D.Common.Middle.Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(BodyShape4), New Ingr.SP3D.Common.Middle.Vector(1, 0, 0), DimMLLA_A.Value - DimMLLA_H.Value * 1.8 * 2.4, True)
-                cylinder.Transform(trMatrix)
-                SimplePhysical.Outputs("LED") = cylinder
+                geometry = New Ingr.SP3D.Common.Middle.Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(BodyShape4), New Ingr.SP3D.Common.Middle.Vector(1, 0, 0), DimMLLA_A.Value - DimMLLA_H.Value * 1.8 * 2.4, True)
+                geometry.Transform(trMatrix)
+                SimplePhysical.Outputs("LED") = geometry
             End If
 
             If DimMLLA_H.Value * 5 > 0 Then
@@ -431,9 +431,9 @@ Public Class LLA_PM
                 BodyShape5.Add(New Ingr.SP3D.Common.Middle.Position(0, (-((DimMLLA_W.Value / 1.6) / 2)), ((DimMLLA_H.Value / 12) / 2), False))
                 BodyShape5.Add(New Ingr.SP3D.Common.Middle.Position(0, (-((DimMLLA_W.Value / 1.6) / 2)), (-((DimMLLA_H.Value / 12) / 2)), False))
 
-                cylinder = New Ingr.SP3D.Common.Middle.Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(BodyShape5), New Ingr.SP3D.Common.Middle.Vector(1, 0, 0), DimMLLA_H.Value * 5, True)
-                cylinder.Transform(trMatrix)
-                SimplePhysical.Outputs("Mount") = cylinder
+                geometry = New Ingr.SP3D.Common.Middle.Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(BodyShape5), New Ingr.SP3D.Common.Middle.Vector(1, 0, 0), DimMLLA_H.Value * 5, True)
+                geometry.Transform(trMatrix)
+                SimplePhysical.Outputs("Mount") = geometry
             End If
 
             If DimMLLA_H.Value * 5 > 0 Then
@@ -458,9 +458,9 @@ Public Class LLA_PM
                 BodyShape6.Add(New Ingr.SP3D.Common.Middle.Position(0, (-((DimMLLA_H.Value / 12) / 2)), (((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.8) - ((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.5)) + (DimMLLA_H.Value / 18)) / 2), False))
                 BodyShape6.Add(New Ingr.SP3D.Common.Middle.Position(0, (-((DimMLLA_H.Value / 12) / 2)), (-(((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.8) - ((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.5)) + (DimMLLA_H.Value / 18)) / 2)), False))
 
-                cylinder = New Ingr.SP3D.Common.Middle.Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(BodyShape6), New Ingr.SP3D.Common.Middle.Vector(1, 0, 0), DimMLLA_H.Value * 5, True)
-                cylinder.Transform(trMatrix)
-                SimplePhysical.Outputs("Mount2") = cylinder
+                geometry = New Ingr.SP3D.Common.Middle.Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(BodyShape6), New Ingr.SP3D.Common.Middle.Vector(1, 0, 0), DimMLLA_H.Value * 5, True)
+                geometry.Transform(trMatrix)
+                SimplePhysical.Outputs("Mount2") = geometry
             End If
 
 
@@ -483,9 +483,9 @@ Public Class LLA_PM
                 BodyShape7.Add(New Ingr.SP3D.Common.Middle.Position(0, (-((DimMLLA_H.Value / 12) / 2)), (((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.8) - ((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.5)) + (DimMLLA_H.Value / 18)) / 2), False))
                 BodyShape7.Add(New Ingr.SP3D.Common.Middle.Position(0, (-((DimMLLA_H.Value / 12) / 2)), (-(((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.8) - ((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.5)) + (DimMLLA_H.Value / 18)) / 2)), False))
 
-                cylinder = New Ingr.SP3D.Common.Middle.Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(BodyShape7), New Ingr.SP3D.Common.Middle.Vector(1, 0, 0), DimMLLA_H.Value * 5, True)
-                cylinder.Transform(trMatrix)
-                SimplePhysical.Outputs("Mount3") = cylinder
+                geometry = New Ingr.SP3D.Common.Middle.Projection3d(New Ingr.SP3D.Common.Middle.LineString3d(BodyShape7), New Ingr.SP3D.Common.Middle.Vector(1, 0, 0), DimMLLA_H.Value * 5, True)
+                geometry.Transform(trMatrix)
+                SimplePhysical.Outputs("Mount3") = geometry
             End If
 
             ' The terminal length (B - B/1.08)/12 equals B/162, which is 0.004442 for the default
@@ -499,9 +499,9 @@ Public Class LLA_PM
                 trMatrix = trMatrix2 * trMatrix
 
                 symbolGeometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4)
-                cylinder = symbolGeometryHelper.CreateCylinder(OccurrenceConnection, (DimMLLA_H.Value / 1.8 + ((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.8) - ((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.5)))) / 2, ((DimMLLA_PM_B.Value - (DimMLLA_PM_B.Value / 1.08)) / 12))
-                cylinder.Transform(trMatrix)
-                SimplePhysical.Outputs("Terminal") = cylinder
+                geometry = symbolGeometryHelper.CreateCylinder(OccurrenceConnection, (DimMLLA_H.Value / 1.8 + ((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.8) - ((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.5)))) / 2, ((DimMLLA_PM_B.Value - (DimMLLA_PM_B.Value / 1.08)) / 12))
+                geometry.Transform(trMatrix)
+                SimplePhysical.Outputs("Terminal") = geometry
             End If
 
 
@@ -520,9 +520,9 @@ Public Class LLA_PM
                 trMatrix = trMatrix2 * trMatrix
 
                 symbolGeometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4)
-                cylinder = symbolGeometryHelper.CreateCylinder(OccurrenceConnection, (DimMLLA_H.Value / 1.8 + ((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.8) - ((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.5)))) / 1.5 / 2, (DimMLLA_A.Value - DimMLLA_PM_B.Value - ((DimMLLA_PM_B.Value - (DimMLLA_PM_B.Value / 1.08)) / 12 * 2)) / 2)
-                cylinder.Transform(trMatrix)
-                SimplePhysical.Outputs("Terminal2") = cylinder
+                geometry = symbolGeometryHelper.CreateCylinder(OccurrenceConnection, (DimMLLA_H.Value / 1.8 + ((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.8) - ((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.5)))) / 1.5 / 2, (DimMLLA_A.Value - DimMLLA_PM_B.Value - ((DimMLLA_PM_B.Value - (DimMLLA_PM_B.Value / 1.08)) / 12 * 2)) / 2)
+                geometry.Transform(trMatrix)
+                SimplePhysical.Outputs("Terminal2") = geometry
             End If
 
             If ((DimMLLA_PM_B.Value - (DimMLLA_PM_B.Value / 1.08)) / 12) > 0 Then
@@ -534,9 +534,9 @@ Public Class LLA_PM
                 trMatrix = trMatrix2 * trMatrix
 
                 symbolGeometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4)
-                cylinder = symbolGeometryHelper.CreateCylinder(OccurrenceConnection, (DimMLLA_H.Value / 1.8 + ((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.8) - ((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.5)))) / 2, ((DimMLLA_PM_B.Value - (DimMLLA_PM_B.Value / 1.08)) / 12))
-                cylinder.Transform(trMatrix)
-                SimplePhysical.Outputs("Terminal3") = cylinder
+                geometry = symbolGeometryHelper.CreateCylinder(OccurrenceConnection, (DimMLLA_H.Value / 1.8 + ((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.8) - ((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.5)))) / 2, ((DimMLLA_PM_B.Value - (DimMLLA_PM_B.Value / 1.08)) / 12))
+                geometry.Transform(trMatrix)
+                SimplePhysical.Outputs("Terminal3") = geometry
             End If
 
             If (DimMLLA_A.Value - DimMLLA_PM_B.Value - ((DimMLLA_PM_B.Value - (DimMLLA_PM_B.Value / 1.08)) / 12 * 2)) / 2 > 0 Then
@@ -548,9 +548,9 @@ Public Class LLA_PM
                 trMatrix = trMatrix2 * trMatrix
 
                 symbolGeometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4)
-                cylinder = symbolGeometryHelper.CreateCylinder(OccurrenceConnection, (DimMLLA_H.Value / 1.8 + ((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.8) - ((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.5)))) / 1.5 / 2, (DimMLLA_A.Value - DimMLLA_PM_B.Value - ((DimMLLA_PM_B.Value - (DimMLLA_PM_B.Value / 1.08)) / 12 * 2)) / 2)
-                cylinder.Transform(trMatrix)
-                SimplePhysical.Outputs("Terminal4") = cylinder
+                geometry = symbolGeometryHelper.CreateCylinder(OccurrenceConnection, (DimMLLA_H.Value / 1.8 + ((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.8) - ((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.5)))) / 1.5 / 2, (DimMLLA_A.Value - DimMLLA_PM_B.Value - ((DimMLLA_PM_B.Value - (DimMLLA_PM_B.Value / 1.08)) / 12 * 2)) / 2)
+                geometry.Transform(trMatrix)
+                SimplePhysical.Outputs("Terminal4") = geometry
             End If
 
             ' The X offset A/2 - D cancels trMatrix2's -A/2 + D, so every part composed through
@@ -690,9 +690,9 @@ Public Class LLA_PM
                 trMatrix = trMatrix3 * trMatrix
                 trMatrix = trMatrix2 * trMatrix
                 symbolGeometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4)
-                cylinder = symbolGeometryHelper.CreateCylinder(OccurrenceConnection, ((DimMLLA_H.Value / 1.8 + ((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.8) - ((DimMLLA_H.Value) - (DimMLLA_H.Value / 2)))) / 2), DimMLLA_H.Value / 4)
-                cylinder.Transform(trMatrix)
-                SimplePhysical.Outputs("Connector10") = cylinder
+                geometry = symbolGeometryHelper.CreateCylinder(OccurrenceConnection, ((DimMLLA_H.Value / 1.8 + ((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.8) - ((DimMLLA_H.Value) - (DimMLLA_H.Value / 2)))) / 2), DimMLLA_H.Value / 4)
+                geometry.Transform(trMatrix)
+                SimplePhysical.Outputs("Connector10") = geometry
             End If
 
             If DimMLLA_H.Value / 4 > 0 Then
@@ -704,9 +704,9 @@ Public Class LLA_PM
                 trMatrix = trMatrix3 * trMatrix
                 trMatrix = trMatrix2 * trMatrix
                 symbolGeometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4)
-                cylinder = symbolGeometryHelper.CreateCylinder(OccurrenceConnection, ((DimMLLA_H.Value / 1.8 + ((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.8) - ((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.5)))) / 1.5 / 2 / 2), DimMLLA_H.Value / 4)
-                cylinder.Transform(trMatrix)
-                SimplePhysical.Outputs("Connector7") = cylinder
+                geometry = symbolGeometryHelper.CreateCylinder(OccurrenceConnection, ((DimMLLA_H.Value / 1.8 + ((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.8) - ((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.5)))) / 1.5 / 2 / 2), DimMLLA_H.Value / 4)
+                geometry.Transform(trMatrix)
+                SimplePhysical.Outputs("Connector7") = geometry
             End If
 
             If DimMLLA_H.Value / 4 > 0 Then
@@ -718,9 +718,9 @@ Public Class LLA_PM
                 trMatrix = trMatrix3 * trMatrix
                 trMatrix = trMatrix2 * trMatrix
                 symbolGeometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4)
-                cylinder = symbolGeometryHelper.CreateCylinder(OccurrenceConnection, (DimMLLA_H.Value / 1.8 + ((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.8) - ((DimMLLA_H.Value) - (DimMLLA_H.Value / 2)))) / 2, DimMLLA_H.Value / 4)
-                cylinder.Transform(trMatrix)
-                SimplePhysical.Outputs("Connector8") = cylinder
+                geometry = symbolGeometryHelper.CreateCylinder(OccurrenceConnection, (DimMLLA_H.Value / 1.8 + ((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.8) - ((DimMLLA_H.Value) - (DimMLLA_H.Value / 2)))) / 2, DimMLLA_H.Value / 4)
+                geometry.Transform(trMatrix)
+                SimplePhysical.Outputs("Connector8") = geometry
             End If
 
 
@@ -733,9 +733,9 @@ Public Class LLA_PM
                 trMatrix = trMatrix3 * trMatrix
                 trMatrix = trMatrix2 * trMatrix
                 symbolGeometryHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4)
-                cylinder = symbolGeometryHelper.CreateCylinder(OccurrenceConnection, ((DimMLLA_H.Value / 1.8 + ((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.8) - ((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.5)))) / 1.5 / 2), DimMLLA_H.Value / 21)
-                cylinder.Transform(trMatrix)
-                SimplePhysical.Outputs("Connector9") = cylinder
+                geometry = symbolGeometryHelper.CreateCylinder(OccurrenceConnection, ((DimMLLA_H.Value / 1.8 + ((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.8) - ((DimMLLA_H.Value) - (DimMLLA_H.Value / 1.5)))) / 1.5 / 2), DimMLLA_H.Value / 21)
+                geometry.Transform(trMatrix)
+                SimplePhysical.Outputs("Connector9") = geometry
             End If
         Catch ex As Exception
             ' Throw with no operand rethrows the same exception and keeps its original stack

@@ -813,9 +813,9 @@ Public Class MLLA_OCW
         ' pointing out of that end. Premultiplying by _equipment.Matrix carries the point into
         ' model coordinates, so the port follows the equipment's placement.
         Dim eulerAngles As Vector = New Vector((0.0), (0.0), (0.0))
-        Dim origin As Matrix4X4 = _equipment.Matrix * CType(GetTransformationMatrix(translate, eulerAngles), Matrix4X4)
-        cablePort.Location = origin.Origin
-        cablePort.NormalVector = origin.XAxis
+        Dim portMatrix As Matrix4X4 = _equipment.Matrix * CType(GetTransformationMatrix(translate, eulerAngles), Matrix4X4)
+        cablePort.Location = portMatrix.Origin
+        cablePort.NormalVector = portMatrix.XAxis
     End Sub
 #End Region
 
@@ -844,9 +844,9 @@ Public Class MLLA_OCW
         ' This mirrors port 1 at -DimLength / 2. The yaw of π turns the X axis around, so the
         ' normal is -X and again points away from the fixture.
         Dim eulerAngles As Vector = New Vector((0.0), (0.0), (Math.PI))
-        Dim origin As Matrix4X4 = _equipment.Matrix * CType(GetTransformationMatrix(translate, eulerAngles), Matrix4X4)
-        cablePort.Location = origin.Origin
-        cablePort.NormalVector = origin.XAxis
+        Dim portMatrix As Matrix4X4 = _equipment.Matrix * CType(GetTransformationMatrix(translate, eulerAngles), Matrix4X4)
+        cablePort.Location = portMatrix.Origin
+        cablePort.NormalVector = portMatrix.XAxis
     End Sub
 #End Region
 
@@ -876,9 +876,9 @@ Public Class MLLA_OCW
         ' normal therefore stays perpendicular to the top face for any LED roll, and at r = 0 it
         ' points straight up.
         Dim eulerAngles As Vector = New Vector((0.0), (-1.5707963267948966 - DimLEDRotAngle.Value), (1.5707963267948966))
-        Dim origin As Matrix4X4 = _equipment.Matrix * CType(GetTransformationMatrix(translate, eulerAngles), Matrix4X4)
-        cablePort.Location = origin.Origin
-        cablePort.NormalVector = origin.XAxis
+        Dim portMatrix As Matrix4X4 = _equipment.Matrix * CType(GetTransformationMatrix(translate, eulerAngles), Matrix4X4)
+        cablePort.Location = portMatrix.Origin
+        cablePort.NormalVector = portMatrix.XAxis
     End Sub
 #End Region
 
