@@ -92,20 +92,20 @@ Public Class LLA_MPM
         ' Half-angle sines and cosines for a unit quaternion: X turns by eulerAngles.X, Y by
         ' eulerAngles.Y, Z by eulerAngles.Z. Angles are in radians, as Math.Sin and Math.Cos
         ' expect.
-        Dim ch As Double = Math.Sin(eulerAngles.Y / 2)
-        Dim cha As Double = Math.Cos(eulerAngles.Y / 2)
-        Dim ca As Double = Math.Sin(eulerAngles.Z / 2)
-        Dim caa As Double = Math.Cos(eulerAngles.Z / 2)
-        Dim bh As Double = Math.Sin(eulerAngles.X / 2)
-        Dim bha As Double = Math.Cos(eulerAngles.X / 2)
-        Dim chaCaa As Double = cha * caa
-        Dim chCa As Double = ch * ca
+        Dim sy As Double = Math.Sin(eulerAngles.Y / 2)
+        Dim cy As Double = Math.Cos(eulerAngles.Y / 2)
+        Dim sz As Double = Math.Sin(eulerAngles.Z / 2)
+        Dim cz As Double = Math.Cos(eulerAngles.Z / 2)
+        Dim sx As Double = Math.Sin(eulerAngles.X / 2)
+        Dim cx As Double = Math.Cos(eulerAngles.X / 2)
+        Dim cyCz As Double = cy * cz
+        Dim sySz As Double = sy * sz
         ' x, y, z and q0 are the quaternion's vector part and scalar part. Zero angles give q0
         ' = 1 and x = y = z = 0, which makes the rotation part the identity.
-        Dim x As Double = bh * chaCaa - bha * chCa
-        Dim y As Double = bha * ch * caa + bh * cha * ca
-        Dim z As Double = bha * cha * ca - bh * ch * caa
-        Dim q0 As Double = bha * chaCaa + bh * chCa
+        Dim x As Double = sx * cyCz - cx * sySz
+        Dim y As Double = cx * sy * cz + sx * cy * sz
+        Dim z As Double = cx * cy * sz - sx * sy * cz
+        Dim q0 As Double = cx * cyCz + sx * sySz
         Dim rotatedMatrix As New Matrix4X4()
 
         ' Slots 0-2, 4-6 and 8-10 take the rotated axes and 12-14 the translation. Slots 3, 7

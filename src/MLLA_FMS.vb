@@ -165,32 +165,32 @@ Public Class MLLA_FMS
     ''' <summary>
     ''' Builds a placement matrix from a translation and from rotation angles in radians about
     ''' X, Y and Z. The half angles become a quaternion in the Z, then Y, then X (yaw, pitch,
-    ''' roll) form. CosA, CosC and CosE hold the sines, and CosB, CosD and CosF the cosines, of
+    ''' roll) form. SinY, SinZ and SinX hold the sines, and CosY, CosZ and CosX the cosines, of
     ''' half the Y, Z and X angles. The function declares no return type, so it returns Object,
     ''' and callers get a Matrix4X4 back by assignment or CType.
     ''' </summary>
     Private Function GetTransformationMatrix(ByVal translation As Vector, ByVal eulerAngles As Vector)
 
         ' Set up the individual angle variables
-        Dim CosA As Double = Math.Sin(eulerAngles.Y / 2)
-        Dim CosB As Double = Math.Cos(eulerAngles.Y / 2)
-        Dim CosC As Double = Math.Sin(eulerAngles.Z / 2)
-        Dim CosD As Double = Math.Cos(eulerAngles.Z / 2)
-        Dim CosE As Double = Math.Sin(eulerAngles.X / 2)
-        Dim CosF As Double = Math.Cos(eulerAngles.X / 2)
+        Dim SinY As Double = Math.Sin(eulerAngles.Y / 2)
+        Dim CosY As Double = Math.Cos(eulerAngles.Y / 2)
+        Dim SinZ As Double = Math.Sin(eulerAngles.Z / 2)
+        Dim CosZ As Double = Math.Cos(eulerAngles.Z / 2)
+        Dim SinX As Double = Math.Sin(eulerAngles.X / 2)
+        Dim CosX As Double = Math.Cos(eulerAngles.X / 2)
 
-        ' CosAB is cos(Y/2)·cos(Z/2) and SinAB is sin(Y/2)·sin(Z/2). Both are shared by the X
+        ' CosYCosZ is cos(Y/2)·cos(Z/2) and SinYSinZ is sin(Y/2)·sin(Z/2). Both are shared by the X
         ' and W terms.
-        Dim CosAB As Double = CosB * CosD
-        Dim SinAB As Double = CosA * CosC
+        Dim CosYCosZ As Double = CosY * CosZ
+        Dim SinYSinZ As Double = SinY * SinZ
 
 
         ' Zero angles give X, Y and Z of 0 and W of 1, so the rotation part is the identity
         ' and only the translation is left. The main frame and the flush frame rely on this.
-        Dim QuaternionX As Double = CosE * CosAB - CosF * SinAB
-        Dim QuaternionY As Double = CosF * CosA * CosD + CosE * CosB * CosC
-        Dim QuaternionZ As Double = CosF * CosB * CosC - CosE * CosA * CosD
-        Dim QuaternionW As Double = CosF * CosAB + CosE * SinAB
+        Dim QuaternionX As Double = SinX * CosYCosZ - CosX * SinYSinZ
+        Dim QuaternionY As Double = CosX * SinY * CosZ + SinX * CosY * SinZ
+        Dim QuaternionZ As Double = CosX * CosY * SinZ - SinX * SinY * CosZ
+        Dim QuaternionW As Double = CosX * CosYCosZ + SinX * SinYSinZ
 
         ' Calculate the resulting matrix
         Dim mat As New Matrix4X4

@@ -126,26 +126,26 @@ Public Class MLLA_OCW
         'Get the tranformation matrix from the translation vector and
         'Euler angles (x - roll, y - pitch, z - yaw) vector.
 
-        Dim Hz, Hy, Hx As Double
-        ' Hz and Hy are the sine and cosine of half the pitch, Hx and Hw of half the yaw, and Hq
-        ' and q of half the roll. Example: a pitch of π/2 with no roll or yaw gives Hz = Hy =
+        Dim sinPitch, cosPitch, sinYaw As Double
+        ' sinPitch and cosPitch are the sine and cosine of half the pitch, sinYaw and cosYaw of half the yaw, and sinRoll
+        ' and cosRoll of half the roll. Example: a pitch of π/2 with no roll or yaw gives sinPitch = cosPitch =
         ' 0.7071, so x = z = 0 and y = w = 0.7071.
-        Hz = Math.Sin(eulerAngles.Y / 2)
-        Hy = Math.Cos(eulerAngles.Y / 2)
-        Hx = Math.Sin(eulerAngles.Z / 2)
-        Dim Hw As Double = Math.Cos(eulerAngles.Z / 2)
-        Dim Hq As Double = Math.Sin(eulerAngles.X / 2)
-        Dim q As Double = Math.Cos(eulerAngles.X / 2)
+        sinPitch = Math.Sin(eulerAngles.Y / 2)
+        cosPitch = Math.Cos(eulerAngles.Y / 2)
+        sinYaw = Math.Sin(eulerAngles.Z / 2)
+        Dim cosYaw As Double = Math.Cos(eulerAngles.Z / 2)
+        Dim sinRoll As Double = Math.Sin(eulerAngles.X / 2)
+        Dim cosRoll As Double = Math.Cos(eulerAngles.X / 2)
 
-        Dim YW As Double = Hy * Hw
-        Dim ZX As Double = Hz * Hx
+        Dim cosPitchCosYaw As Double = cosPitch * cosYaw
+        Dim sinPitchSinYaw As Double = sinPitch * sinYaw
 
         'Imaginary parts of the quaternion
-        Dim x As Double = Hq * YW - q * ZX
-        Dim y As Double = q * Hz * Hw + Hq * Hy * Hx
-        Dim z As Double = q * Hy * Hx - Hq * Hz * Hw
+        Dim x As Double = sinRoll * cosPitchCosYaw - cosRoll * sinPitchSinYaw
+        Dim y As Double = cosRoll * sinPitch * cosYaw + sinRoll * cosPitch * sinYaw
+        Dim z As Double = cosRoll * cosPitch * sinYaw - sinRoll * sinPitch * cosYaw
         'Real part of the quaternion
-        Dim w As Double = q * YW + Hq * ZX
+        Dim w As Double = cosRoll * cosPitchCosYaw + sinRoll * sinPitchSinYaw
 
         ' Values are stored column by column. Indices 0-3 are the image of the X axis, 4-7 of Y
         ' and 8-11 of Z, and 12-14 hold the translation. In the pitch π/2 example, index 2 becomes
