@@ -480,14 +480,13 @@ Public Class MLLA_PMS
         ' DimCPHeight), so the connection point sits on the conduit end.
         Dim translation As Vector = New Vector(Me.DimLength.Value / 2.0, 0, -(Me.DimHeight.Value - Me.DimCPHeight.Value))
         Dim eulerAngles As Vector = New Vector(0, 0, 0)
-        Dim doVectorInput As DistributionPort = CType(cablePort, GenericPort)
         ' The equipment matrix is applied on top of the local placement, so the port follows
         ' the equipment when it moves or rotates.
         Dim portMatrix As Matrix4X4 = Me._equipment.Matrix * CType(GetTransformationMatrix(translation, eulerAngles), Matrix4X4)
-        doVectorInput.Location = portMatrix.Origin
+        cablePort.Location = portMatrix.Origin
         ' With zero rotation the local +X becomes the normal, pointing outward from the +X
         ' end.
-        doVectorInput.NormalVector = portMatrix.XAxis
+        cablePort.NormalVector = portMatrix.XAxis
     End Sub
     Private Function CreateCablePort2() As BusinessObject
         Dim cablePort As CablePort = New CablePort(_equipment.Part.PartNumber,
@@ -506,10 +505,9 @@ Public Class MLLA_PMS
         Dim translation As Vector = New Vector(-Me.DimLength.Value / 2.0, 0, -(Me.DimHeight.Value - Me.DimCPHeight.Value))
         ' The half turn about Z flips the normal to -X, pointing outward from the -X end.
         Dim eulerAngles As Vector = New Vector(0, 0, PI)
-        Dim doVectorInput As DistributionPort = CType(cablePort, GenericPort)
         Dim portMatrix As Matrix4X4 = Me._equipment.Matrix * CType(GetTransformationMatrix(translation, eulerAngles), Matrix4X4)
-        doVectorInput.Location = portMatrix.Origin
-        doVectorInput.NormalVector = portMatrix.XAxis
+        cablePort.Location = portMatrix.Origin
+        cablePort.NormalVector = portMatrix.XAxis
 
     End Sub
     Private Function CreateCablePort3() As BusinessObject
@@ -531,11 +529,10 @@ Public Class MLLA_PMS
         Dim eulerAngles As Vector = New Vector(0, -PI / 2, 0)
 
 
-        Dim doVectorInput As DistributionPort = CType(cablePort, GenericPort)
 
         Dim portMatrix As Matrix4X4 = Me._equipment.Matrix * CType(GetTransformationMatrix(translation, eulerAngles), Matrix4X4)
-        doVectorInput.Location = portMatrix.Origin
-        doVectorInput.NormalVector = portMatrix.XAxis
+        cablePort.Location = portMatrix.Origin
+        cablePort.NormalVector = portMatrix.XAxis
 
     End Sub
     'Create Datum Point 1
