@@ -107,25 +107,25 @@ Public Class PLLA_OCW : Inherits EquipmentAssemblyDefinition
         Dim sinA As Double = System.Math.Sin(eulerAngles.X / 2)
         Dim cosA As Double = System.Math.Cos(eulerAngles.X / 2)
 
-        Dim w As Double = cosB * cosH
-        Dim x As Double = sinB * sinH
-        Dim y As Double = sinA * w - cosA * x
-        Dim z As Double = cosA * sinB * cosH + sinA * cosB * sinH
-        Dim rot4yy As Double = cosA * cosB * sinH - sinA * sinB * cosH
-        Dim rot4xy As Double = cosA * w + sinA * x
+        Dim cosBcosH As Double = cosB * cosH
+        Dim sinBsinH As Double = sinB * sinH
+        Dim x As Double = sinA * cosBcosH - cosA * sinBsinH
+        Dim y As Double = cosA * sinB * cosH + sinA * cosB * sinH
+        Dim z As Double = cosA * cosB * sinH - sinA * sinB * cosH
+        Dim w As Double = cosA * cosBcosH + sinA * sinBsinH
 
         Dim GBXform As New Matrix4X4
-        GBXform.SetIndexValue(0, rot4xy * rot4xy + y * y - z * z - rot4yy * rot4yy)
-        GBXform.SetIndexValue(1, 2.0 * y * z + 2.0 * rot4xy * rot4yy)
-        GBXform.SetIndexValue(2, 2.0 * y * rot4yy - 2.0 * rot4xy * z)
+        GBXform.SetIndexValue(0, w * w + x * x - y * y - z * z)
+        GBXform.SetIndexValue(1, 2.0 * x * y + 2.0 * w * z)
+        GBXform.SetIndexValue(2, 2.0 * x * z - 2.0 * w * y)
         GBXform.SetIndexValue(3, 0.0)
-        GBXform.SetIndexValue(4, 2.0 * y * z - 2.0 * rot4xy * rot4yy)
-        GBXform.SetIndexValue(5, rot4xy * rot4xy - y * y + z * z - rot4yy * rot4yy)
-        GBXform.SetIndexValue(6, 2.0 * z * rot4yy + 2.0 * rot4xy * y)
+        GBXform.SetIndexValue(4, 2.0 * x * y - 2.0 * w * z)
+        GBXform.SetIndexValue(5, w * w - x * x + y * y - z * z)
+        GBXform.SetIndexValue(6, 2.0 * y * z + 2.0 * w * x)
         GBXform.SetIndexValue(7, 0.0)
-        GBXform.SetIndexValue(8, 2.0 * y * rot4yy + 2.0 * rot4xy * z)
-        GBXform.SetIndexValue(9, 2.0 * z * rot4yy - 2.0 * rot4xy * y)
-        GBXform.SetIndexValue(10, rot4xy * rot4xy - y * y - z * z + rot4yy * rot4yy)
+        GBXform.SetIndexValue(8, 2.0 * x * z + 2.0 * w * y)
+        GBXform.SetIndexValue(9, 2.0 * y * z - 2.0 * w * x)
+        GBXform.SetIndexValue(10, w * w - x * x - y * y + z * z)
         GBXform.SetIndexValue(11, 0.0)
         GBXform.SetIndexValue(12, translation.X)
         GBXform.SetIndexValue(13, translation.Y)

@@ -134,50 +134,46 @@ Public Class PLLA_PMK
         'Creates a transform based on the input translation and Euler angle rotation
         '********************************************************************************
         'Build a quaternion from euler angles
-        Dim sinZ_2, cosZ_2, sinY_2, cosY_2, sinX_2, cosX_2 As Double
-        ' The half-angle of eulerAngles.Y goes into the variables named sinZ_2/cosZ_2, and the
-        ' half-angle of eulerAngles.Z into sinY_2/cosY_2. The formulas below depend on that
-        ' pairing, so swapping the names or their sources changes which axis each angle turns
-        ' about.
-        sinZ_2 = Math.Sin(eulerAngles.Y / 2)
-        cosZ_2 = Math.Cos(eulerAngles.Y / 2)
-        sinY_2 = Math.Sin(eulerAngles.Z / 2)
-        cosY_2 = Math.Cos(eulerAngles.Z / 2)
+        Dim sinY_2, cosY_2, sinZ_2, cosZ_2, sinX_2, cosX_2 As Double
+        sinY_2 = Math.Sin(eulerAngles.Y / 2)
+        cosY_2 = Math.Cos(eulerAngles.Y / 2)
+        sinZ_2 = Math.Sin(eulerAngles.Z / 2)
+        cosZ_2 = Math.Cos(eulerAngles.Z / 2)
         sinX_2 = Math.Sin(eulerAngles.X / 2)
         cosX_2 = Math.Cos(eulerAngles.X / 2)
-        Dim quaW, quaX As Double
-        quaW = cosZ_2 * cosY_2
-        quaX = sinZ_2 * sinY_2
-        Dim quaternionW, quaternionX, quaternionY, quaternionZ As Double
-        ' In the matrix below, quaternionZ acts as the scalar part, and quaternionW, quaternionX
-        ' and quaternionY act as the X, Y and Z vector parts. Example: angles (0, 0, 0) give
-        ' quaternionZ = 1 and the rest 0, which is the identity. Angles (0, 0, π) give quaternionY
+        Dim cosYcosZ, sinYsinZ As Double
+        cosYcosZ = cosY_2 * cosZ_2
+        sinYsinZ = sinY_2 * sinZ_2
+        Dim quaternionX, quaternionY, quaternionZ, quaternionW As Double
+        ' In the matrix below, quaternionW acts as the scalar part, and quaternionX, quaternionY
+        ' and quaternionZ act as the X, Y and Z vector parts. Example: angles (0, 0, 0) give
+        ' quaternionW = 1 and the rest 0, which is the identity. Angles (0, 0, π) give quaternionZ
         ' = 1 and the rest 0, which is a half turn about Z.
-        quaternionW = sinX_2 * quaW - cosX_2 * quaX
-        quaternionX = cosX_2 * sinZ_2 * cosY_2 + sinX_2 * cosZ_2 * sinY_2
-        quaternionY = cosX_2 * cosZ_2 * sinY_2 - sinX_2 * sinZ_2 * cosY_2
-        quaternionZ = cosX_2 * quaW + sinX_2 * quaX
+        quaternionX = sinX_2 * cosYcosZ - cosX_2 * sinYsinZ
+        quaternionY = cosX_2 * sinY_2 * cosZ_2 + sinX_2 * cosY_2 * sinZ_2
+        quaternionZ = cosX_2 * cosY_2 * sinZ_2 - sinX_2 * sinY_2 * cosZ_2
+        quaternionW = cosX_2 * cosYcosZ + sinX_2 * sinYsinZ
 
         'Build the transform from the rotation and the translation
         Dim transform As Matrix4X4 = New Matrix4X4()
         ' Indices 0–2 receive the image of the local X axis. Worked values: angles (0, −π/2, 0)
         ' give (0, 0, 1), so an outline projected along local +X grows along +Z. Angles (0, π/2,
         ' 0) give (0, 0, −1). Angles (0, 0, π) give (−1, 0, 0). Angles (0, 0, π/2) give (0, 1, 0).
-        transform.SetIndexValue(0, quaternionZ * quaternionZ + quaternionW * quaternionW - quaternionX * quaternionX - quaternionY * quaternionY)
-        transform.SetIndexValue(1, 2 * quaternionW * quaternionX + 2 * quaternionZ * quaternionY)
-        transform.SetIndexValue(2, 2 * quaternionW * quaternionY - 2 * quaternionZ * quaternionX)
+        transform.SetIndexValue(0, quaternionW * quaternionW + quaternionX * quaternionX - quaternionY * quaternionY - quaternionZ * quaternionZ)
+        transform.SetIndexValue(1, 2 * quaternionX * quaternionY + 2 * quaternionW * quaternionZ)
+        transform.SetIndexValue(2, 2 * quaternionX * quaternionZ - 2 * quaternionW * quaternionY)
         transform.SetIndexValue(3, 0)
 
         ' Indices 4–6 receive the image of the local Y axis.
-        transform.SetIndexValue(4, 2 * quaternionW * quaternionX - 2 * quaternionZ * quaternionY)
-        transform.SetIndexValue(5, quaternionZ * quaternionZ - quaternionW * quaternionW + quaternionX * quaternionX - quaternionY * quaternionY)
-        transform.SetIndexValue(6, 2 * quaternionX * quaternionY + 2 * quaternionZ * quaternionW)
+        transform.SetIndexValue(4, 2 * quaternionX * quaternionY - 2 * quaternionW * quaternionZ)
+        transform.SetIndexValue(5, quaternionW * quaternionW - quaternionX * quaternionX + quaternionY * quaternionY - quaternionZ * quaternionZ)
+        transform.SetIndexValue(6, 2 * quaternionY * quaternionZ + 2 * quaternionW * quaternionX)
         transform.SetIndexValue(7, 0)
 
         ' Indices 8–10 receive the image of the local Z axis.
-        transform.SetIndexValue(8, 2 * quaternionW * quaternionY + 2 * quaternionZ * quaternionX)
-        transform.SetIndexValue(9, 2 * quaternionX * quaternionY - 2 * quaternionZ * quaternionW)
-        transform.SetIndexValue(10, quaternionZ * quaternionZ - quaternionW * quaternionW - quaternionX * quaternionX + quaternionY * quaternionY)
+        transform.SetIndexValue(8, 2 * quaternionX * quaternionZ + 2 * quaternionW * quaternionY)
+        transform.SetIndexValue(9, 2 * quaternionY * quaternionZ - 2 * quaternionW * quaternionX)
+        transform.SetIndexValue(10, quaternionW * quaternionW - quaternionX * quaternionX - quaternionY * quaternionY + quaternionZ * quaternionZ)
         transform.SetIndexValue(11, 0)
 
         ' The translation goes into 12–14, with 3, 7 and 11 left at 0 and 15 at 1. The port code

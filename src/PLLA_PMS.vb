@@ -108,40 +108,37 @@ Public Class PLLA_PMS
         ' Builds a rotation from X, Y and Z angles in radians using half-angle products. The
         ' translation goes in indices 12–14 and 1 in index 15. All-zero angles give 1 at
         ' indices 0, 5 and 10 and 0 in the other rotation cells.
-        Dim cosX2, sinX2, cosY2, sinY2, cosZ2, sinZ2 As Double
-        ' Each variable named cos holds a sine and each named sin holds a cosine. The products
-        ' below are written against these values, so renaming or swapping one pair alone
-        ' changes every matrix cell.
-        cosY2 = Math.Sin(eulerAngles.Y / 2)
-        sinY2 = Math.Cos(eulerAngles.Y / 2)
-        cosZ2 = Math.Sin(eulerAngles.Z / 2)
-        sinZ2 = Math.Cos(eulerAngles.Z / 2)
-        cosX2 = Math.Sin(eulerAngles.X / 2)
-        sinX2 = Math.Cos(eulerAngles.X / 2)
+        Dim sinX2, cosX2, sinY2, cosY2, sinZ2, cosZ2 As Double
+        sinY2 = Math.Sin(eulerAngles.Y / 2)
+        cosY2 = Math.Cos(eulerAngles.Y / 2)
+        sinZ2 = Math.Sin(eulerAngles.Z / 2)
+        cosZ2 = Math.Cos(eulerAngles.Z / 2)
+        sinX2 = Math.Sin(eulerAngles.X / 2)
+        cosX2 = Math.Cos(eulerAngles.X / 2)
 
-        Dim w As Double = sinY2 * sinZ2
-        Dim x As Double = cosY2 * cosZ2
-        Dim y As Double = cosX2 * w - sinX2 * x
-        Dim z As Double = sinX2 * cosY2 * sinZ2 + cosX2 * sinY2 * cosZ2
-        Dim os As Double = sinX2 * sinY2 * cosZ2 - cosX2 * cosY2 * sinZ2
-        Dim ow As Double = sinX2 * w + cosX2 * x
+        Dim cosY2cosZ2 As Double = cosY2 * cosZ2
+        Dim sinY2sinZ2 As Double = sinY2 * sinZ2
+        Dim x As Double = sinX2 * cosY2cosZ2 - cosX2 * sinY2sinZ2
+        Dim y As Double = cosX2 * sinY2 * cosZ2 + sinX2 * cosY2 * sinZ2
+        Dim z As Double = cosX2 * cosY2 * sinZ2 - sinX2 * sinY2 * cosZ2
+        Dim w As Double = cosX2 * cosY2cosZ2 + sinX2 * sinY2sinZ2
 
         Dim TransformationMat As New Matrix4X4()
         ' Worked values: Y = 90° gives 0 at index 0, −1 at index 2, 1 at index 8 and 0 at
         ' index 10. Y = −90° gives 1 at index 2. Z = 180° gives −1 at indices 0 and 5.
-        TransformationMat.SetIndexValue(0, (ow * ow) + (y * y) - (z * z) - (os * os))
-        TransformationMat.SetIndexValue(1, 2 * y * z + 2 * ow * os)
-        TransformationMat.SetIndexValue(2, 2 * y * os - 2 * ow * z)
+        TransformationMat.SetIndexValue(0, (w * w) + (x * x) - (y * y) - (z * z))
+        TransformationMat.SetIndexValue(1, 2 * x * y + 2 * w * z)
+        TransformationMat.SetIndexValue(2, 2 * x * z - 2 * w * y)
         TransformationMat.SetIndexValue(3, 0)
 
-        TransformationMat.SetIndexValue(4, 2 * y * z - 2 * ow * os)
-        TransformationMat.SetIndexValue(5, ow * ow - y * y + z * z - os * os)
-        TransformationMat.SetIndexValue(6, 2 * z * os + 2 * ow * y)
+        TransformationMat.SetIndexValue(4, 2 * x * y - 2 * w * z)
+        TransformationMat.SetIndexValue(5, w * w - x * x + y * y - z * z)
+        TransformationMat.SetIndexValue(6, 2 * y * z + 2 * w * x)
         TransformationMat.SetIndexValue(7, 0)
 
-        TransformationMat.SetIndexValue(8, 2 * y * os + 2 * ow * z)
-        TransformationMat.SetIndexValue(9, 2 * z * os - 2 * ow * y)
-        TransformationMat.SetIndexValue(10, ow * ow - y * y - z * z + os * os)
+        TransformationMat.SetIndexValue(8, 2 * x * z + 2 * w * y)
+        TransformationMat.SetIndexValue(9, 2 * y * z - 2 * w * x)
+        TransformationMat.SetIndexValue(10, w * w - x * x - y * y + z * z)
         TransformationMat.SetIndexValue(11, 0)
 
         TransformationMat.SetIndexValue(12, translation.X)

@@ -85,32 +85,32 @@ Public Class V65Base
         Dim cpsi2 As Double = Math.Cos(eulerAngles.X / 2.0)
         Dim spsi2 As Double = Math.Sin(eulerAngles.X / 2.0)
 
-        ' x6, x3, x4 and x5 are the scalar and the X, Y and Z parts of the unit quaternion for
+        ' qw, qx, qy and qz are the scalar and the X, Y and Z parts of the unit quaternion for
         ' that rotation. The entries below are the quaternion-to-matrix expansion, so they
         ' must stay consistent with one another or the result is no longer a pure rotation.
-        Dim x1 As Double = cphi2 * ctht2
-        Dim x2 As Double = sphi2 * stht2
-        Dim x3 As Double = spsi2 * x1 - cpsi2 * x2
-        Dim x4 As Double = cpsi2 * sphi2 * ctht2 + spsi2 * cphi2 * stht2
-        Dim x5 As Double = cpsi2 * cphi2 * stht2 - spsi2 * sphi2 * ctht2
-        Dim x6 As Double = cpsi2 * x1 + spsi2 * x2
+        Dim cphi2ctht2 As Double = cphi2 * ctht2
+        Dim sphi2stht2 As Double = sphi2 * stht2
+        Dim qx As Double = spsi2 * cphi2ctht2 - cpsi2 * sphi2stht2
+        Dim qy As Double = cpsi2 * sphi2 * ctht2 + spsi2 * cphi2 * stht2
+        Dim qz As Double = cpsi2 * cphi2 * stht2 - spsi2 * sphi2 * ctht2
+        Dim qw As Double = cpsi2 * cphi2ctht2 + spsi2 * sphi2stht2
 
 
         Dim CenterMatrix As Matrix4X4 = New Matrix4X4()
 
         ' Entries 0-2, 4-6 and 8-10 are the images of the local X, Y and Z axes. In the
         ' upright case, entries 0-2 come out as (0, 0, 1).
-        CenterMatrix.SetIndexValue(0, x6 * x6 + x3 * x3 - x4 * x4 - x5 * x5)
-        CenterMatrix.SetIndexValue(1, 2 * x3 * x4 + 2 * x6 * x5)
-        CenterMatrix.SetIndexValue(2, 2 * x3 * x5 - 2 * x6 * x4)
+        CenterMatrix.SetIndexValue(0, qw * qw + qx * qx - qy * qy - qz * qz)
+        CenterMatrix.SetIndexValue(1, 2 * qx * qy + 2 * qw * qz)
+        CenterMatrix.SetIndexValue(2, 2 * qx * qz - 2 * qw * qy)
         CenterMatrix.SetIndexValue(3, 0)
-        CenterMatrix.SetIndexValue(4, 2 * x3 * x4 - 2 * x6 * x5)
-        CenterMatrix.SetIndexValue(5, x6 * x6 - x3 * x3 + x4 * x4 - x5 * x5)
-        CenterMatrix.SetIndexValue(6, 2 * x4 * x5 + 2 * x6 * x3)
+        CenterMatrix.SetIndexValue(4, 2 * qx * qy - 2 * qw * qz)
+        CenterMatrix.SetIndexValue(5, qw * qw - qx * qx + qy * qy - qz * qz)
+        CenterMatrix.SetIndexValue(6, 2 * qy * qz + 2 * qw * qx)
         CenterMatrix.SetIndexValue(7, 0)
-        CenterMatrix.SetIndexValue(8, 2 * x3 * x5 + 2 * x6 * x4)
-        CenterMatrix.SetIndexValue(9, 2 * x4 * x5 - 2 * x6 * x3)
-        CenterMatrix.SetIndexValue(10, x6 * x6 - x3 * x3 - x4 * x4 + x5 * x5)
+        CenterMatrix.SetIndexValue(8, 2 * qx * qz + 2 * qw * qy)
+        CenterMatrix.SetIndexValue(9, 2 * qy * qz - 2 * qw * qx)
+        CenterMatrix.SetIndexValue(10, qw * qw - qx * qx - qy * qy + qz * qz)
         CenterMatrix.SetIndexValue(11, 0)
         ' Entries 12-14 hold the origin and entry 15 stays 1. The translation is used as given
         ' and is not turned by the angles passed in the same call.

@@ -197,32 +197,32 @@ Public Class V65HInclinedRail
         Dim CS As Double = CosHeading * CosAttitude
         Dim SS As Double = SinHeading * SinAttitude
 
-        ' z holds the scalar part of the quaternion and w, x, y its components along X, Y and
+        ' w holds the scalar part of the quaternion and x, y, z its components along X, Y and
         ' Z. The matrix terms below depend on exactly this assignment, so swapping any of
         ' these four changes every rotation in the class.
-        Dim w As Double = SinBank * CS - CosBank * SS
-        Dim x As Double = CosBank * SinHeading * CosAttitude + SinBank * CosHeading * SinAttitude
-        Dim y As Double = CosBank * CosHeading * SinAttitude - SinBank * SinHeading * CosAttitude
-        Dim z As Double = CosBank * CS + SinBank * SS
+        Dim x As Double = SinBank * CS - CosBank * SS
+        Dim y As Double = CosBank * SinHeading * CosAttitude + SinBank * CosHeading * SinAttitude
+        Dim z As Double = CosBank * CosHeading * SinAttitude - SinBank * SinHeading * CosAttitude
+        Dim w As Double = CosBank * CS + SinBank * SS
 
         'Convert the unit quaternion to a 4X4 transformation matrix
         Dim m As New Matrix4X4
         ' Elements 0-2, 4-6 and 8-10 take the images of the local X, Y and Z axes, and 12-14
         ' take the translation. A zero angle vector gives the identity rotation plus the
         ' translation.
-        m.SetIndexValue(0, z * z + w * w - x * x - y * y)
-        m.SetIndexValue(1, 2 * w * x + 2 * z * y)
-        m.SetIndexValue(2, 2 * w * y - 2 * z * x)
+        m.SetIndexValue(0, w * w + x * x - y * y - z * z)
+        m.SetIndexValue(1, 2 * x * y + 2 * w * z)
+        m.SetIndexValue(2, 2 * x * z - 2 * w * y)
         m.SetIndexValue(3, 0)
 
-        m.SetIndexValue(4, 2 * w * x - 2 * z * y)
-        m.SetIndexValue(5, z * z - w * w + x * x - y * y)
-        m.SetIndexValue(6, 2 * x * y + 2 * z * w)
+        m.SetIndexValue(4, 2 * x * y - 2 * w * z)
+        m.SetIndexValue(5, w * w - x * x + y * y - z * z)
+        m.SetIndexValue(6, 2 * y * z + 2 * w * x)
         m.SetIndexValue(7, 0)
 
-        m.SetIndexValue(8, 2 * w * y + 2 * z * x)
-        m.SetIndexValue(9, 2 * x * y - 2 * z * w)
-        m.SetIndexValue(10, z * z - w * w - x * x + y * y)
+        m.SetIndexValue(8, 2 * x * z + 2 * w * y)
+        m.SetIndexValue(9, 2 * y * z - 2 * w * x)
+        m.SetIndexValue(10, w * w - x * x - y * y + z * z)
         m.SetIndexValue(11, 0)
 
         m.SetIndexValue(12, translation.X)

@@ -190,34 +190,32 @@ Public Class V65HTubeRail
         Dim CZ As Double = [Cos](eulerAngles.Z / 2)
         Dim SX As Double = [Sin](eulerAngles.X / 2)
         Dim CX As Double = [Cos](eulerAngles.X / 2)
-        ' Example: angles (0, -PI/2, 0) give qw = 0.7071, qz = -0.7071 and qx = qy = 0, so
+        ' Example: angles (0, -PI/2, 0) give qw = 0.7071, qy = -0.7071 and qx = qz = 0, so
         ' elements 0-2 become (0, 0, 1) and the local X axis is turned onto +Z. Angles (0, 0,
         ' t) give elements 0-2 = (cos t, sin t, 0).
         Dim CYCZ As Double = CY * CZ
         Dim SYSZ As Double = SY * SZ
-        ' The q names do not follow the axis whose angle feeds them. A Z-only angle leaves
-        ' just qw and qx nonzero, and a Y-only angle leaves just qw and qz.
-        Dim qy As Double = SX * CYCZ - CX * SYSZ
-        Dim qz As Double = CX * SY * CZ + SX * CY * SZ
-        Dim qx As Double = CX * CY * SZ - SX * SY * CZ
+        Dim qx As Double = SX * CYCZ - CX * SYSZ
+        Dim qy As Double = CX * SY * CZ + SX * CY * SZ
+        Dim qz As Double = CX * CY * SZ - SX * SY * CZ
         Dim qw As Double = CX * CYCZ + SX * SYSZ
 
         ' Elements 0-2, 4-6 and 8-10 hold where the X, Y and Z axes go. Elements 3, 7 and 11
         ' stay 0 and 15 stays 1, so only rotation and translation are encoded.
         Dim ResultMatrix As New Matrix4X4()
-        ResultMatrix.SetIndexValue(0, qw * qw + qy * qy - qz * qz - qx * qx)
-        ResultMatrix.SetIndexValue(1, 2 * qy * qz + 2 * qw * qx)
-        ResultMatrix.SetIndexValue(2, 2 * qy * qx - 2 * qw * qz)
+        ResultMatrix.SetIndexValue(0, qw * qw + qx * qx - qy * qy - qz * qz)
+        ResultMatrix.SetIndexValue(1, 2 * qx * qy + 2 * qw * qz)
+        ResultMatrix.SetIndexValue(2, 2 * qx * qz - 2 * qw * qy)
         ResultMatrix.SetIndexValue(3, 0)
 
-        ResultMatrix.SetIndexValue(4, 2 * qy * qz - 2 * qw * qx)
-        ResultMatrix.SetIndexValue(5, qw * qw - qy * qy + qz * qz - qx * qx)
-        ResultMatrix.SetIndexValue(6, 2 * qz * qx + 2 * qw * qy)
+        ResultMatrix.SetIndexValue(4, 2 * qx * qy - 2 * qw * qz)
+        ResultMatrix.SetIndexValue(5, qw * qw - qx * qx + qy * qy - qz * qz)
+        ResultMatrix.SetIndexValue(6, 2 * qy * qz + 2 * qw * qx)
         ResultMatrix.SetIndexValue(7, 0)
 
-        ResultMatrix.SetIndexValue(8, 2 * qy * qx + 2 * qw * qz)
-        ResultMatrix.SetIndexValue(9, 2 * qz * qx - 2 * qw * qy)
-        ResultMatrix.SetIndexValue(10, qw * qw - qy * qy - qz * qz + qx * qx)
+        ResultMatrix.SetIndexValue(8, 2 * qx * qz + 2 * qw * qy)
+        ResultMatrix.SetIndexValue(9, 2 * qy * qz - 2 * qw * qx)
+        ResultMatrix.SetIndexValue(10, qw * qw - qx * qx - qy * qy + qz * qz)
         ResultMatrix.SetIndexValue(11, 0)
 
         ' Translation sits in elements 12-14. In a product A * B the right-hand factor acts

@@ -110,20 +110,19 @@ Public Class V65HUniversal
     ''' therefore turns into +Z, which is how the poles are stood upright.
     ''' </summary>
     Private Function GetTransformationMatrix(ByVal translation As Ingr.SP3D.Common.Middle.Vector, ByVal eulerAngles As Ingr.SP3D.Common.Middle.Vector)
-        ' Half-angle sines and cosines. c2 and c1 belong to Y, c3 and c to Z, and s2 and s1 to
-        ' X.
-        Dim c2 As Double = Math.Sin(eulerAngles.Y / 2)
-        Dim c1 As Double = Math.Cos(eulerAngles.Y / 2)
-        Dim c3 As Double = Math.Sin(eulerAngles.Z / 2)
-        Dim c = Math.Cos(eulerAngles.Z / 2)
-        Dim s2 As Double = Math.Sin(eulerAngles.X / 2)
-        Dim s1 As Double = Math.Cos(eulerAngles.X / 2)
-        Dim s As Double = c1 * c
-        Dim c2c3 As Double = c2 * c3
-        Dim rotx As Double = s2 * s - s1 * c2c3
-        Dim roty As Double = s1 * c2 * c + s2 * c1 * c3
-        Dim rotz As Double = s1 * c1 * c3 - s2 * c2 * c
-        Dim rotw As Double = s1 * s + s2 * c2c3
+        ' Half-angle sines and cosines.
+        Dim sinY As Double = Math.Sin(eulerAngles.Y / 2)
+        Dim cosY As Double = Math.Cos(eulerAngles.Y / 2)
+        Dim sinZ As Double = Math.Sin(eulerAngles.Z / 2)
+        Dim cosZ = Math.Cos(eulerAngles.Z / 2)
+        Dim sinX As Double = Math.Sin(eulerAngles.X / 2)
+        Dim cosX As Double = Math.Cos(eulerAngles.X / 2)
+        Dim cosYcosZ As Double = cosY * cosZ
+        Dim sinYsinZ As Double = sinY * sinZ
+        Dim rotx As Double = sinX * cosYcosZ - cosX * sinYsinZ
+        Dim roty As Double = cosX * sinY * cosZ + sinX * cosY * sinZ
+        Dim rotz As Double = cosX * cosY * sinZ - sinX * sinY * cosZ
+        Dim rotw As Double = cosX * cosYcosZ + sinX * sinYsinZ
 
         Dim m As New Ingr.SP3D.Common.Middle.Matrix4X4
         ' Entries 0-2, 4-6 and 8-10 are where local X, Y and Z land, 12-14 hold the

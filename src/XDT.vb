@@ -149,26 +149,26 @@ Public Class XDT
         ByVal eulerAngles As Vector) As Object
 
         ' Quaternions need the sine and cosine of half each angle. This pair uses Y, the next
-        ' pair Z and the last pair X. For example, Y = Math.PI gives sinZY = 1 and cosZY = 0.
-        Dim sinZY As Double = Math.Sin(eulerAngles.Y / 2)
-        Dim cosZY As Double = Math.Cos(eulerAngles.Y / 2)
+        ' pair Z and the last pair X. For example, Y = Math.PI gives sinY = 1 and cosY = 0.
+        Dim sinY As Double = Math.Sin(eulerAngles.Y / 2)
+        Dim cosY As Double = Math.Cos(eulerAngles.Y / 2)
 
-        Dim sinXY As Double = Math.Sin(eulerAngles.Z / 2)
-        Dim cosXY As Double = Math.Cos(eulerAngles.Z / 2)
+        Dim sinZ As Double = Math.Sin(eulerAngles.Z / 2)
+        Dim cosZ As Double = Math.Cos(eulerAngles.Z / 2)
 
-        Dim sinYY As Double = Math.Sin(eulerAngles.X / 2)
-        Dim cosYY As Double = Math.Cos(eulerAngles.X / 2)
+        Dim sinX As Double = Math.Sin(eulerAngles.X / 2)
+        Dim cosX As Double = Math.Cos(eulerAngles.X / 2)
 
-        Dim cosZY_cosXY As Double = cosZY * cosXY
-        Dim sinZY_sinXY As Double = sinZY * sinXY
+        Dim cosY_cosZ As Double = cosY * cosZ
+        Dim sinY_sinZ As Double = sinY * sinZ
 
         ' This is the standard roll-pitch-yaw to quaternion formula. Every call in this file
         ' passes at most one nonzero angle, so the order in which the three rotations compose
         ' affects no current output.
-        Dim quatX As Double = sinYY * cosZY_cosXY - cosYY * sinZY_sinXY
-        Dim quatY As Double = cosYY * sinZY * cosXY + sinYY * cosZY * sinXY
-        Dim quatZ As Double = cosYY * cosZY * sinXY - sinYY * sinZY * cosXY
-        Dim quatW As Double = cosYY * cosZY_cosXY + sinYY * sinZY_sinXY
+        Dim quatX As Double = sinX * cosY_cosZ - cosX * sinY_sinZ
+        Dim quatY As Double = cosX * sinY * cosZ + sinX * cosY * sinZ
+        Dim quatZ As Double = cosX * cosY * sinZ - sinX * sinY * cosZ
+        Dim quatW As Double = cosX * cosY_cosZ + sinX * sinY_sinZ
 
         ' Rows 1 to 3 hold the images of the X, Y and Z axes and row 4 holds the translation,
         ' a layout for row vectors times the matrix. Worked values: (0, Math.PI, 0) gives the

@@ -68,20 +68,18 @@ Public Class XTT
 	''' </summary>
 	Private Function GetTransformationMatrix(translation As Vector, eulerAngles As Vector)
 
-		' cy, cz and cx hold sines and sy, sz and sx hold cosines. The Q formulas below depend
-		' on that pairing, so keep it.
-		Dim cy As Double = System.Math.Sin(eulerAngles.Y / 2)
-		Dim sy As Double = System.Math.Cos(eulerAngles.Y / 2)
-		Dim cz As Double = System.Math.Sin(eulerAngles.Z / 2)
-		Dim sz As Double = System.Math.Cos(eulerAngles.Z / 2)
-		Dim cx As Double = System.Math.Sin(eulerAngles.X / 2)
-		Dim sx As Double = System.Math.Cos(eulerAngles.X / 2)
-		Dim cxcy As Double = sy * sz
-		Dim sxsy As Double = cy * cz
-		Dim Qx As Double = cx * cxcy - sx * sxsy
-		Dim Qy As Double = sx * cy * sz + cx * sy * cz
-		Dim Qz As Double = sx * sy * cz - cx * cy * sz
-		Dim Qw As Double = sx * cxcy + cx * sxsy
+		Dim sy As Double = System.Math.Sin(eulerAngles.Y / 2)
+		Dim cy As Double = System.Math.Cos(eulerAngles.Y / 2)
+		Dim sz As Double = System.Math.Sin(eulerAngles.Z / 2)
+		Dim cz As Double = System.Math.Cos(eulerAngles.Z / 2)
+		Dim sx As Double = System.Math.Sin(eulerAngles.X / 2)
+		Dim cx As Double = System.Math.Cos(eulerAngles.X / 2)
+		Dim cycz As Double = cy * cz
+		Dim sysz As Double = sy * sz
+		Dim Qx As Double = sx * cycz - cx * sysz
+		Dim Qy As Double = cx * sy * cz + sx * cy * sz
+		Dim Qz As Double = cx * cy * sz - sx * sy * cz
+		Dim Qw As Double = cx * cycz + sx * sysz
 		Dim rotationMatrix As New Matrix4X4
 		' Example: rotation (0, PI, 0) gives Q = (0, 1, 0, 0). Elements 0, 5 and 10 then
 		' become -1, 1 and -1, so x and z flip and y is unchanged.
