@@ -117,7 +117,7 @@ Public Class PLLA_FMS
             oEulerAngles = New Vector(0, 0, 0)
             ActiveMatrix = GetTransformationMatrix(oPosition, oEulerAngles)
 
-            Dim myBodyMountEndpointGeometry As Geometry3d
+            Dim oGeometry As Geometry3d
 
 
             'Create the Out of Body Mount geometryy
@@ -148,9 +148,9 @@ Public Class PLLA_FMS
                 recContourList.Add(New Position(0, DimBracketMtGap.Value * 0.4, -(DimFMHeight.Value - DimHeight.Value)))
                 recContourList.Add(New Position(0, DimBracketMtGap.Value * 0.4, -(DimFMHeight.Value - DimHeight.Value) + DimBracketThk.Value))
                 recContourList.Add(New Position(0, 0, 0))
-                myBodyMountEndpointGeometry = New Projection3d(New LineString3d(recContourList), New Vector(1, 0, 0), DimBMGap1.Value * 1.6, True)
-                myBodyMountEndpointGeometry.Transform(CPOMatrix)
-                SimplePhysical.Outputs("BracketBendA") = myBodyMountEndpointGeometry
+                oGeometry = New Projection3d(New LineString3d(recContourList), New Vector(1, 0, 0), DimBMGap1.Value * 1.6, True)
+                oGeometry.Transform(CPOMatrix)
+                SimplePhysical.Outputs("BracketBendA") = oGeometry
             End If
 
             'Create the Bracket Plate A geometry
@@ -176,9 +176,9 @@ Public Class PLLA_FMS
                 recContourList.Add(New Position(0, DimBMGap1.Value * 0.6, DimBracketMtGap.Value * 0.6))
                 recContourList.Add(New Position(0, DimBMGap1.Value * 0.8, DimBracketMtGap.Value * 0.4))
                 recContourList.Add(New Position(0, DimBMGap1.Value * 0.8, 0))
-                myBodyMountEndpointGeometry = New Projection3d(New LineString3d(recContourList), New Vector(1, 0, 0), DimBracketThk.Value, True)
-                myBodyMountEndpointGeometry.Transform(CPOMatrix)
-                SimplePhysical.Outputs("BracketPlateA1") = myBodyMountEndpointGeometry
+                oGeometry = New Projection3d(New LineString3d(recContourList), New Vector(1, 0, 0), DimBracketThk.Value, True)
+                oGeometry.Transform(CPOMatrix)
+                SimplePhysical.Outputs("BracketPlateA1") = oGeometry
             End If
 
             If DimBracketThk.Value > 0 Then
@@ -198,9 +198,9 @@ Public Class PLLA_FMS
                 recContourList.Add(New Position(0, DimBMGap1.Value * 0.6, DimBracketMtGap.Value * 0.6))
                 recContourList.Add(New Position(0, DimBMGap1.Value * 0.8, DimBracketMtGap.Value * 0.4))
                 recContourList.Add(New Position(0, DimBMGap1.Value * 0.8, 0))
-                myBodyMountEndpointGeometry = New Projection3d(New LineString3d(recContourList), New Vector(1, 0, 0), DimBracketThk.Value, True)
-                myBodyMountEndpointGeometry.Transform(CPOMatrix)
-                SimplePhysical.Outputs("BracketPlateA2") = myBodyMountEndpointGeometry
+                oGeometry = New Projection3d(New LineString3d(recContourList), New Vector(1, 0, 0), DimBracketThk.Value, True)
+                oGeometry.Transform(CPOMatrix)
+                SimplePhysical.Outputs("BracketPlateA2") = oGeometry
             End If
 
             'Create the Nut A geometry
@@ -224,9 +224,9 @@ Public Class PLLA_FMS
             tricontourlist.Add(New Position(0, Math.Sin(Math.PI / 3) * 0.008, 0.004))
             tricontourlist.Add(New Position(0, Math.Sin(Math.PI / 3) * 0.008, -0.004))
             tricontourlist.Add(New Position(0, 0, -0.008))
-            myBodyMountEndpointGeometry = New Projection3d(New LineString3d(tricontourlist), New Vector(1, 0, 0), 0.005, True)
-            myBodyMountEndpointGeometry.Transform(CPOMatrix)
-            SimplePhysical.Outputs("NutA1") = myBodyMountEndpointGeometry
+            oGeometry = New Projection3d(New LineString3d(tricontourlist), New Vector(1, 0, 0), 0.005, True)
+            oGeometry.Transform(CPOMatrix)
+            SimplePhysical.Outputs("NutA1") = oGeometry
 
             oPosition = New Vector(-DimBracketMtGap.Value, -DimBMGap1.Value / 2, -(DimFMHeight.Value - DimHeight.Value) + DimBracketThk.Value)
             oEulerAngles = New Vector(0, -Math.PI / 2, 0)
@@ -242,9 +242,9 @@ Public Class PLLA_FMS
             tricontourlist.Add(New Position(0, Math.Sin(Math.PI / 3) * 0.008, 0.004))
             tricontourlist.Add(New Position(0, Math.Sin(Math.PI / 3) * 0.008, -0.004))
             tricontourlist.Add(New Position(0, 0, -0.008))
-            myBodyMountEndpointGeometry = New Projection3d(New LineString3d(tricontourlist), New Vector(1, 0, 0), 0.005, True)
-            myBodyMountEndpointGeometry.Transform(CPOMatrix)
-            SimplePhysical.Outputs("NutA2") = myBodyMountEndpointGeometry
+            oGeometry = New Projection3d(New LineString3d(tricontourlist), New Vector(1, 0, 0), 0.005, True)
+            oGeometry.Transform(CPOMatrix)
+            SimplePhysical.Outputs("NutA2") = oGeometry
 
             'Create the Out of Body MountL geometry
             oPosition = New Vector(-DimFMGap.Value / 2, 0, 0)
@@ -267,9 +267,9 @@ Public Class PLLA_FMS
                 recContourList.Add(New Position(0, DimBracketMtGap.Value * 0.4, -(DimFMHeight.Value - DimHeight.Value)))
                 recContourList.Add(New Position(0, DimBracketMtGap.Value * 0.4, -(DimFMHeight.Value - DimHeight.Value) + DimBracketThk.Value))
                 recContourList.Add(New Position(0, 0, 0))
-                myBodyMountEndpointGeometry = New Projection3d(New LineString3d(recContourList), New Vector(1, 0, 0), DimBMGap1.Value * 1.6, True)
-                myBodyMountEndpointGeometry.Transform(CPOMatrix)
-                SimplePhysical.Outputs("BracketBendB") = myBodyMountEndpointGeometry
+                oGeometry = New Projection3d(New LineString3d(recContourList), New Vector(1, 0, 0), DimBMGap1.Value * 1.6, True)
+                oGeometry.Transform(CPOMatrix)
+                SimplePhysical.Outputs("BracketBendB") = oGeometry
             End If
 
             'Create the Bracket Plate B geometry
@@ -289,9 +289,9 @@ Public Class PLLA_FMS
                 recContourList.Add(New Position(0, DimBMGap1.Value * 0.6, DimBracketMtGap.Value * 0.6))
                 recContourList.Add(New Position(0, DimBMGap1.Value * 0.8, DimBracketMtGap.Value * 0.4))
                 recContourList.Add(New Position(0, DimBMGap1.Value * 0.8, 0))
-                myBodyMountEndpointGeometry = New Projection3d(New LineString3d(recContourList), New Vector(1, 0, 0), DimBracketThk.Value, True)
-                myBodyMountEndpointGeometry.Transform(CPOMatrix)
-                SimplePhysical.Outputs("BracketPlateB1") = myBodyMountEndpointGeometry
+                oGeometry = New Projection3d(New LineString3d(recContourList), New Vector(1, 0, 0), DimBracketThk.Value, True)
+                oGeometry.Transform(CPOMatrix)
+                SimplePhysical.Outputs("BracketPlateB1") = oGeometry
             End If
 
             If DimBracketThk.Value > 0 Then
@@ -309,9 +309,9 @@ Public Class PLLA_FMS
                 recContourList.Add(New Position(0, DimBMGap1.Value * 0.6, DimBracketMtGap.Value * 0.6))
                 recContourList.Add(New Position(0, DimBMGap1.Value * 0.8, DimBracketMtGap.Value * 0.4))
                 recContourList.Add(New Position(0, DimBMGap1.Value * 0.8, 0))
-                myBodyMountEndpointGeometry = New Projection3d(New LineString3d(recContourList), New Vector(1, 0, 0), DimBracketThk.Value, True)
-                myBodyMountEndpointGeometry.Transform(CPOMatrix)
-                SimplePhysical.Outputs("BracketPlateB2") = myBodyMountEndpointGeometry
+                oGeometry = New Projection3d(New LineString3d(recContourList), New Vector(1, 0, 0), DimBracketThk.Value, True)
+                oGeometry.Transform(CPOMatrix)
+                SimplePhysical.Outputs("BracketPlateB2") = oGeometry
             End If
 
             'Create the Nut B geometry
@@ -330,9 +330,9 @@ Public Class PLLA_FMS
             tricontourlist.Add(New Position(0, Math.Sin(Math.PI / 3) * 0.008, 0.004))
             tricontourlist.Add(New Position(0, Math.Sin(Math.PI / 3) * 0.008, -0.004))
             tricontourlist.Add(New Position(0, 0, -0.008))
-            myBodyMountEndpointGeometry = New Projection3d(New LineString3d(tricontourlist), New Vector(1, 0, 0), 0.005, True)
-            myBodyMountEndpointGeometry.Transform(CPOMatrix)
-            SimplePhysical.Outputs("NutB1") = myBodyMountEndpointGeometry
+            oGeometry = New Projection3d(New LineString3d(tricontourlist), New Vector(1, 0, 0), 0.005, True)
+            oGeometry.Transform(CPOMatrix)
+            SimplePhysical.Outputs("NutB1") = oGeometry
 
             oPosition = New Vector(-DimBracketMtGap.Value, -DimBMGap1.Value / 2, -(DimFMHeight.Value - DimHeight.Value) + DimBracketThk.Value)
             oEulerAngles = New Vector(0, -Math.PI / 2, 0)
@@ -348,9 +348,9 @@ Public Class PLLA_FMS
             tricontourlist.Add(New Position(0, Math.Sin(Math.PI / 3) * 0.008, 0.004))
             tricontourlist.Add(New Position(0, Math.Sin(Math.PI / 3) * 0.008, -0.004))
             tricontourlist.Add(New Position(0, 0, -0.008))
-            myBodyMountEndpointGeometry = New Projection3d(New LineString3d(tricontourlist), New Vector(1, 0, 0), 0.005, True)
-            myBodyMountEndpointGeometry.Transform(CPOMatrix)
-            SimplePhysical.Outputs("NutB2") = myBodyMountEndpointGeometry
+            oGeometry = New Projection3d(New LineString3d(tricontourlist), New Vector(1, 0, 0), 0.005, True)
+            oGeometry.Transform(CPOMatrix)
+            SimplePhysical.Outputs("NutB2") = oGeometry
 
             ' LED
             '-----------------------------------------------------------------------------
@@ -384,9 +384,9 @@ Public Class PLLA_FMS
                 recContourList.Add(New Position(0, DimBMGap1.Value * 1.6 / 2, DimBMGap2.Value * 1.1 / 2, False))
                 recContourList.Add(New Position(0, -DimBMGap1.Value * 1.6 / 2, DimBMGap2.Value * 1.1 / 2, False))
                 recContourList.Add(New Position(0, -DimBMGap1.Value * 1.6 / 2, -DimBMGap2.Value * 1.1 / 2, False))
-                myBodyMountEndpointGeometry = New Projection3d(New LineString3d(recContourList), New Vector(1, 0, 0), DimHeight.Value * 0.4, True)
-                myBodyMountEndpointGeometry.Transform(CPOMatrix)
-                SimplePhysical.Outputs("LEDBody1") = myBodyMountEndpointGeometry
+                oGeometry = New Projection3d(New LineString3d(recContourList), New Vector(1, 0, 0), DimHeight.Value * 0.4, True)
+                oGeometry.Transform(CPOMatrix)
+                SimplePhysical.Outputs("LEDBody1") = oGeometry
             End If
 
             If DimHeight.Value * 0.3 > 0 Then
@@ -404,9 +404,9 @@ Public Class PLLA_FMS
                 recContourList.Add(New Position(0, DimWidth.Value / 2, DimBMGap2.Value * 1.13 / 2, False))
                 recContourList.Add(New Position(0, -DimWidth.Value / 2, DimBMGap2.Value * 1.13 / 2, False))
                 recContourList.Add(New Position(0, -DimWidth.Value / 2, -DimBMGap2.Value * 1.13 / 2, False))
-                myBodyMountEndpointGeometry = New Projection3d(New LineString3d(recContourList), New Vector(1, 0, 0), DimHeight.Value * 0.3, True)
-                myBodyMountEndpointGeometry.Transform(CPOMatrix)
-                SimplePhysical.Outputs("LEDBody2") = myBodyMountEndpointGeometry
+                oGeometry = New Projection3d(New LineString3d(recContourList), New Vector(1, 0, 0), DimHeight.Value * 0.3, True)
+                oGeometry.Transform(CPOMatrix)
+                SimplePhysical.Outputs("LEDBody2") = oGeometry
             End If
 
             If DimHeight.Value * 0.1 > 0 Then
@@ -424,9 +424,9 @@ Public Class PLLA_FMS
                 recContourList.Add(New Position(0, DimLEDWidth.Value / 2, DimLEDLength.Value / 2, False))
                 recContourList.Add(New Position(0, -DimLEDWidth.Value / 2, DimLEDLength.Value / 2, False))
                 recContourList.Add(New Position(0, -DimLEDWidth.Value / 2, -DimLEDLength.Value / 2, False))
-                myBodyMountEndpointGeometry = New Projection3d(New LineString3d(recContourList), New Vector(1, 0, 0), DimHeight.Value * 0.1, True)
-                myBodyMountEndpointGeometry.Transform(CPOMatrix)
-                SimplePhysical.Outputs("LEDCover1") = myBodyMountEndpointGeometry
+                oGeometry = New Projection3d(New LineString3d(recContourList), New Vector(1, 0, 0), DimHeight.Value * 0.1, True)
+                oGeometry.Transform(CPOMatrix)
+                SimplePhysical.Outputs("LEDCover1") = oGeometry
             End If
 
             ' The profile is 0.2 × DimHeight across in Y and 0.8 × DimLEDLength long, and the
@@ -446,9 +446,9 @@ Public Class PLLA_FMS
             revContourList.Add(New Position(0, DimHeight.Value * 0.2 / 2, DimLEDLength.Value * 0.8 / 2))
             revContourList.Add(New Position(0, DimHeight.Value * 0.2 / 2, -DimLEDLength.Value * 0.8 / 2))
             revContourList.Add(New Position(0, -DimHeight.Value * 0.2 / 2, -DimLEDLength.Value * 0.8 / 2))
-            myBodyMountEndpointGeometry = New Revolution3d(New LineString3d(revContourList), New Vector(0, 0, 1), New Position(0, DimHeight.Value * 0.1, 0), Math.PI, True)
-            myBodyMountEndpointGeometry.Transform(CPOMatrix)
-            SimplePhysical.Outputs("LEDCover2") = myBodyMountEndpointGeometry
+            oGeometry = New Revolution3d(New LineString3d(revContourList), New Vector(0, 0, 1), New Position(0, DimHeight.Value * 0.1, 0), Math.PI, True)
+            oGeometry.Transform(CPOMatrix)
+            SimplePhysical.Outputs("LEDCover2") = oGeometry
 
             'End-Of-Port Line
             oPosition = New Vector(DimLength.Value / 2, 0, 0)
@@ -466,9 +466,9 @@ Public Class PLLA_FMS
             ' LEDBody1's end at 1.1 × DimBMGap2/2 to the overall end at DimLength/2. Defaults
             ' give (0.658876 - 0.579755)/2 = 0.0395605. It is zero or negative unless
             ' DimLength exceeds 1.1 × DimBMGap2.
-            myBodyMountEndpointGeometry = oSymbolHelper.CreateEccentricCone(OccurrenceConnection, DimBMGap1.Value * 0.5 / 2, DimBMGap1.Value * 0.6 / 2, CDbl(DimLength.Value - DimBMGap2.Value * 1.1) / 2, 0)
-            myBodyMountEndpointGeometry.Transform(CPOMatrix)
-            SimplePhysical.Outputs("Port1") = myBodyMountEndpointGeometry
+            oGeometry = oSymbolHelper.CreateEccentricCone(OccurrenceConnection, DimBMGap1.Value * 0.5 / 2, DimBMGap1.Value * 0.6 / 2, CDbl(DimLength.Value - DimBMGap2.Value * 1.1) / 2, 0)
+            oGeometry.Transform(CPOMatrix)
+            SimplePhysical.Outputs("Port1") = oGeometry
 
             'End-Of-Port Line
             oPosition = New Vector(-DimLength.Value / 2, 0, 0)
@@ -477,9 +477,9 @@ Public Class PLLA_FMS
             CPOMatrix = FMMatrix * CPOMatrix
             CPOMatrix = OMatrix * CPOMatrix
             oSymbolHelper.SetActiveMatrix(New Matrix4X4())
-            myBodyMountEndpointGeometry = oSymbolHelper.CreateEccentricCone(OccurrenceConnection, DimBMGap1.Value * 0.5 / 2, DimBMGap1.Value * 0.6 / 2, CDbl(DimLength.Value - DimBMGap2.Value * 1.1) / 2, 0)
-            myBodyMountEndpointGeometry.Transform(CPOMatrix)
-            SimplePhysical.Outputs("Port2") = myBodyMountEndpointGeometry
+            oGeometry = oSymbolHelper.CreateEccentricCone(OccurrenceConnection, DimBMGap1.Value * 0.5 / 2, DimBMGap1.Value * 0.6 / 2, CDbl(DimLength.Value - DimBMGap2.Value * 1.1) / 2, 0)
+            oGeometry.Transform(CPOMatrix)
+            SimplePhysical.Outputs("Port2") = oGeometry
 
         Catch ex As Exception
             ' A bare Throw rethrows the same exception with its original stack trace.

@@ -261,22 +261,22 @@ Public Class PLLA_OCS
                 ' helper take their placement only from their own Transform call.
                 geomHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4())
 
-                Dim centerLeftList As New Collection(Of Ingr.SP3D.Common.Middle.Position)
+                Dim chamPlateList As New Collection(Of Ingr.SP3D.Common.Middle.Position)
                 ' First Position
-                centerLeftList.Add(New Ingr.SP3D.Common.Middle.Position(0.0, DimBMGap1.Value * 0.8, 0.0))
+                chamPlateList.Add(New Ingr.SP3D.Common.Middle.Position(0.0, DimBMGap1.Value * 0.8, 0.0))
                 ' Second Position
-                centerLeftList.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -DimBMGap1.Value * 0.8, 0.0))
+                chamPlateList.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -DimBMGap1.Value * 0.8, 0.0))
                 ' Third Position
-                centerLeftList.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -DimBMGap1.Value * 0.2, ((DimCMHeight.Value - DimHeight.Value) * 0.6)))
+                chamPlateList.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -DimBMGap1.Value * 0.2, ((DimCMHeight.Value - DimHeight.Value) * 0.6)))
                 ' Fourth Position
-                centerLeftList.Add(New Ingr.SP3D.Common.Middle.Position(0.0, DimBMGap1.Value * 0.2, ((DimCMHeight.Value - DimHeight.Value) * 0.6)))
+                chamPlateList.Add(New Ingr.SP3D.Common.Middle.Position(0.0, DimBMGap1.Value * 0.2, ((DimCMHeight.Value - DimHeight.Value) * 0.6)))
                 ' Fifth Position
-                centerLeftList.Add(New Ingr.SP3D.Common.Middle.Position(0.0, DimBMGap1.Value * 0.8, 0.0))
+                chamPlateList.Add(New Ingr.SP3D.Common.Middle.Position(0.0, DimBMGap1.Value * 0.8, 0.0))
 
-                Dim centerLeftGeometry As Projection3d
-                centerLeftGeometry = New Projection3d(New LineString3d(centerLeftList), New Vector(1.0, 0.0, 0.0), DimBracketThk.Value, True)
-                centerLeftGeometry.Transform(symbolMatrix)
-                Me.SimplePhysical.Outputs("BracketChamPlateA") = centerLeftGeometry
+                Dim chamPlateGeometry As Projection3d
+                chamPlateGeometry = New Projection3d(New LineString3d(chamPlateList), New Vector(1.0, 0.0, 0.0), DimBracketThk.Value, True)
+                chamPlateGeometry.Transform(symbolMatrix)
+                Me.SimplePhysical.Outputs("BracketChamPlateA") = chamPlateGeometry
             End If
 
             ' Ceiling Mount, Right Side, Front View
@@ -297,19 +297,19 @@ Public Class PLLA_OCS
                 quartercylinderFront.Add(New Ingr.SP3D.Common.Middle.Position(0.0, DimBracketThk.Value / 2, (DimBMGap1.Value * 1.6) / 2))
                 quartercylinderFront.Add(New Ingr.SP3D.Common.Middle.Position(0.0, DimBracketThk.Value / 2, -(DimBMGap1.Value * 1.6) / 2))
                 quartercylinderFront.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -DimBracketThk.Value / 2, -(DimBMGap1.Value * 1.6) / 2))
-                Dim holeGeometry As Revolution3d
+                Dim curvedPlateGeometry As Revolution3d
                 ' The profile is DimBracketThk wide in y, centred on y = 0, and 1.6·DimBMGap1
                 ' long. A quarter-turn revolve about a z-parallel axis at y =
                 ' 0.25·DimBracketMtGap - DimBracketThk/2 bends it with inner radius
                 ' 0.25·DimBracketMtGap - DimBracketThk and outer radius 0.25·DimBracketMtGap.
                 ' Defaults: axis at 0.01524, radii 0.0127 and 0.01778. The inner radius stays
                 ' positive only while DimBracketThk is below 0.25·DimBracketMtGap.
-                holeGeometry = New Revolution3d(New LineString3d(quartercylinderFront),
+                curvedPlateGeometry = New Revolution3d(New LineString3d(quartercylinderFront),
                                             New Vector(0.0, 0.0, 1.0),
                                             New Position(0.0, DimBracketMtGap.Value * 0.25 - DimBracketThk.Value / 2, 0.0),
                                             Math.PI / 2.0, True)
-                holeGeometry.Transform(symbolMatrix)
-                Me.SimplePhysical.Outputs("BracketCurvePlateA") = holeGeometry
+                curvedPlateGeometry.Transform(symbolMatrix)
+                Me.SimplePhysical.Outputs("BracketCurvePlateA") = curvedPlateGeometry
             End If
 
             ' Ceiling Mount, Right Side, Side View
@@ -428,22 +428,22 @@ Public Class PLLA_OCS
 
                 geomHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4())
 
-                Dim centerLeftList As New Collection(Of Ingr.SP3D.Common.Middle.Position)
+                Dim chamPlateList As New Collection(Of Ingr.SP3D.Common.Middle.Position)
                 ' First Position
-                centerLeftList.Add(New Ingr.SP3D.Common.Middle.Position(0.0, DimBMGap1.Value * 0.8, 0.0))
+                chamPlateList.Add(New Ingr.SP3D.Common.Middle.Position(0.0, DimBMGap1.Value * 0.8, 0.0))
                 ' Second Position
-                centerLeftList.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -DimBMGap1.Value * 0.8, 0.0))
+                chamPlateList.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -DimBMGap1.Value * 0.8, 0.0))
                 ' Third Position
-                centerLeftList.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -DimBMGap1.Value * 0.2, ((DimCMHeight.Value - DimHeight.Value) * 0.6)))
+                chamPlateList.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -DimBMGap1.Value * 0.2, ((DimCMHeight.Value - DimHeight.Value) * 0.6)))
                 ' Fourth Position
-                centerLeftList.Add(New Ingr.SP3D.Common.Middle.Position(0.0, DimBMGap1.Value * 0.2, ((DimCMHeight.Value - DimHeight.Value) * 0.6)))
+                chamPlateList.Add(New Ingr.SP3D.Common.Middle.Position(0.0, DimBMGap1.Value * 0.2, ((DimCMHeight.Value - DimHeight.Value) * 0.6)))
                 ' Fifth Position
-                centerLeftList.Add(New Ingr.SP3D.Common.Middle.Position(0.0, DimBMGap1.Value * 0.8, 0.0))
+                chamPlateList.Add(New Ingr.SP3D.Common.Middle.Position(0.0, DimBMGap1.Value * 0.8, 0.0))
 
-                Dim centerLeftGeometry As Projection3d
-                centerLeftGeometry = New Projection3d(New LineString3d(centerLeftList), New Vector(1.0, 0.0, 0.0), DimBracketThk.Value, True)
-                centerLeftGeometry.Transform(symbolMatrix)
-                Me.SimplePhysical.Outputs("BracketChamPlateB") = centerLeftGeometry
+                Dim chamPlateGeometry As Projection3d
+                chamPlateGeometry = New Projection3d(New LineString3d(chamPlateList), New Vector(1.0, 0.0, 0.0), DimBracketThk.Value, True)
+                chamPlateGeometry.Transform(symbolMatrix)
+                Me.SimplePhysical.Outputs("BracketChamPlateB") = chamPlateGeometry
             End If
 
             ' Ceiling Mount
@@ -466,13 +466,13 @@ Public Class PLLA_OCS
                 quartercylinderLowerLeft.Add(New Ingr.SP3D.Common.Middle.Position(0.0, DimBracketThk.Value / 2, (DimBMGap1.Value * 1.6) / 2))
                 quartercylinderLowerLeft.Add(New Ingr.SP3D.Common.Middle.Position(0.0, DimBracketThk.Value / 2, -(DimBMGap1.Value * 1.6) / 2))
                 quartercylinderLowerLeft.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -DimBracketThk.Value / 2, -(DimBMGap1.Value * 1.6) / 2))
-                Dim holeGeometry As Revolution3d
-                holeGeometry = New Revolution3d(New LineString3d(quartercylinderLowerLeft),
+                Dim curvedPlateGeometry As Revolution3d
+                curvedPlateGeometry = New Revolution3d(New LineString3d(quartercylinderLowerLeft),
                                                 New Vector(0.0, 0.0, 1.0),
                                                 New Position(0.0, DimBracketMtGap.Value * 0.25 - DimBracketThk.Value / 2, 0.0),
                                                 Math.PI / 2.0, True)
-                holeGeometry.Transform(symbolMatrix)
-                Me.SimplePhysical.Outputs("BracketCurvePlateB") = holeGeometry
+                curvedPlateGeometry.Transform(symbolMatrix)
+                Me.SimplePhysical.Outputs("BracketCurvePlateB") = curvedPlateGeometry
 
             End If
 
@@ -576,7 +576,7 @@ Public Class PLLA_OCS
                 Dim symbolOrigin As New Vector(0.0, 0.0, -DimCPHeight.Value + DimHeight.Value)
                 Dim symbolOrientation As New Vector(0.0, Math.PI / 2.0, 0.0)
                 Dim symbolMatrix As New Ingr.SP3D.Common.Middle.Matrix4X4()
-                Dim holeGeometry As Projection3d
+                Dim ledBodyGeometry As Projection3d
 
 
                 symbolMatrix = GetTransformationMatrix(symbolOrigin, symbolOrientation)
@@ -603,9 +603,9 @@ Public Class PLLA_OCS
                 ' The π/2 turn about Y sends local +X to -Z, so this body hangs 0.4·DimHeight
                 ' below its origin at DimHeight - DimCPHeight in the conduit frame. Defaults:
                 ' from 0.028448 down by 0.0449072 to -0.0164592.
-                holeGeometry = New Projection3d(New LineString3d(conduitList1), New Vector(1, 0, 0), DimHeight.Value * 0.4, True)
-                holeGeometry.Transform(symbolMatrix)
-                Me.SimplePhysical.Outputs("LEDBody1") = holeGeometry
+                ledBodyGeometry = New Projection3d(New LineString3d(conduitList1), New Vector(1, 0, 0), DimHeight.Value * 0.4, True)
+                ledBodyGeometry.Transform(symbolMatrix)
+                Me.SimplePhysical.Outputs("LEDBody1") = ledBodyGeometry
             End If
 
             ' LED Body, High-Profile
@@ -617,7 +617,7 @@ Public Class PLLA_OCS
                 Dim symbolOrigin As New Vector(0.0, 0.0, -DimCPHeight.Value + DimHeight.Value * 0.6)
                 Dim symbolOrientation As New Vector(0.0, Math.PI / 2.0, 0.0)
                 Dim symbolMatrix As New Ingr.SP3D.Common.Middle.Matrix4X4()
-                Dim holeGeometry As Projection3d
+                Dim ledBodyGeometry As Projection3d
 
                 symbolMatrix = GetTransformationMatrix(symbolOrigin, symbolOrientation)
                 symbolMatrix = conduit1Matrix * symbolMatrix
@@ -642,9 +642,9 @@ Public Class PLLA_OCS
 
                 ' Depth is 0.3·DimHeight downward, ending at 0.3·DimHeight - DimCPHeight
                 ' (default -0.0501396), which is the top face of LEDCover1.
-                holeGeometry = New Projection3d(New LineString3d(conduitList2), New Vector(1, 0, 0), DimHeight.Value * 0.3, True)
-                holeGeometry.Transform(symbolMatrix)
-                Me.SimplePhysical.Outputs("LEDBody2") = holeGeometry
+                ledBodyGeometry = New Projection3d(New LineString3d(conduitList2), New Vector(1, 0, 0), DimHeight.Value * 0.3, True)
+                ledBodyGeometry.Transform(symbolMatrix)
+                Me.SimplePhysical.Outputs("LEDBody2") = ledBodyGeometry
             End If
 
             ' LED Cover
@@ -657,7 +657,7 @@ Public Class PLLA_OCS
                 Dim symbolOrigin As New Vector(0.0, 0.0, -DimCPHeight.Value + DimHeight.Value * 0.2)
                 Dim symbolOrientation As New Vector(0.0, -Math.PI / 2.0, 0.0)
                 Dim symbolMatrix As New Ingr.SP3D.Common.Middle.Matrix4X4()
-                Dim holeGeometry As Projection3d
+                Dim ledCoverGeometry As Projection3d
 
                 symbolMatrix = GetTransformationMatrix(symbolOrigin, symbolOrientation)
                 symbolMatrix = conduit1Matrix * symbolMatrix
@@ -676,9 +676,9 @@ Public Class PLLA_OCS
                 ' Fifth Position
                 conduitList3.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -DimLEDWidth.Value / 2, -DimLEDLength.Value / 2, False))
 
-                holeGeometry = New Projection3d(New LineString3d(conduitList3), New Vector(1, 0, 0), DimHeight.Value * 0.1, True)
-                holeGeometry.Transform(symbolMatrix)
-                Me.SimplePhysical.Outputs("LEDCover1") = holeGeometry
+                ledCoverGeometry = New Projection3d(New LineString3d(conduitList3), New Vector(1, 0, 0), DimHeight.Value * 0.1, True)
+                ledCoverGeometry.Transform(symbolMatrix)
+                Me.SimplePhysical.Outputs("LEDCover1") = ledCoverGeometry
             End If
 
             ' LED Cover, rounded part
@@ -690,7 +690,7 @@ Public Class PLLA_OCS
                 Dim symbolOrigin As New Vector(0.0, -DimHeight.Value * 0.1, -DimCPHeight.Value + DimHeight.Value * 0.2)
                 Dim symbolOrientation As New Vector(0.0, Math.PI / 2.0, 0.0)
                 Dim symbolMatrix As New Ingr.SP3D.Common.Middle.Matrix4X4()
-                Dim holeGeometry As Revolution3d
+                Dim ledCoverGeometry As Revolution3d
                 symbolMatrix = GetTransformationMatrix(symbolOrigin, symbolOrientation)
                 symbolMatrix = conduit1Matrix * symbolMatrix
                 symbolMatrix = ceilingMountSymbolMatrix * symbolMatrix
@@ -712,12 +712,12 @@ Public Class PLLA_OCS
                 ' centred on the local origin. It is revolved a half turn about its own edge
                 ' at y = 0.1·DimHeight, which sweeps a half cylinder of radius 0.2·DimHeight.
                 ' Defaults: radius 0.0224536, length 0.48768.
-                holeGeometry = New Revolution3d(New LineString3d(conduitList9),
+                ledCoverGeometry = New Revolution3d(New LineString3d(conduitList9),
                                                 New Vector(0.0, 0.0, 1.0),
                                                 New Position(0.0, DimHeight.Value * 0.1, 0.0),
                                                 Math.PI, True)
-                holeGeometry.Transform(symbolMatrix)
-                Me.SimplePhysical.Outputs("LEDCover2") = holeGeometry
+                ledCoverGeometry.Transform(symbolMatrix)
+                Me.SimplePhysical.Outputs("LEDCover2") = ledCoverGeometry
             End If
 
             ' Outlet Ports
@@ -807,15 +807,15 @@ Public Class PLLA_OCS
                 ' over 0.65·(DimCMHeight - DimHeight). Defaults: 0.06096 to 0.03048 over
                 ' 0.0354965. The half turn about X sends Z to -Z, so it narrows downward from
                 ' z = -0.25·DimBracketMtGap.
-                Dim quartercylinderUpper As New Collection(Of Ingr.SP3D.Common.Middle.Position)
-                quartercylinderUpper.Add(New Ingr.SP3D.Common.Middle.Position(0.0, DimBMGap1.Value * 0.6, 0.0))
-                quartercylinderUpper.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -DimBMGap1.Value * 0.6, 0.0))
-                quartercylinderUpper.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -DimBMGap1.Value * 0.3, ((DimCMHeight.Value - DimHeight.Value) * 0.65)))
-                quartercylinderUpper.Add(New Ingr.SP3D.Common.Middle.Position(0.0, DimBMGap1.Value * 0.3, ((DimCMHeight.Value - DimHeight.Value) * 0.65)))
-                quartercylinderUpper.Add(New Ingr.SP3D.Common.Middle.Position(0.0, DimBMGap1.Value * 0.6, 0.0))
+                Dim blockList As New Collection(Of Ingr.SP3D.Common.Middle.Position)
+                blockList.Add(New Ingr.SP3D.Common.Middle.Position(0.0, DimBMGap1.Value * 0.6, 0.0))
+                blockList.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -DimBMGap1.Value * 0.6, 0.0))
+                blockList.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -DimBMGap1.Value * 0.3, ((DimCMHeight.Value - DimHeight.Value) * 0.65)))
+                blockList.Add(New Ingr.SP3D.Common.Middle.Position(0.0, DimBMGap1.Value * 0.3, ((DimCMHeight.Value - DimHeight.Value) * 0.65)))
+                blockList.Add(New Ingr.SP3D.Common.Middle.Position(0.0, DimBMGap1.Value * 0.6, 0.0))
                 Dim BlockGeometry As Projection3d
 
-                BlockGeometry = New Projection3d(New LineString3d(quartercylinderUpper), New Vector(1, 0, 0), DimBracketThk.Value, True)
+                BlockGeometry = New Projection3d(New LineString3d(blockList), New Vector(1, 0, 0), DimBracketThk.Value, True)
                 BlockGeometry.Transform(upperPlateMatrix)
                 Me.SimplePhysical.Outputs("CMChamPlateA") = BlockGeometry
 
@@ -841,17 +841,17 @@ Public Class PLLA_OCS
                 quartercylinderFrontLowerA.Add(New Ingr.SP3D.Common.Middle.Position(0.0, DimBracketThk.Value / 2, (DimBMGap1.Value * 1.2) / 2))
                 quartercylinderFrontLowerA.Add(New Ingr.SP3D.Common.Middle.Position(0.0, DimBracketThk.Value / 2, -(DimBMGap1.Value * 1.2) / 2))
                 quartercylinderFrontLowerA.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -DimBracketThk.Value / 2, -(DimBMGap1.Value * 1.2) / 2))
-                Dim holeGeometry As Revolution3d
+                Dim curvedPlateGeometry As Revolution3d
 
                 ' Same bend as the bracket curved plate: inner radius 0.0127, outer radius
                 ' 0.01778 by default. The profile is 1.2·DimBMGap1 long (0.06096), matching
                 ' the narrower mount plates. The combined X and Y half turns flip it to the
                 ' underside of the mount.
-                holeGeometry = New Revolution3d(New LineString3d(quartercylinderFrontLowerA),
+                curvedPlateGeometry = New Revolution3d(New LineString3d(quartercylinderFrontLowerA),
                                                 New Vector(0.0, 0.0, 1.0), New Position(0.0, DimBracketMtGap.Value * 0.25 - DimBracketThk.Value / 2, 0.0),
                                                 Math.PI / 2.0, True)
-                holeGeometry.Transform(symbolMatrix)
-                Me.SimplePhysical.Outputs("CMCurvePlateA") = holeGeometry
+                curvedPlateGeometry.Transform(symbolMatrix)
+                Me.SimplePhysical.Outputs("CMCurvePlateA") = curvedPlateGeometry
             End If
 
             ' Ceiling Mount
@@ -970,15 +970,15 @@ Public Class PLLA_OCS
 
                 geomHelper.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4())
 
-                Dim quartercylinderUpper As New Collection(Of Ingr.SP3D.Common.Middle.Position)
-                quartercylinderUpper.Add(New Ingr.SP3D.Common.Middle.Position(0.0, DimBMGap1.Value * 0.6, 0.0))
-                quartercylinderUpper.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -DimBMGap1.Value * 0.6, 0.0))
-                quartercylinderUpper.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -DimBMGap1.Value * 0.3, ((DimCMHeight.Value - DimHeight.Value) * 0.65)))
-                quartercylinderUpper.Add(New Ingr.SP3D.Common.Middle.Position(0.0, DimBMGap1.Value * 0.3, ((DimCMHeight.Value - DimHeight.Value) * 0.65)))
-                quartercylinderUpper.Add(New Ingr.SP3D.Common.Middle.Position(0.0, DimBMGap1.Value * 0.6, 0.0))
+                Dim blockList As New Collection(Of Ingr.SP3D.Common.Middle.Position)
+                blockList.Add(New Ingr.SP3D.Common.Middle.Position(0.0, DimBMGap1.Value * 0.6, 0.0))
+                blockList.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -DimBMGap1.Value * 0.6, 0.0))
+                blockList.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -DimBMGap1.Value * 0.3, ((DimCMHeight.Value - DimHeight.Value) * 0.65)))
+                blockList.Add(New Ingr.SP3D.Common.Middle.Position(0.0, DimBMGap1.Value * 0.3, ((DimCMHeight.Value - DimHeight.Value) * 0.65)))
+                blockList.Add(New Ingr.SP3D.Common.Middle.Position(0.0, DimBMGap1.Value * 0.6, 0.0))
                 Dim BlockGeometry As Projection3d
 
-                BlockGeometry = New Projection3d(New LineString3d(quartercylinderUpper), New Vector(1, 0, 0), DimBracketThk.Value, True)
+                BlockGeometry = New Projection3d(New LineString3d(blockList), New Vector(1, 0, 0), DimBracketThk.Value, True)
                 BlockGeometry.Transform(upperPlateMatrix)
                 Me.SimplePhysical.Outputs("CMChamPlateB") = BlockGeometry
 
@@ -1004,13 +1004,13 @@ Public Class PLLA_OCS
                 quartercylinderFrontLowerB.Add(New Ingr.SP3D.Common.Middle.Position(0.0, DimBracketThk.Value / 2, (DimBMGap1.Value * 1.2) / 2))
                 quartercylinderFrontLowerB.Add(New Ingr.SP3D.Common.Middle.Position(0.0, DimBracketThk.Value / 2, -(DimBMGap1.Value * 1.2) / 2))
                 quartercylinderFrontLowerB.Add(New Ingr.SP3D.Common.Middle.Position(0.0, -DimBracketThk.Value / 2, -(DimBMGap1.Value * 1.2) / 2))
-                Dim holeGeometry As Revolution3d
+                Dim curvedPlateGeometry As Revolution3d
 
-                holeGeometry = New Revolution3d(New LineString3d(quartercylinderFrontLowerB),
+                curvedPlateGeometry = New Revolution3d(New LineString3d(quartercylinderFrontLowerB),
                                                 New Vector(0.0, 0.0, 1.0), New Position(0.0, DimBracketMtGap.Value * 0.25 - DimBracketThk.Value / 2, 0.0),
                                                 Math.PI / 2.0, True)
-                holeGeometry.Transform(symbolMatrix)
-                Me.SimplePhysical.Outputs("CMCurvePlateB") = holeGeometry
+                curvedPlateGeometry.Transform(symbolMatrix)
+                Me.SimplePhysical.Outputs("CMCurvePlateB") = curvedPlateGeometry
             End If
 
             ' Ceiling Mount

@@ -144,7 +144,7 @@ Public Class PLLA_OCW : Inherits EquipmentAssemblyDefinition
             Dim C_Matrix As Matrix4X4
             Dim L_Matrix As Matrix4X4
             Dim R_Matrix As Matrix4X4
-            Dim coneMatrix As Matrix4X4
+            Dim bracketAMatrix As Matrix4X4
             Dim translationVec As Vector
             Dim rotationVec As Vector
 
@@ -290,12 +290,12 @@ Public Class PLLA_OCW : Inherits EquipmentAssemblyDefinition
             ' 0.08382 = 0.121412.
             translationVec = New Vector(DimCMGap.Value / 2, 0, -(DimCMHeight.Value - DimCPHeight.Value))
             rotationVec = New Vector(DimSwivelAngle.Value, 0, 0)
-            coneMatrix = GetTransformationMatrix(translationVec, rotationVec)
+            bracketAMatrix = GetTransformationMatrix(translationVec, rotationVec)
             If CBool(DimBracketThk.Value > 0) Then
                 translationVec = New Vector(0, 0, DimCMHeight.Value - DimCPHeight.Value)
                 rotationVec = New Vector(0, Math.PI / 2, 0)
                 C_Matrix = GetTransformationMatrix(translationVec, rotationVec)
-                C_Matrix = coneMatrix * C_Matrix
+                C_Matrix = bracketAMatrix * C_Matrix
                 C_Matrix = L_Matrix * C_Matrix
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
                 ' The bolt hole radius is a fixed value, not scaled by any input; its length is
@@ -313,7 +313,7 @@ Public Class PLLA_OCW : Inherits EquipmentAssemblyDefinition
                 translationVec = New Vector(-DimBracketMtGap.Value, 0, (-DimBracketThk.Value + (DimCMHeight.Value - DimCPHeight.Value)))
                 rotationVec = New Vector(Math.PI, 0, 0)
                 C_Matrix = GetTransformationMatrix(translationVec, rotationVec)
-                C_Matrix = coneMatrix * C_Matrix
+                C_Matrix = bracketAMatrix * C_Matrix
                 C_Matrix = L_Matrix * C_Matrix
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
                 oCPs = New Collection(Of Global.Ingr.SP3D.Common.Middle.Position)
@@ -330,7 +330,7 @@ Public Class PLLA_OCW : Inherits EquipmentAssemblyDefinition
                 translationVec = New Vector(-DimBracketMtGap.Value, 0, 0)
                 rotationVec = New Vector(Math.PI, 0, 0)
                 C_Matrix = GetTransformationMatrix(translationVec, rotationVec)
-                C_Matrix = coneMatrix * C_Matrix
+                C_Matrix = bracketAMatrix * C_Matrix
                 C_Matrix = L_Matrix * C_Matrix
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
                 oCPs = New Collection(Of Global.Ingr.SP3D.Common.Middle.Position)
@@ -349,7 +349,7 @@ Public Class PLLA_OCW : Inherits EquipmentAssemblyDefinition
                 translationVec = New Vector(-DimBracketMtGap.Value, 0, 0)
                 rotationVec = New Vector(0, 0, 0)
                 C_Matrix = GetTransformationMatrix(translationVec, rotationVec)
-                C_Matrix = coneMatrix * C_Matrix
+                C_Matrix = bracketAMatrix * C_Matrix
                 C_Matrix = L_Matrix * C_Matrix
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
                 ' A disc at the swivel pivot, of radius 0.65 × DimBMGap1 and length 2 ×
@@ -367,7 +367,7 @@ Public Class PLLA_OCW : Inherits EquipmentAssemblyDefinition
                 translationVec = New Vector(DimBracketMtGap.Value * 0.25, 0, (DimCMHeight.Value - DimCPHeight.Value))
                 rotationVec = New Vector(0, 0, Math.PI)
                 C_Matrix = GetTransformationMatrix(translationVec, rotationVec)
-                C_Matrix = coneMatrix * C_Matrix
+                C_Matrix = bracketAMatrix * C_Matrix
                 C_Matrix = L_Matrix * C_Matrix
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
                 oCPs = New Collection(Of Global.Ingr.SP3D.Common.Middle.Position)
@@ -389,7 +389,7 @@ Public Class PLLA_OCW : Inherits EquipmentAssemblyDefinition
                 translationVec = New Vector(-DimBracketMtGap.Value + DimBracketThk.Value * 2, (-DimBracketThk.Value / 2), (-DimBracketThk.Value + (DimCMHeight.Value - DimCPHeight.Value)))
                 rotationVec = New Vector(0, 0, Math.PI / 2)
                 C_Matrix = GetTransformationMatrix(translationVec, rotationVec)
-                C_Matrix = coneMatrix * C_Matrix
+                C_Matrix = bracketAMatrix * C_Matrix
                 C_Matrix = L_Matrix * C_Matrix
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
                 oCPs = New Collection(Of Global.Ingr.SP3D.Common.Middle.Position)
@@ -408,14 +408,14 @@ Public Class PLLA_OCW : Inherits EquipmentAssemblyDefinition
             ' about X. Both brackets therefore tilt the same way; dropping the minus would tilt
             ' bracket B opposite to bracket A.
             rotationVec = New Vector(-DimSwivelAngle.Value, 0, Math.PI)
-            Dim coneMatrix1 As Matrix4X4 = GetTransformationMatrix(translationVec, rotationVec)
-            ' Bracket B repeats bracket A part for part in the coneMatrix1 frame; a change to one
+            Dim bracketBMatrix As Matrix4X4 = GetTransformationMatrix(translationVec, rotationVec)
+            ' Bracket B repeats bracket A part for part in the bracketBMatrix frame; a change to one
             ' bracket must be made to both to keep them matching.
             If CBool(DimBracketThk.Value > 0) Then
                 translationVec = New Vector(0, 0, DimCMHeight.Value - DimCPHeight.Value)
                 rotationVec = New Vector(0, Math.PI / 2, 0)
                 C_Matrix = GetTransformationMatrix(translationVec, rotationVec)
-                C_Matrix = coneMatrix1 * C_Matrix
+                C_Matrix = bracketBMatrix * C_Matrix
                 C_Matrix = L_Matrix * C_Matrix
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
                 oGeom3d = symbolGeometryHelper.CreateCylinder(Me.OccurrenceConnection, 0.0048259999999999996, DimBracketThk.Value)
@@ -426,7 +426,7 @@ Public Class PLLA_OCW : Inherits EquipmentAssemblyDefinition
                 translationVec = New Vector(-DimBracketMtGap.Value, 0, (-DimBracketThk.Value + (DimCMHeight.Value - DimCPHeight.Value)))
                 rotationVec = New Vector(Math.PI, 0, 0)
                 C_Matrix = GetTransformationMatrix(translationVec, rotationVec)
-                C_Matrix = coneMatrix1 * C_Matrix
+                C_Matrix = bracketBMatrix * C_Matrix
                 C_Matrix = L_Matrix * C_Matrix
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
                 oCPs = New Collection(Of Global.Ingr.SP3D.Common.Middle.Position)
@@ -443,7 +443,7 @@ Public Class PLLA_OCW : Inherits EquipmentAssemblyDefinition
                 translationVec = New Vector(-DimBracketMtGap.Value, 0, 0)
                 rotationVec = New Vector(Math.PI, 0, 0)
                 C_Matrix = GetTransformationMatrix(translationVec, rotationVec)
-                C_Matrix = coneMatrix1 * C_Matrix
+                C_Matrix = bracketBMatrix * C_Matrix
                 C_Matrix = L_Matrix * C_Matrix
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
                 oCPs = New Collection(Of Global.Ingr.SP3D.Common.Middle.Position)
@@ -460,7 +460,7 @@ Public Class PLLA_OCW : Inherits EquipmentAssemblyDefinition
                 translationVec = New Vector(-DimBracketMtGap.Value, 0, 0)
                 rotationVec = New Vector(0, 0, 0)
                 C_Matrix = GetTransformationMatrix(translationVec, rotationVec)
-                C_Matrix = coneMatrix1 * C_Matrix
+                C_Matrix = bracketBMatrix * C_Matrix
                 C_Matrix = L_Matrix * C_Matrix
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
                 oGeom3d = symbolGeometryHelper.CreateCylinder(Me.OccurrenceConnection, DimBMGap1.Value * 1.3 / 2, DimBracketThk.Value * 2)
@@ -471,7 +471,7 @@ Public Class PLLA_OCW : Inherits EquipmentAssemblyDefinition
                 translationVec = New Vector(DimBracketMtGap.Value * 0.25, 0, (DimCMHeight.Value - DimCPHeight.Value))
                 rotationVec = New Vector(0, 0, Math.PI)
                 C_Matrix = GetTransformationMatrix(translationVec, rotationVec)
-                C_Matrix = coneMatrix1 * C_Matrix
+                C_Matrix = bracketBMatrix * C_Matrix
                 C_Matrix = L_Matrix * C_Matrix
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
                 oCPs = New Collection(Of Global.Ingr.SP3D.Common.Middle.Position)
@@ -488,7 +488,7 @@ Public Class PLLA_OCW : Inherits EquipmentAssemblyDefinition
                 translationVec = New Vector(-DimBracketMtGap.Value + DimBracketThk.Value * 2, (-DimBracketThk.Value / 2), (-DimBracketThk.Value + (DimCMHeight.Value - DimCPHeight.Value)))
                 rotationVec = New Vector(0, 0, Math.PI / 2)
                 C_Matrix = GetTransformationMatrix(translationVec, rotationVec)
-                C_Matrix = coneMatrix1 * C_Matrix
+                C_Matrix = bracketBMatrix * C_Matrix
                 C_Matrix = L_Matrix * C_Matrix
                 symbolGeometryHelper.SetActiveMatrix(New Matrix4X4)
                 oCPs = New Collection(Of Global.Ingr.SP3D.Common.Middle.Position)
@@ -508,10 +508,10 @@ Public Class PLLA_OCW : Inherits EquipmentAssemblyDefinition
             R_Matrix = GetTransformationMatrix(translationVec, rotationVec)
             translationVec = New Vector(DimCMGap.Value / 2, 0, -(DimCMHeight.Value - DimCPHeight.Value))
             rotationVec = New Vector(DimSwivelAngle.Value, 0, 0)
-            coneMatrix = GetTransformationMatrix(translationVec, rotationVec)
+            bracketAMatrix = GetTransformationMatrix(translationVec, rotationVec)
             translationVec = New Vector(-DimCMGap.Value / 2, 0, -(DimCMHeight.Value - DimCPHeight.Value))
             rotationVec = New Vector(-DimSwivelAngle.Value, 0, Math.PI)
-            coneMatrix1 = GetTransformationMatrix(translationVec, rotationVec)
+            bracketBMatrix = GetTransformationMatrix(translationVec, rotationVec)
             translationVec = New Vector(0, 0, 0)
             rotationVec = New Vector(0, 0, 0)
             L_Matrix = GetTransformationMatrix(translationVec, rotationVec)
@@ -520,10 +520,10 @@ Public Class PLLA_OCW : Inherits EquipmentAssemblyDefinition
             R_Matrix = GetTransformationMatrix(translationVec, rotationVec)
             translationVec = New Vector(DimCMGap.Value / 2, 0, -(DimCMHeight.Value - DimCPHeight.Value))
             rotationVec = New Vector(DimSwivelAngle.Value, 0, 0)
-            coneMatrix = GetTransformationMatrix(translationVec, rotationVec)
+            bracketAMatrix = GetTransformationMatrix(translationVec, rotationVec)
             translationVec = New Vector(-DimCMGap.Value / 2, 0, -(DimCMHeight.Value - DimCPHeight.Value))
             rotationVec = New Vector(-DimSwivelAngle.Value, 0, Math.PI)
-            coneMatrix1 = GetTransformationMatrix(translationVec, rotationVec)
+            bracketBMatrix = GetTransformationMatrix(translationVec, rotationVec)
             translationVec = New Vector(0, 0, 0)
             rotationVec = New Vector(0, 0, 0)
             L_Matrix = GetTransformationMatrix(translationVec, rotationVec)
@@ -532,10 +532,10 @@ Public Class PLLA_OCW : Inherits EquipmentAssemblyDefinition
             R_Matrix = GetTransformationMatrix(translationVec, rotationVec)
             translationVec = New Vector(DimCMGap.Value / 2, 0, -(DimCMHeight.Value - DimCPHeight.Value))
             rotationVec = New Vector(DimSwivelAngle.Value, 0, 0)
-            coneMatrix = GetTransformationMatrix(translationVec, rotationVec)
+            bracketAMatrix = GetTransformationMatrix(translationVec, rotationVec)
             translationVec = New Vector(-DimCMGap.Value / 2, 0, -(DimCMHeight.Value - DimCPHeight.Value))
             rotationVec = New Vector(-DimSwivelAngle.Value, 0, Math.PI)
-            coneMatrix1 = GetTransformationMatrix(translationVec, rotationVec)
+            bracketBMatrix = GetTransformationMatrix(translationVec, rotationVec)
             translationVec = New Vector(0, 0, 0)
             rotationVec = New Vector(0, 0, 0)
             L_Matrix = GetTransformationMatrix(translationVec, rotationVec)
@@ -544,10 +544,10 @@ Public Class PLLA_OCW : Inherits EquipmentAssemblyDefinition
             R_Matrix = GetTransformationMatrix(translationVec, rotationVec)
             translationVec = New Vector(DimCMGap.Value / 2, 0, -(DimCMHeight.Value - DimCPHeight.Value))
             rotationVec = New Vector(DimSwivelAngle.Value, 0, 0)
-            coneMatrix = GetTransformationMatrix(translationVec, rotationVec)
+            bracketAMatrix = GetTransformationMatrix(translationVec, rotationVec)
             translationVec = New Vector(-DimCMGap.Value / 2, 0, -(DimCMHeight.Value - DimCPHeight.Value))
             rotationVec = New Vector(-DimSwivelAngle.Value, 0, Math.PI)
-            coneMatrix1 = GetTransformationMatrix(translationVec, rotationVec)
+            bracketBMatrix = GetTransformationMatrix(translationVec, rotationVec)
             translationVec = New Vector(0, 0, 0)
             rotationVec = New Vector(0, 0, 0)
             L_Matrix = GetTransformationMatrix(translationVec, rotationVec)
@@ -556,10 +556,10 @@ Public Class PLLA_OCW : Inherits EquipmentAssemblyDefinition
             R_Matrix = GetTransformationMatrix(translationVec, rotationVec)
             translationVec = New Vector(DimCMGap.Value / 2, 0, -(DimCMHeight.Value - DimCPHeight.Value))
             rotationVec = New Vector(DimSwivelAngle.Value, 0, 0)
-            coneMatrix = GetTransformationMatrix(translationVec, rotationVec)
+            bracketAMatrix = GetTransformationMatrix(translationVec, rotationVec)
             translationVec = New Vector(-DimCMGap.Value / 2, 0, -(DimCMHeight.Value - DimCPHeight.Value))
             rotationVec = New Vector(-DimSwivelAngle.Value, 0, Math.PI)
-            coneMatrix1 = GetTransformationMatrix(translationVec, rotationVec)
+            bracketBMatrix = GetTransformationMatrix(translationVec, rotationVec)
         Catch ex As Exception
             ' Nothing is handled here; the exception reaches the caller with its stack intact.
             Throw

@@ -1752,10 +1752,10 @@ Public Class PLLA_PMK
         'Create the Datum Shape
         Dim datumShape As GenericShape = CreateDatumShape("DatumPoint1", AspectID.Center, Ingr.SP3D.Equipment.Middle.Services.AxisDirection.AlongZAxis, pos, False)
 
-        Dim datumPoInt1BusinessObject As BusinessObject = datumShape
-        EvaluateDatumPoint1(datumPoInt1BusinessObject)
+        Dim datumPoint1BusinessObject As BusinessObject = datumShape
+        EvaluateDatumPoint1(datumPoint1BusinessObject)
 
-        Return datumPoInt1BusinessObject
+        Return datumPoint1BusinessObject
     End Function
 
     ''' <summary>

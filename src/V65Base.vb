@@ -690,12 +690,12 @@ Public Class V65Base
         ' default DimBaseL of 0.2286 and does not follow that input, so the port lies on the
         ' base face only at the default length. With defaults, z = 0.0127 + 0.0508 * 0.5 =
         ' 0.0381.
-        Dim Vector As Vector = New Vector(0, -0.1143, DimPlateT.Value + DimBaseT.Value * 0.5)
+        Dim translation As Vector = New Vector(0, -0.1143, DimPlateT.Value + DimBaseT.Value * 0.5)
         ' A -pi/2 turn about Z maps local X to -Y, so the port normal points out of that face.
-        Dim Vector2 As Vector = New Vector(0.0, 0.0, ArcTan(1) * -2)
+        Dim eulerAngles As Vector = New Vector(0.0, 0.0, ArcTan(1) * -2)
         ' Composing with the equipment matrix gives the location and normal in model
         ' coordinates, so they follow the equipment when it is moved.
-        Dim transformationMatrix As Matrix4X4 = _equipment.Matrix * GetTransformationMatrix(Vector, Vector2)
+        Dim transformationMatrix As Matrix4X4 = _equipment.Matrix * GetTransformationMatrix(translation, eulerAngles)
         cablePort.Location = transformationMatrix.Origin
         cablePort.NormalVector = transformationMatrix.XAxis
     End Sub
