@@ -723,7 +723,7 @@ Public Class SSP
     ''' later evaluation that the user does not control.
     ''' </summary>
     Private Sub EvaluateDatumPoint1(ByVal datumObject As BusinessObject)
-        Dim datum As GenericShape = CType(CType(datumObject, BusinessObject), GenericShape)
+        Dim datum As GenericShape = CType(datumObject, GenericShape)
         ' The datum point is a pseudo child of the Equipment (doesn't derive from the Equipment, but evaluates based on it)...
         Dim origin As Position = New Position(0, 0, 0)
         ' CreateReferenceChildren.DatumPoint1=Point1(NOT PROJECTED BY DEFAULT)

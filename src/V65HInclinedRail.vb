@@ -322,7 +322,7 @@ Public Class V65HInclinedRail
 
                 myGeomOp = New Projection3d(New LineString3d(PointList1), New Vector(1, 0, 0), DimClampThk.Value, True)
                 myGeomOp.Transform(m)
-                SimplePhysical.Outputs("HexNut1") = CType(myGeomOp, Geometry3d)
+                SimplePhysical.Outputs("HexNut1") = myGeomOp
             End If
 
             '' Create Hex Nut for Knuckle 2
@@ -345,7 +345,7 @@ Public Class V65HInclinedRail
 
                 myGeomOp = New Projection3d(New LineString3d(PointList1), New Vector(1, 0, 0), DimClampThk.Value, True)
                 myGeomOp.Transform(m)
-                SimplePhysical.Outputs("HexNut2") = CType(myGeomOp, Geometry3d)
+                SimplePhysical.Outputs("HexNut2") = myGeomOp
             End If
 
             '' Create Mount Plate Long 1
@@ -369,7 +369,7 @@ Public Class V65HInclinedRail
 
                 myGeomOp = New Projection3d(New LineString3d(PointList1), New Vector(1, 0, 0), DimClampL.Value, True)
                 myGeomOp.Transform(m)
-                SimplePhysical.Outputs("MountPlateLong1") = CType(myGeomOp, Geometry3d)
+                SimplePhysical.Outputs("MountPlateLong1") = myGeomOp
             End If
 
             '' Create Mount Plate Short 1
@@ -392,7 +392,7 @@ Public Class V65HInclinedRail
 
                 myGeomOp = New Projection3d(New LineString3d(PointList1), New Vector(1, 0, 0), DimClampL.Value * 0.6, True)
                 myGeomOp.Transform(m)
-                SimplePhysical.Outputs("MountPlateShort1") = CType(myGeomOp, Geometry3d)
+                SimplePhysical.Outputs("MountPlateShort1") = myGeomOp
             End If
 
             '' Create Mount Plate Width 1
@@ -415,7 +415,7 @@ Public Class V65HInclinedRail
 
                 myGeomOp = New Projection3d(New LineString3d(PointList1), New Vector(1, 0, 0), DimClampW.Value, True)
                 myGeomOp.Transform(m)
-                SimplePhysical.Outputs("MountPlateWidth1") = CType(myGeomOp, Geometry3d)
+                SimplePhysical.Outputs("MountPlateWidth1") = myGeomOp
             End If
 
             '' Create Torus for U-Bolt 1
@@ -490,7 +490,7 @@ Public Class V65HInclinedRail
 
                 myGeomOp = New Projection3d(New LineString3d(PointList1), New Vector(1, 0, 0), DimClampThk.Value, True)
                 myGeomOp.Transform(m)
-                SimplePhysical.Outputs("HexNut3") = CType(myGeomOp, Geometry3d)
+                SimplePhysical.Outputs("HexNut3") = myGeomOp
             End If
 
             '' Create Hex Nut for Knuckle 4
@@ -512,7 +512,7 @@ Public Class V65HInclinedRail
 
                 myGeomOp = New Projection3d(New LineString3d(PointList1), New Vector(1, 0, 0), DimClampThk.Value, True)
                 myGeomOp.Transform(m)
-                SimplePhysical.Outputs("HexNut4") = CType(myGeomOp, Geometry3d)
+                SimplePhysical.Outputs("HexNut4") = myGeomOp
             End If
 
             '' Create Mount Plate Long 2
@@ -532,7 +532,7 @@ Public Class V65HInclinedRail
 
                 myGeomOp = New Projection3d(New LineString3d(PointList1), New Vector(1, 0, 0), DimClampL.Value, True)
                 myGeomOp.Transform(m)
-                SimplePhysical.Outputs("MountPlateLong2") = CType(myGeomOp, Geometry3d)
+                SimplePhysical.Outputs("MountPlateLong2") = myGeomOp
             End If
 
             '' Create Mount Plate Short 2
@@ -552,7 +552,7 @@ Public Class V65HInclinedRail
 
                 myGeomOp = New Projection3d(New LineString3d(PointList1), New Vector(1, 0, 0), DimClampL.Value * 0.6, True)
                 myGeomOp.Transform(m)
-                SimplePhysical.Outputs("MountPlateShort2") = CType(myGeomOp, Geometry3d)
+                SimplePhysical.Outputs("MountPlateShort2") = myGeomOp
             End If
 
             '' Create Mount Plate Width 2
@@ -572,7 +572,7 @@ Public Class V65HInclinedRail
 
                 myGeomOp = New Projection3d(New LineString3d(PointList1), New Vector(1, 0, 0), DimClampW.Value, True)
                 myGeomOp.Transform(m)
-                SimplePhysical.Outputs("MountPlateWidth2") = CType(myGeomOp, Geometry3d)
+                SimplePhysical.Outputs("MountPlateWidth2") = myGeomOp
             End If
 
             '' Create Torus for U-Bolt 2
@@ -641,7 +641,7 @@ Public Class V65HInclinedRail
                 PointList1.Add(New Position(0, -DimArmWid.Value / 2, -(DimTHatDep.Value / 3 + DimTHatDep.Value) / 2, False))
                 myGeomOp = New Projection3d(New LineString3d(PointList1), New Vector(1, 0, 0), 0.030607 * 2, True)
                 myGeomOp.Transform(m)
-                SimplePhysical.Outputs("ArmLower") = CType(myGeomOp, Geometry3d)
+                SimplePhysical.Outputs("ArmLower") = myGeomOp
             End If
 
             '' Create Arm
@@ -675,7 +675,7 @@ Public Class V65HInclinedRail
                 ' DimHToPole from the pole axis. With the defaults the length is 0.278257.
                 myGeomOp = New Projection3d(New LineString3d(PointList1), New Vector(1, 0, 0), (DimHToPole.Value + 0.030607), True)
                 myGeomOp.Transform(m)
-                SimplePhysical.Outputs("Arm") = CType(myGeomOp, Geometry3d)
+                SimplePhysical.Outputs("Arm") = myGeomOp
             End If
 
             '' Create Top Hat
@@ -734,7 +734,7 @@ Public Class V65HInclinedRail
                 ' hinge placement m.
                 Dim symmetryMatrix As New Matrix4X4(New System.Double() {0, 1, 0, 0, 0, 0, 1, 0, 1, 0, 0, 0, 0, 0, 0, 1}, True)
                 myGeomOp.Transform(m * symmetryMatrix)
-                SimplePhysical.Outputs("HingeUpper1") = CType(myGeomOp, Geometry3d)
+                SimplePhysical.Outputs("HingeUpper1") = myGeomOp
             End If
 
             ' Create Hinge Upper Pivot
@@ -765,7 +765,7 @@ Public Class V65HInclinedRail
                 myGeomOp = New Ruled3d(New LineString3d(PointList2), New LineString3d(PointList1), True)
                 Dim symmetryMatrix As New Matrix4X4(New System.Double() {0, 1, 0, 0, 0, 0, 1, 0, 1, 0, 0, 0, 0, 0, 0, 1}, True)
                 myGeomOp.Transform(m * symmetryMatrix)
-                SimplePhysical.Outputs("HingeUpper2") = CType(myGeomOp, Geometry3d)
+                SimplePhysical.Outputs("HingeUpper2") = myGeomOp
             End If
             ' *********************END MAIN GEOMETRY*******************************************
 
