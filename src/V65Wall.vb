@@ -117,15 +117,15 @@ Public Class V65Wall
         c2 = Math.Cos(eulerAngles.Z / 2)
         s3 = Math.Sin(eulerAngles.X / 2)
         c3 = Math.Cos(eulerAngles.X / 2)
-        Dim temp1, temp2 As Double
-        temp1 = (c1 * c2)
-        temp2 = (s1 * s2)
+        Dim c1c2, s1s2 As Double
+        c1c2 = (c1 * c2)
+        s1s2 = (s1 * s2)
         ' q3 is the scalar part and q0, q1, q2 are the X, Y and Z parts. Example: Y = −90° with X
         ' = Z = 0 gives q1 = −0.7071, q3 = 0.7071 and q0 = q2 = 0.
-        q0 = (s3 * temp1 - c3 * temp2)
+        q0 = (s3 * c1c2 - c3 * s1s2)
         q1 = (c3 * s1 * c2 + s3 * c1 * s2)
         q2 = (c3 * c1 * s2 - s3 * s1 * c2)
-        q3 = (c3 * temp1 + s3 * temp2)
+        q3 = (c3 * c1c2 + s3 * s1s2)
         ' Calculate an equivalent rotation matrix.
         Dim xform As New Matrix4X4
         ' Elements 0–2 receive the image of the local X axis, 4–6 that of Y and 8–10 that of Z;
