@@ -707,7 +707,7 @@ Public Class V65Wall
             'Clamp Circular Torus
             Dim bMirrorCircularTorus1 As Boolean
             bMirrorCircularTorus1 = True
-            'Check for the Half-circle torus added at CR-317963
+            'Check for the Half-circle torus
             oTranslation = New Vector(0,
                                       -(Me.DimBPDia.Value + Me.DimUBDia.Value) / 2,
                                       0)
@@ -977,7 +977,7 @@ Public Class V65Wall
             'Clamp Circular Torus
             Dim bMirrorCircularTorus2 As Boolean
             bMirrorCircularTorus2 = True
-            'Check for the Half-circle torus added at CR-317963
+            'Check for the Half-circle torus
             oTranslation = New Vector(0,
                                       -(Me.DimBPDia.Value + Me.DimUBDia.Value) / 2,
                                       0)
