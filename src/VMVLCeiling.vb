@@ -108,14 +108,14 @@ Public Class VMVLCeiling
       Dim Geom3D As Geometry3d
       Dim xfm_csys As New Matrix4X4
 
-      Dim xform_hinge_offset As New Matrix4X4
+      Dim xform_head_offset As New Matrix4X4
 
       ' This shared offset lowers a part by one hat depth and turns it -10 degrees about Z. It
       ' is applied to the hat, lower hat, hinges, housing, LED and lumenaire. The two mounts are
       ' placed without it, so they neither drop nor turn with the head.
       location = New Ingr.SP3D.Common.Middle.Vector(0, 0, -DimHatDep.Value)
       rotation = New Ingr.SP3D.Common.Middle.Vector(0, 0, -10 * Math.PI / 180)
-      xform_hinge_offset = GetTransformationMatrix(location, rotation)
+      xform_head_offset = GetTransformationMatrix(location, rotation)
 
       'Hat
       If DimHatDep.Value > 0 Then
@@ -124,7 +124,7 @@ Public Class VMVLCeiling
       location = New Ingr.SP3D.Common.Middle.Vector(0, 0, DimHatDep.Value)
       rotation = New Ingr.SP3D.Common.Middle.Vector(0, Math.PI / 2, 0)
       xfm_csys = GetTransformationMatrix(location, rotation)
-      xfm_csys = xform_hinge_offset * xfm_csys
+      xfm_csys = xform_head_offset * xfm_csys
 
       ' Reset the helper to a fresh matrix so the primitive is built in local coordinates. The
       ' part is then placed only by the explicit Transform that follows.
@@ -140,7 +140,7 @@ Public Class VMVLCeiling
       location = New Ingr.SP3D.Common.Middle.Vector(0, 0, 0)
       rotation = New Ingr.SP3D.Common.Middle.Vector(0, Math.PI / 2, 0)
       xfm_csys = GetTransformationMatrix(location, rotation)
-      xfm_csys = xform_hinge_offset * xfm_csys
+      xfm_csys = xform_head_offset * xfm_csys
 
       sym.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4())
       Geom3D = sym.CreateCylinder(Me.OccurrenceConnection, DimHeadDia.Value * 0.98 / 2, DimHatDep.Value)
@@ -148,8 +148,8 @@ Public Class VMVLCeiling
       SimplePhysical.Outputs("HatLower") = Geom3D
       End If
 
-      Dim debug_mode As Boolean
-      debug_mode = True
+      Dim capped As Boolean
+      capped = True
 
       'Hinge Lower(1)
       location = New Ingr.SP3D.Common.Middle.Vector(0, DimHeadDia.Value / 2 * 0.98, -DimHatDep.Value / 4)
@@ -158,7 +158,7 @@ Public Class VMVLCeiling
       ' pair, yaw +π/2 and -π/2 turn the two hinges to face opposite sides.
       rotation = New Ingr.SP3D.Common.Middle.Vector(Math.PI, 0, Math.PI / 2)
       xfm_csys = GetTransformationMatrix(location, rotation)
-      xfm_csys = xform_hinge_offset * xfm_csys
+      xfm_csys = xform_head_offset * xfm_csys
 
       sym.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4())
 
@@ -192,7 +192,7 @@ Public Class VMVLCeiling
       polyline3d2 = New LineString3d(polyline2)
 
       Dim ruledSurface As Ruled3d
-      ruledSurface = New Ruled3d(pth3d, polyline3d2, debug_mode)
+      ruledSurface = New Ruled3d(pth3d, polyline3d2, capped)
 
       ' This constant matrix is a pure axis permutation with no translation. It cycles the
       ' profile axes X, Y, Z to Y, Z, X, and is combined with the hinge placement, so it changes
@@ -205,12 +205,12 @@ Public Class VMVLCeiling
 
       'Hinge Lower(2)
 
-      debug_mode = True
+      capped = True
 
       location = New Ingr.SP3D.Common.Middle.Vector(0, -(DimHeadDia.Value / 2) * 0.98, -DimHatDep.Value / 4)
       rotation = New Ingr.SP3D.Common.Middle.Vector(Math.PI, 0, -Math.PI / 2)
       xfm_csys = GetTransformationMatrix(location, rotation)
-      xfm_csys = xform_hinge_offset * xfm_csys
+      xfm_csys = xform_head_offset * xfm_csys
 
       sym.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4())
 
@@ -233,7 +233,7 @@ Public Class VMVLCeiling
       pth3d = New LineString3d(pth)
       polyline3d2 = New LineString3d(polyline2)
 
-      ruledSurface = New Ruled3d(pth3d, polyline3d2, debug_mode)
+      ruledSurface = New Ruled3d(pth3d, polyline3d2, capped)
 
 
       ruledSurface.Transform(xfm_csys * New Matrix4X4({0, 1, 0, 0,
@@ -244,12 +244,12 @@ Public Class VMVLCeiling
 
       'Hinge Upper(1)
 
-      debug_mode = True
+      capped = True
 
       location = New Ingr.SP3D.Common.Middle.Vector(0, DimHeadDia.Value / 2 * 0.99, DimHatDep.Value / 4)
       rotation = New Ingr.SP3D.Common.Middle.Vector(0, 0, Math.PI / 2)
       xfm_csys = GetTransformationMatrix(location, rotation)
-      xfm_csys = xform_hinge_offset * xfm_csys
+      xfm_csys = xform_head_offset * xfm_csys
 
       sym.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4())
 
@@ -272,7 +272,7 @@ Public Class VMVLCeiling
       pth3d = New LineString3d(pth)
       polyline3d2 = New LineString3d(polyline2)
 
-      ruledSurface = New Ruled3d(pth3d, polyline3d2, debug_mode)
+      ruledSurface = New Ruled3d(pth3d, polyline3d2, capped)
 
 
       ruledSurface.Transform(xfm_csys * New Matrix4X4({0, 1, 0, 0,
@@ -283,12 +283,12 @@ Public Class VMVLCeiling
 
       'Hinge Upper(2)
 
-      debug_mode = True
+      capped = True
 
       location = New Ingr.SP3D.Common.Middle.Vector(0, -(DimHeadDia.Value / 2) * 0.99, DimHatDep.Value / 4)
       rotation = New Ingr.SP3D.Common.Middle.Vector(0, 0, -Math.PI / 2)
       xfm_csys = GetTransformationMatrix(location, rotation)
-      xfm_csys = xform_hinge_offset * xfm_csys
+      xfm_csys = xform_head_offset * xfm_csys
 
       sym.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4())
 
@@ -311,7 +311,7 @@ Public Class VMVLCeiling
       pth3d = New LineString3d(pth)
       polyline3d2 = New LineString3d(polyline2)
 
-      ruledSurface = New Ruled3d(pth3d, polyline3d2, debug_mode)
+      ruledSurface = New Ruled3d(pth3d, polyline3d2, capped)
 
 
       ruledSurface.Transform(xfm_csys * New Matrix4X4({0, 1, 0, 0,
@@ -328,7 +328,7 @@ Public Class VMVLCeiling
       location = New Ingr.SP3D.Common.Middle.Vector(0, 0, -(DimHatDep.Value * 1.5))
       rotation = New Ingr.SP3D.Common.Middle.Vector(0, Math.PI / 2, 0)
       xfm_csys = GetTransformationMatrix(location, rotation)
-      xfm_csys = xform_hinge_offset * xfm_csys
+      xfm_csys = xform_head_offset * xfm_csys
 
       sym.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4())
       Geom3D = sym.CreateCylinder(Me.OccurrenceConnection, DimHousDia.Value / 2, DimHeadDep.Value - (DimHatDep.Value * 3))
@@ -339,7 +339,7 @@ Public Class VMVLCeiling
       location = New Ingr.SP3D.Common.Middle.Vector(0, 0, -(DimHeadDep.Value - (DimHatDep.Value * 1.5)))
       rotation = New Ingr.SP3D.Common.Middle.Vector(0, Math.PI / 2, 0)
       xfm_csys = GetTransformationMatrix(location, rotation)
-      xfm_csys = xform_hinge_offset * xfm_csys
+      xfm_csys = xform_head_offset * xfm_csys
 
       sym.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4())
       ' Unlike the hat and housing, the LED dish has no dimension guard. With the defaults its
@@ -356,7 +356,7 @@ Public Class VMVLCeiling
       location = New Ingr.SP3D.Common.Middle.Vector(0, 0, -DimHatDep.Value)
       rotation = New Ingr.SP3D.Common.Middle.Vector(0, Math.PI / 2, 0)
       xfm_csys = GetTransformationMatrix(location, rotation)
-      xfm_csys = xform_hinge_offset * xfm_csys
+      xfm_csys = xform_head_offset * xfm_csys
 
       sym.SetActiveMatrix(New Ingr.SP3D.Common.Middle.Matrix4X4())
       Geom3D = sym.CreateCylinder(Me.OccurrenceConnection, DimHeadDia.Value * 0.7 / 2, DimHatDep.Value / 2)
@@ -365,7 +365,7 @@ Public Class VMVLCeiling
       End If
       'Mount 1
 
-      debug_mode = True
+      capped = True
 
       ' The mounts use 0.0254-wide profiles and sit on ±X, whereas the hinges sit on ±Y. Yaw 0
       ' and π turn the two mounts to face opposite ways.
@@ -394,7 +394,7 @@ Public Class VMVLCeiling
       pth3d = New LineString3d(pth)
       polyline3d2 = New LineString3d(polyline2)
 
-      ruledSurface = New Ruled3d(pth3d, polyline3d2, debug_mode)
+      ruledSurface = New Ruled3d(pth3d, polyline3d2, capped)
 
       ruledSurface.Transform(xfm_csys * New Matrix4X4({0, 1, 0, 0,
                                                        0, 0, 1, 0,
@@ -404,7 +404,7 @@ Public Class VMVLCeiling
 
       'Mount 2
 
-      debug_mode = True
+      capped = True
 
       location = New Ingr.SP3D.Common.Middle.Vector(-(DimHeadDia.Value / 2) * 0.99, 0, -DimHatDep.Value / 4)
       rotation = New Ingr.SP3D.Common.Middle.Vector(Math.PI, 0, Math.PI)
@@ -432,7 +432,7 @@ Public Class VMVLCeiling
       pth3d = New LineString3d(pth)
       polyline3d2 = New LineString3d(polyline2)
 
-      ruledSurface = New Ruled3d(pth3d, polyline3d2, debug_mode)
+      ruledSurface = New Ruled3d(pth3d, polyline3d2, capped)
 
 
       ruledSurface.Transform(xfm_csys * New Matrix4X4({0, 1, 0, 0,

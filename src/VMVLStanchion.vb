@@ -118,8 +118,8 @@ Public Class VMVLStanchion
             Dim transMatrix As New Matrix4X4
 
             Dim _arm As Boolean
-            Dim lowerArmGeometry As Geometry3d
-            Dim archBoundary As Collection(Of Position)
+            Dim geometry As Geometry3d
+            Dim armBoundary As Collection(Of Position)
 
             Dim _top As Boolean
 
@@ -139,24 +139,24 @@ Public Class VMVLStanchion
 
 
             'Lower Arm
-            archBoundary = New Collection(Of Position)
+            armBoundary = New Collection(Of Position)
 
             ' The rectangle lies in the local YZ plane and is closed by repeating the first
             ' point. The Projection3d extrudes it along +X.
-            archBoundary.Add(New Position(0, -DimArmWid.Value / 2, -(DimHatDep.Value / 3) / 2, False))
-            archBoundary.Add(New Position(0, DimArmWid.Value / 2, -(DimHatDep.Value / 3) / 2, False))
-            archBoundary.Add(New Position(0, DimArmWid.Value / 2, (DimHatDep.Value / 3) / 2, False))
-            archBoundary.Add(New Position(0, -DimArmWid.Value / 2, (DimHatDep.Value / 3) / 2, False))
-            archBoundary.Add(New Position(0, -DimArmWid.Value / 2, -(DimHatDep.Value / 3) / 2, False))
+            armBoundary.Add(New Position(0, -DimArmWid.Value / 2, -(DimHatDep.Value / 3) / 2, False))
+            armBoundary.Add(New Position(0, DimArmWid.Value / 2, -(DimHatDep.Value / 3) / 2, False))
+            armBoundary.Add(New Position(0, DimArmWid.Value / 2, (DimHatDep.Value / 3) / 2, False))
+            armBoundary.Add(New Position(0, -DimArmWid.Value / 2, (DimHatDep.Value / 3) / 2, False))
+            armBoundary.Add(New Position(0, -DimArmWid.Value / 2, -(DimHatDep.Value / 3) / 2, False))
 
 
             'Lower arm
-            lowerArmGeometry = New Projection3d(New LineString3d(archBoundary), New Vector(1, 0, 0), 0.061214, True)
+            geometry = New Projection3d(New LineString3d(armBoundary), New Vector(1, 0, 0), 0.061214, True)
             ' The extrusion is built at the origin, so this transform is the only thing that
             ' places it.
-            lowerArmGeometry.Transform(geometryCenter)
+            geometry.Transform(geometryCenter)
 
-            SimplePhysical.Outputs("ArmLower") = lowerArmGeometry
+            SimplePhysical.Outputs("ArmLower") = geometry
 
 
             ' This is the head frame: it sits at the pole-center distance and is raised by
@@ -183,19 +183,19 @@ Public Class VMVLStanchion
                 geomHelper.SetActiveMatrix(New Matrix4X4)
 
 
-                archBoundary = New Collection(Of Position)
+                armBoundary = New Collection(Of Position)
 
-                archBoundary.Add(New Position(0, -DimArmWid.Value / 2, -(DimHatDep.Value) / 2, False))
-                archBoundary.Add(New Position(0, DimArmWid.Value / 2, -(DimHatDep.Value) / 2, False))
-                archBoundary.Add(New Position(0, DimArmWid.Value / 2, (DimHatDep.Value) / 2, False))
-                archBoundary.Add(New Position(0, -DimArmWid.Value / 2, (DimHatDep.Value) / 2, False))
-                archBoundary.Add(New Position(0, -DimArmWid.Value / 2, -(DimHatDep.Value) / 2, False))
+                armBoundary.Add(New Position(0, -DimArmWid.Value / 2, -(DimHatDep.Value) / 2, False))
+                armBoundary.Add(New Position(0, DimArmWid.Value / 2, -(DimHatDep.Value) / 2, False))
+                armBoundary.Add(New Position(0, DimArmWid.Value / 2, (DimHatDep.Value) / 2, False))
+                armBoundary.Add(New Position(0, -DimArmWid.Value / 2, (DimHatDep.Value) / 2, False))
+                armBoundary.Add(New Position(0, -DimArmWid.Value / 2, -(DimHatDep.Value) / 2, False))
 
                 'Arm
-                lowerArmGeometry = New Projection3d(New LineString3d(archBoundary), New Vector(1, 0, 0), DimHToPole.Value + 0.030607, True)
-                lowerArmGeometry.Transform(geometryCenter)
+                geometry = New Projection3d(New LineString3d(armBoundary), New Vector(1, 0, 0), DimHToPole.Value + 0.030607, True)
+                geometry.Transform(geometryCenter)
 
-                SimplePhysical.Outputs("Arm") = lowerArmGeometry
+                SimplePhysical.Outputs("Arm") = geometry
 
 
             End If
@@ -216,9 +216,9 @@ Public Class VMVLStanchion
 
                 geomHelper.SetActiveMatrix(New Matrix4X4)
 
-                lowerArmGeometry = geomHelper.CreateCylinder(OccurrenceConnection, DimHeadDia.Value / 2, (DimHatDep.Value))
-                lowerArmGeometry.Transform(geometryCenter)
-                SimplePhysical.Outputs("Hat") = lowerArmGeometry
+                geometry = geomHelper.CreateCylinder(OccurrenceConnection, DimHeadDia.Value / 2, (DimHatDep.Value))
+                geometry.Transform(geometryCenter)
+                SimplePhysical.Outputs("Hat") = geometry
             End If
 
 
@@ -233,9 +233,9 @@ Public Class VMVLStanchion
                 geomHelper.SetActiveMatrix(New Matrix4X4)
                 ' HatLower is 98% of the hat diameter and 80% of its depth, sitting at the
                 ' head frame origin.
-                lowerArmGeometry = geomHelper.CreateCylinder(OccurrenceConnection, (DimHeadDia.Value * 0.98) / 2, (DimHatDep.Value * 0.8))
-                lowerArmGeometry.Transform(geometryCenter)
-                SimplePhysical.Outputs("HatLower") = lowerArmGeometry
+                geometry = geomHelper.CreateCylinder(OccurrenceConnection, (DimHeadDia.Value * 0.98) / 2, (DimHatDep.Value * 0.8))
+                geometry.Transform(geometryCenter)
+                SimplePhysical.Outputs("HatLower") = geometry
 
             End If
 
@@ -294,14 +294,14 @@ Public Class VMVLStanchion
 
             ' Ruled3d joins the two closed profiles point by point. Both must keep the same
             ' point count and corner order, or the faces twist.
-            lowerArmGeometry = New Ruled3d(New LineString3d(lightning2), New LineString3d(lightning), True)
+            geometry = New Ruled3d(New LineString3d(lightning2), New LineString3d(lightning), True)
             ' This constant matrix permutes the profile axes cyclically before the hinge
             ' placement is applied. The profile's local Z (its height) is not the same axis
             ' after placement.
-            lowerArmGeometry.Transform((geometryCenter * New Matrix4X4(New Double() {0, 1, 0, 0, 0, 0, 1, 0, 1, 0, 0, 0, 0, 0, 0, 1}, True)))
+            geometry.Transform((geometryCenter * New Matrix4X4(New Double() {0, 1, 0, 0, 0, 0, 1, 0, 1, 0, 0, 0, 0, 0, 0, 1}, True)))
 
 
-            SimplePhysical.Outputs("HingeLower1") = lowerArmGeometry
+            SimplePhysical.Outputs("HingeLower1") = geometry
 
             'Hinge2 Lower
             _top = True
@@ -341,11 +341,11 @@ Public Class VMVLStanchion
             lightning.Add(New Position((0.0127), -(DimHatDep.Value / 2) / 2, (0)))
 
 
-            lowerArmGeometry = New Ruled3d(New LineString3d(lightning2), New LineString3d(lightning), True)
-            lowerArmGeometry.Transform((geometryCenter * New Matrix4X4(New Double() {0, 1, 0, 0, 0, 0, 1, 0, 1, 0, 0, 0, 0, 0, 0, 1}, True)))
+            geometry = New Ruled3d(New LineString3d(lightning2), New LineString3d(lightning), True)
+            geometry.Transform((geometryCenter * New Matrix4X4(New Double() {0, 1, 0, 0, 0, 0, 1, 0, 1, 0, 0, 0, 0, 0, 0, 1}, True)))
 
 
-            SimplePhysical.Outputs("HingeLower2") = lowerArmGeometry
+            SimplePhysical.Outputs("HingeLower2") = geometry
 
 
             'Hinges Upper
@@ -391,11 +391,11 @@ Public Class VMVLStanchion
 
             lightning.Add(New Position((0.0127), -(DimHatDep.Value / 2) / 2, (0)))
 
-            lowerArmGeometry = New Ruled3d(New LineString3d(lightning2), New LineString3d(lightning), True)
-            lowerArmGeometry.Transform((geometryCenter * New Matrix4X4(New Double() {0, 1, 0, 0, 0, 0, 1, 0, 1, 0, 0, 0, 0, 0, 0, 1}, True)))
+            geometry = New Ruled3d(New LineString3d(lightning2), New LineString3d(lightning), True)
+            geometry.Transform((geometryCenter * New Matrix4X4(New Double() {0, 1, 0, 0, 0, 0, 1, 0, 1, 0, 0, 0, 0, 0, 0, 1}, True)))
 
 
-            SimplePhysical.Outputs("HingeUpper1") = lowerArmGeometry
+            SimplePhysical.Outputs("HingeUpper1") = geometry
 
             'Hinge2 Upper
             _top = True
@@ -432,11 +432,11 @@ Public Class VMVLStanchion
             lightning.Add(New Position((0.0127), -(DimHatDep.Value / 2) / 2, (0)))
 
             'Transform lightning
-            lowerArmGeometry = New Ruled3d(New LineString3d(lightning2), New LineString3d(lightning), True)
-            lowerArmGeometry.Transform((geometryCenter * New Matrix4X4(New Double() {0, 1, 0, 0, 0, 0, 1, 0, 1, 0, 0, 0, 0, 0, 0, 1}, True)))
+            geometry = New Ruled3d(New LineString3d(lightning2), New LineString3d(lightning), True)
+            geometry.Transform((geometryCenter * New Matrix4X4(New Double() {0, 1, 0, 0, 0, 0, 1, 0, 1, 0, 0, 0, 0, 0, 0, 1}, True)))
 
 
-            SimplePhysical.Outputs("HingeUpper2") = lowerArmGeometry
+            SimplePhysical.Outputs("HingeUpper2") = geometry
 
             'Housing
 
@@ -455,10 +455,10 @@ Public Class VMVLStanchion
                 ' defaults that is 0.128905. The length is DimHeadDep - 2.7 * DimHatDep, and
                 ' the enclosing test keeps it positive; with defaults that is 0.137922. The
                 ' housing is placed at Z = -1.2 * DimHatDep.
-                lowerArmGeometry = geomHelper.CreateCylinder(OccurrenceConnection, ((DimLFLen.Value - DimHToPole.Value - 0.030607) * 2 / 2), (DimHeadDep.Value - (DimHatDep.Value * 2.7)))
-                lowerArmGeometry.Transform(geometryCenter)
+                geometry = geomHelper.CreateCylinder(OccurrenceConnection, ((DimLFLen.Value - DimHToPole.Value - 0.030607) * 2 / 2), (DimHeadDep.Value - (DimHatDep.Value * 2.7)))
+                geometry.Transform(geometryCenter)
 
-                SimplePhysical.Outputs("Housing") = lowerArmGeometry
+                SimplePhysical.Outputs("Housing") = geometry
 
             End If
 
@@ -477,10 +477,10 @@ Public Class VMVLStanchion
 
             geomHelper.SetActiveMatrix(New Matrix4X4)
 
-            lowerArmGeometry = geomHelper.CreateEllipticalDish(OccurrenceConnection, (DimHeadDia.Value * 0.8) / 2, DimHatDep.Value / 2, DimHatDep.Value / 2)
-            lowerArmGeometry.Transform(geometryCenter)
+            geometry = geomHelper.CreateEllipticalDish(OccurrenceConnection, (DimHeadDia.Value * 0.8) / 2, DimHatDep.Value / 2, DimHatDep.Value / 2)
+            geometry.Transform(geometryCenter)
 
-            SimplePhysical.Outputs("LED") = lowerArmGeometry
+            SimplePhysical.Outputs("LED") = geometry
 
             'Make luminaire with cylinder
             If (((DimHatDep.Value * 0.4) > 0)) Then
@@ -495,10 +495,10 @@ Public Class VMVLStanchion
 
                 geomHelper.SetActiveMatrix(New Matrix4X4)
 
-                lowerArmGeometry = geomHelper.CreateCylinder(OccurrenceConnection, ((DimHeadDia.Value * 0.7) / 2), DimHatDep.Value * 0.4)
-                lowerArmGeometry.Transform(geometryCenter)
+                geometry = geomHelper.CreateCylinder(OccurrenceConnection, ((DimHeadDia.Value * 0.7) / 2), DimHatDep.Value * 0.4)
+                geometry.Transform(geometryCenter)
 
-                SimplePhysical.Outputs("Lumenaire1") = lowerArmGeometry
+                SimplePhysical.Outputs("Lumenaire1") = geometry
 
             End If
 

@@ -109,7 +109,7 @@ Imports Ingr.SP3D.ReferenceData.Middle
             If (DimHToWall.Value > 0) Then
                 Dim oTranslateVector As New Vector(0.0, 0.0, DimHatDep.Value / 2)
                 Dim oEulerAngleVector As New Vector(0.0, 0, 0)
-                Dim CableTransformationMatrix As Matrix4X4 = GetTransformationMatrix(oTranslateVector, oEulerAngleVector)
+                Dim ArmTransformationMatrix As Matrix4X4 = GetTransformationMatrix(oTranslateVector, oEulerAngleVector)
                 oSymbolGeomHlpr.SetActiveMatrix(New Matrix4X4())
                 Dim oPoints As New Collection(Of Position)
                 oPoints.Add(New Position(0, -DimArmWid.Value / 2, -DimHatDep.Value / 2, False))
@@ -118,7 +118,7 @@ Imports Ingr.SP3D.ReferenceData.Middle
                 oPoints.Add(New Position(0, -DimArmWid.Value / 2, DimHatDep.Value / 2, False))
                 oPoints.Add(New Position(0, -DimArmWid.Value / 2, -DimHatDep.Value / 2, False))
                 Dim oArm As Ingr.SP3D.Common.Middle.Geometry3d = New Projection3d(New LineString3d(oPoints), New Vector(1, 0, 0), (DimHToWall.Value), True)
-                oArm.Transform(CableTransformationMatrix)
+                oArm.Transform(ArmTransformationMatrix)
 
                 SimplePhysical.Outputs("Arm") = oArm
 
@@ -134,7 +134,7 @@ Imports Ingr.SP3D.ReferenceData.Middle
             If ((((DimHToWall.Value) - DimHeadDia.Value / 2) * 0.75 > 0)) Then
                 Dim oTranslateVector As New Vector(0.0, 0.0, -(DimArmDep.Value - DimHatDep.Value) / 2)
                 Dim oEulerAngleVector As New Vector(0.0, 0, 0)
-                Dim CableTransformationMatrix As Matrix4X4 = GetTransformationMatrix(oTranslateVector, oEulerAngleVector)
+                Dim ArmTransformationMatrix As Matrix4X4 = GetTransformationMatrix(oTranslateVector, oEulerAngleVector)
                 oSymbolGeomHlpr.SetActiveMatrix(New Matrix4X4())
                 Dim oPoints As New Collection(Of Position)
                 oPoints.Add(New Position(0, -DimArmWid.Value / 2, -(DimArmDep.Value - DimHatDep.Value) / 2, False))
@@ -143,22 +143,22 @@ Imports Ingr.SP3D.ReferenceData.Middle
                 oPoints.Add(New Position(0, -DimArmWid.Value / 2, (DimArmDep.Value - DimHatDep.Value) / 2, False))
                 oPoints.Add(New Position(0, -DimArmWid.Value / 2, -(DimArmDep.Value - DimHatDep.Value) / 2, False))
                 Dim oArm As Ingr.SP3D.Common.Middle.Geometry3d = New Projection3d(New LineString3d(oPoints), New Vector(1, 0, 0), (((DimHToWall.Value) - DimHeadDia.Value / 2) * 0.75), True)
-                oArm.Transform(CableTransformationMatrix)
+                oArm.Transform(ArmTransformationMatrix)
 
                 SimplePhysical.Outputs("ArmLower") = oArm
 
             End If
 
             'Head Casting - outside solid
-            Dim oTorusTranslateVector As New Vector(DimHToWall.Value, 0, 0)
-            Dim oTorusEulerAngleVector As New Vector(0, 0, 0)
+            Dim oHeadTranslateVector As New Vector(DimHToWall.Value, 0, 0)
+            Dim oHeadEulerAngleVector As New Vector(0, 0, 0)
 
             ' Extra cylinder
             Dim CylinderTransformationMatrix As Matrix4X4
 
             ' Every head part below is combined with this translation-only matrix, which moves
             ' it to the outer end of the arm at X = DimHToWall.
-            Dim oCableTransformationMatrix As Matrix4X4 = GetTransformationMatrix(oTorusTranslateVector, oTorusEulerAngleVector)
+            Dim oHeadTransformationMatrix As Matrix4X4 = GetTransformationMatrix(oHeadTranslateVector, oHeadEulerAngleVector)
 
             'Hat Cylinder
             If (DimHatDep.Value > 0) Then
@@ -167,7 +167,7 @@ Imports Ingr.SP3D.ReferenceData.Middle
                 Dim oHatTranslateVector As New Vector(0.0, 0.0, DimHatDep.Value)
                 Dim oHatEulerAngleVector As New Vector(0.0, Math.PI / 2, 0)
                 CylinderTransformationMatrix = GetTransformationMatrix(oHatTranslateVector, oHatEulerAngleVector)
-                CylinderTransformationMatrix = oCableTransformationMatrix * CylinderTransformationMatrix
+                CylinderTransformationMatrix = oHeadTransformationMatrix * CylinderTransformationMatrix
 
                 ' The value passed is half of DimHeadDia, 0.129286 with defaults.
                 Dim OHatCylinderDiameter As Double = DimHeadDia.Value / 2
@@ -188,7 +188,7 @@ Imports Ingr.SP3D.ReferenceData.Middle
                 Dim oHatTranslateVector As New Vector(0.0, 0.0, 0.0)
                 Dim oHatEulerAngleVector As New Vector(0.0, Math.PI / 2, 0)
                 CylinderTransformationMatrix = GetTransformationMatrix(oHatTranslateVector, oHatEulerAngleVector)
-                CylinderTransformationMatrix = oCableTransformationMatrix * CylinderTransformationMatrix
+                CylinderTransformationMatrix = oHeadTransformationMatrix * CylinderTransformationMatrix
 
                 Dim OHatCylinderDiameter As Double = DimHeadDia.Value * 0.98 / 2
                 Dim OHatCylinderMaxLength As Double = DimHatDep.Value * 0.8
@@ -212,7 +212,7 @@ Imports Ingr.SP3D.ReferenceData.Middle
             ' sign of the Z quarter turn matches the side of the head each hinge sits on.
             Dim oHingeEulerAngleVector As New Vector(Math.PI, 0, Math.PI / 2)
             CylinderTransformationMatrix = GetTransformationMatrix(oHingeTranslateVector, oHingeEulerAngleVector)
-            CylinderTransformationMatrix = oCableTransformationMatrix * CylinderTransformationMatrix
+            CylinderTransformationMatrix = oHeadTransformationMatrix * CylinderTransformationMatrix
             Dim oP3 As New Collection(Of Position)
             oSymbolGeomHlpr.SetActiveMatrix(New Matrix4X4())
             ' The far rectangle is offset by the hat overhang plus 2% of the head radius. With
@@ -245,7 +245,7 @@ Imports Ingr.SP3D.ReferenceData.Middle
             oHingeTranslateVector = New Vector(0.0, -DimHeadDia.Value / 2 * 0.98, -DimHatDep.Value / 4)
             oHingeEulerAngleVector = New Vector(Math.PI, 0, -Math.PI / 2)
             CylinderTransformationMatrix = GetTransformationMatrix(oHingeTranslateVector, oHingeEulerAngleVector)
-            CylinderTransformationMatrix = oCableTransformationMatrix * CylinderTransformationMatrix
+            CylinderTransformationMatrix = oHeadTransformationMatrix * CylinderTransformationMatrix
             Dim op4 As New Collection(Of Position)
             oSymbolGeomHlpr.SetActiveMatrix(New Matrix4X4())
             op4.Add(New Position(ChockFaceToFace / 2, -(DimHatDep.Value / 2) / 2 + 0, (DimHatWid.Value - DimHeadDia.Value) / 2 + DimHeadDia.Value / 2 * 0.02))
@@ -274,7 +274,7 @@ Imports Ingr.SP3D.ReferenceData.Middle
             oHingeTranslateVector = New Vector(0.0, DimHeadDia.Value / 2 * 0.99, DimHatDep.Value / 4)
             oHingeEulerAngleVector = New Vector(0.0, 0.0, Math.PI / 2)
             CylinderTransformationMatrix = GetTransformationMatrix(oHingeTranslateVector, oHingeEulerAngleVector)
-            CylinderTransformationMatrix = oCableTransformationMatrix * CylinderTransformationMatrix
+            CylinderTransformationMatrix = oHeadTransformationMatrix * CylinderTransformationMatrix
             Dim op5 As New Collection(Of Position)
             oSymbolGeomHlpr.SetActiveMatrix(New Matrix4X4())
             ' Upper hinges use 1% of the head radius instead of 2%. With defaults that gives
@@ -305,7 +305,7 @@ Imports Ingr.SP3D.ReferenceData.Middle
             oHingeTranslateVector = New Vector(0.0, -DimHeadDia.Value / 2 * 0.99, DimHatDep.Value / 4)
             oHingeEulerAngleVector = New Vector(0.0, 0.0, -Math.PI / 2)
             CylinderTransformationMatrix = GetTransformationMatrix(oHingeTranslateVector, oHingeEulerAngleVector)
-            CylinderTransformationMatrix = oCableTransformationMatrix * CylinderTransformationMatrix
+            CylinderTransformationMatrix = oHeadTransformationMatrix * CylinderTransformationMatrix
             Dim op6 As New Collection(Of Position)
             oSymbolGeomHlpr.SetActiveMatrix(New Matrix4X4())
             op6.Add(New Position(ChockFaceToFace / 2, -(DimHatDep.Value / 2) / 2 + 0, (DimHatWid.Value - DimHeadDia.Value) / 2 + DimHeadDia.Value / 2 * 0.01))
@@ -338,7 +338,7 @@ Imports Ingr.SP3D.ReferenceData.Middle
                 Dim oHatTranslateVector As New Vector(0.0, 0.0, -(DimHatDep.Value * 1.2))
                 Dim oHatEulerAngleVector As New Vector(0.0, Math.PI / 2, 0)
                 CylinderTransformationMatrix = GetTransformationMatrix(oHatTranslateVector, oHatEulerAngleVector)
-                CylinderTransformationMatrix = oCableTransformationMatrix * CylinderTransformationMatrix
+                CylinderTransformationMatrix = oHeadTransformationMatrix * CylinderTransformationMatrix
 
                 ' The * 2.0 / 2 cancels, so the value passed is DimLFLen - DimHToWall,
                 ' 0.129032 with defaults. The guard above does not test this value.
@@ -362,7 +362,7 @@ Imports Ingr.SP3D.ReferenceData.Middle
 
             LEDEllDiskTransformationMatrix = GetTransformationMatrix(oLEDEllDishTranslateVector, oLEDEllDishEulerAngleVector)
 
-            LEDEllDiskTransformationMatrix = oCableTransformationMatrix * LEDEllDiskTransformationMatrix
+            LEDEllDiskTransformationMatrix = oHeadTransformationMatrix * LEDEllDiskTransformationMatrix
 
             oSymbolGeomHlpr.SetActiveMatrix(New Matrix4X4())
             ' The dish is built with no guard, even when DimHatDep is zero. With defaults its
@@ -379,7 +379,7 @@ Imports Ingr.SP3D.ReferenceData.Middle
                 Dim oHatTranslateVector As New Vector(0.0, 0.0, -(DimHatDep.Value * 0.8))
                 Dim oHatEulerAngleVector As New Vector(0.0, Math.PI / 2, 0)
                 CylinderTransformationMatrix = GetTransformationMatrix(oHatTranslateVector, oHatEulerAngleVector)
-                CylinderTransformationMatrix = oCableTransformationMatrix * CylinderTransformationMatrix
+                CylinderTransformationMatrix = oHeadTransformationMatrix * CylinderTransformationMatrix
 
                 Dim OHatCylinderDiameter As Double = DimHeadDia.Value * 0.7 / 2
                 Dim OHatCylinderMaxLength As Double = (DimHatDep.Value * 0.4)
