@@ -538,8 +538,8 @@ Public Class VMVLPendant
             ' otherwise. The raw FlangeProjectionOrSocketOffset and SeatingOrGrooveOrSocketDepth
             ' are still copied for every termination class.
             If pipePortDef.TerminationClass = PortTerminationType.Socket Then
-                FlangeProjection = CType(pipePortDef.FlangeProjectionOrSocketOffset, Double)
-                SeatingDepth = CType(pipePortDef.SeatingOrGrooveOrSocketDepth, Double)
+                FlangeProjection = pipePortDef.FlangeProjectionOrSocketOffset
+                SeatingDepth = pipePortDef.SeatingOrGrooveOrSocketDepth
             Else
                 FlangeProjection = 0
                 SeatingDepth = 0
