@@ -199,7 +199,7 @@ Public Class LLATests
                                   Dim found = False
                                   Dim watch = Stopwatch.StartNew()
                                   While Not placed.Wait(100) AndAlso watch.Elapsed.TotalSeconds < 20
-                                      Dim id = Xdotool("search --name ""Dimension Error""").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).FirstOrDefault()
+                                      Dim id = Xdotool("search --onlyvisible --name ""Dimension Error""").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).FirstOrDefault()
                                       If id IsNot Nothing Then
                                           found = True
                                           Xdotool("key --window " & id & " Return")
