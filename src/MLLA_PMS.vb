@@ -529,7 +529,6 @@ Public Class MLLA_PMS
         Dim eulerAngles As Vector = New Vector(0, -PI / 2, 0)
 
 
-
         Dim portMatrix As Matrix4X4 = Me._equipment.Matrix * CType(GetTransformationMatrix(translation, eulerAngles), Matrix4X4)
         cablePort.Location = portMatrix.Origin
         cablePort.NormalVector = portMatrix.XAxis
